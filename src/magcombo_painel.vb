@@ -1,0 +1,2 @@
+Public Class magcombo_painel
+End Class
