@@ -3,7 +3,6 @@ Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Math
 Imports System.Data.SqlClient
-Imports Microsoft.SqlServer.Server
 
 
 Partial Public Class servcomanda

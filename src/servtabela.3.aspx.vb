@@ -254,4 +254,39 @@ Partial Public Class servtabela
             POST_SubMostraErro()
         End If
     End Sub
+
+    'Deletes the row of the auxiliary table (Tabela, SeqReg) that TAB_Grava writes.
+    Public Sub TAB_Exclui()
+        Dim nsdbOrcamentoCab As New SqlConnection
+        Dim sSeqReg As String = Trim(Request.QueryString("SeqReg"))
+        Dim vChave As Object = Val(sSeqReg)
+        Dim sSQL As String = ""
+        Select Case Request.QueryString("Tabela")
+            Case "HICDCARGO" : sSQL = "DELETE HICDCARGO WHERE SeqReg = @Chave "
+            Case "FinCtaBanco" : sSQL = "DELETE FinCtaBanco WHERE SeqReg = @Chave "
+            Case "StTipPreco" : sSQL = "DELETE Stpreco WHERE SeqPre = @Chave DELETE StTipPreco WHERE SeqReg = @Chave "
+            Case "HIESTAC" : sSQL = "DELETE HIESTAC WHERE HORA = @Chave " : vChave = Mid(sSeqReg, 1, 2) & ":" & Mid(sSeqReg, 3, 2)
+            Case "StFamilia" : sSQL = "DELETE StFamilia WHERE CodFam = @Chave " : vChave = sSeqReg
+        End Select
+
+        If gSubAbreDatabase(CStr(Session("UserDB")), CStr(Session("Password")), nsdbOrcamentoCab) Then
+            If sSQL <> "" Then
+                Dim vCmd As New SqlCommand(sSQL, nsdbOrcamentoCab)
+                vCmd.Parameters.AddWithValue("@Chave", vChave)
+                Try
+                    vCmd.ExecuteNonQuery()
+                Catch ex As SqlException
+                    POST_SubMostraAlerta("Erro:" & ex.Message, "")
+                    nsdbOrcamentoCab.Close()
+                    Exit Sub
+                End Try
+            End If
+            POST_XML("")
+            nsdbOrcamentoCab.Close()
+        Else
+            Session("Message") = "Erro ao abrir BD: " & gsErro
+            Session("MessageAltURL") = "../default.aspx"
+            POST_SubMostraErro()
+        End If
+    End Sub
 End Class
