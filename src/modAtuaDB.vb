@@ -950,6 +950,7 @@ Module modAtuaDB
         vSQL = ""
         vVersao = "100196"
         If gFunPegaParametro("gVersaoDBSalao", "000000") < vVersao Then
+            If gSubAbreDatabase(NomeDB, Password, TmpDB) = True Then
             ' A plain ALTER TABLE, so on a second run it fails and the error is ignored. It is
             ' sent before the SELECT and UPDATE batches, because a batch cannot reference a column
             ' it adds itself.
@@ -976,6 +977,7 @@ Module modAtuaDB
             End If
             Call gFunSalvaParametro("gVersaoDBSalao", vVersao)
             TmpDB.Close()
+            End If
         End If
 
         vSQL = ""
