@@ -1,0 +1,1 @@
+<%@ Application Inherits="garroTo.Global_asax" Language="VB" %>

@@ -1,0 +1,122 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Net
+Imports System.Net.Http
+Imports System.Net.Sockets
+Imports System.Text.RegularExpressions
+
+' Starts the site the way the README does (host/start), on free ports, from a copy of src/
+' whose web.config points at the SQL Server stand-in's port, with its own data folder and HOME.
+Public Class Site
+    Implements IDisposable
+
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "garroTo-" & Guid.NewGuid().ToString("N"))
+    Public ReadOnly SiteDir As String = Path.Combine(Root, "site")
+    Public ReadOnly HomeDir As String = Path.Combine(Root, "home")
+    Public ReadOnly BaseUrl As String
+    Private ReadOnly mHost As Process
+
+    Public Sub New()
+        Dim vRepo = FindRepo()
+        Dim vWebPort = FreePort(), vSqlPort = FreePort()
+        CopyDir(Path.Combine(vRepo, "src"), SiteDir)
+        Dim vConfig = Path.Combine(SiteDir, "web.config")
+        File.WriteAllText(vConfig, File.ReadAllText(vConfig).Replace("127.0.0.1,14330", "127.0.0.1," & vSqlPort))
+        Directory.CreateDirectory(HomeDir)
+        Dim vInfo As New ProcessStartInfo(Path.Combine(vRepo, "host", "start")) With {
+            .RedirectStandardOutput = True, .RedirectStandardError = True, .UseShellExecute = False}
+        vInfo.Environment("WEB_PORT") = vWebPort.ToString()
+        vInfo.Environment("SQL_PORT") = vSqlPort.ToString()
+        vInfo.Environment("SITE_DIR") = SiteDir
+        vInfo.Environment("DATA_DIR") = Path.Combine(Root, "data")
+        vInfo.Environment("RUN_DIR") = Path.Combine(Root, "run")
+        vInfo.Environment("HOME") = HomeDir
+        mHost = Process.Start(vInfo)
+        AddHandler mHost.ErrorDataReceived, Sub(s, e) If e.Data IsNot Nothing Then Console.Error.WriteLine(e.Data)
+        mHost.BeginErrorReadLine()
+        Dim vLine As String
+        Do
+            vLine = mHost.StandardOutput.ReadLine()
+            If vLine Is Nothing Then Throw New InvalidOperationException("host/start ended before it served the site")
+        Loop Until vLine.Contains("/default.aspx")
+        BaseUrl = "http://127.0.0.1:" & vWebPort & "/"
+        ' drain the rest of the host's output so it never blocks
+        Threading.Tasks.Task.Run(Sub() mHost.StandardOutput.ReadToEnd())
+    End Sub
+
+    Public Function NewBrowser() As Browser
+        Return New Browser(BaseUrl)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not mHost.HasExited Then mHost.Kill(True) : mHost.WaitForExit(10000)
+        Try
+            Directory.Delete(Root, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+
+    Private Shared Function FindRepo() As String
+        Dim vDir = AppContext.BaseDirectory
+        Do Until File.Exists(Path.Combine(vDir, "host", "start"))
+            vDir = Path.GetDirectoryName(vDir)
+        Loop
+        Return vDir
+    End Function
+
+    Private Shared Function FreePort() As Integer
+        Dim vListener As New TcpListener(IPAddress.Loopback, 0)
+        vListener.Start()
+        Dim vPort = CType(vListener.LocalEndpoint, IPEndPoint).Port
+        vListener.Stop()
+        Return vPort
+    End Function
+
+    Private Shared Sub CopyDir(ByVal vFrom As String, ByVal vTo As String)
+        Directory.CreateDirectory(vTo)
+        For Each vFile In Directory.GetFiles(vFrom)
+            File.Copy(vFile, Path.Combine(vTo, Path.GetFileName(vFile)))
+        Next
+        For Each vSub In Directory.GetDirectories(vFrom)
+            If Path.GetFileName(vSub) <> "obj" Then CopyDir(vSub, Path.Combine(vTo, Path.GetFileName(vSub)))
+        Next
+    End Sub
+End Class
+
+' One user's browser: keeps the session cookie and posts forms back with their hidden fields.
+Public Class Browser
+    Private ReadOnly mClient As HttpClient
+    Public LastUrl As Uri
+
+    Public Sub New(ByVal vBase As String)
+        mClient = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True}) With {
+            .BaseAddress = New Uri(vBase), .Timeout = TimeSpan.FromMinutes(3)}
+    End Sub
+
+    Public Function [Get](ByVal vUrl As String) As String
+        Return Read(mClient.GetAsync(vUrl).Result)
+    End Function
+
+    ' Posts the page's form back: every input the page holds, overridden by vFields.
+    Public Function PostBack(ByVal vUrl As String, ByVal vPage As String, ByVal vFields As Dictionary(Of String, String)) As String
+        Dim vForm As New Dictionary(Of String, String)
+        For Each vMatch As Match In Regex.Matches(vPage, "<input[^>]*type=""hidden""[^>]*>", RegexOptions.IgnoreCase)
+            Dim vName = Regex.Match(vMatch.Value, "name=""([^""]*)""").Groups(1).Value
+            vForm(vName) = WebUtility.HtmlDecode(Regex.Match(vMatch.Value, "value=""([^""]*)""").Groups(1).Value)
+        Next
+        For Each vPair In vFields
+            vForm(vPair.Key) = vPair.Value
+        Next
+        Return Read(mClient.PostAsync(vUrl, New FormUrlEncodedContent(vForm)).Result)
+    End Function
+
+    Private Function Read(ByVal vResponse As HttpResponseMessage) As String
+        LastUrl = vResponse.RequestMessage.RequestUri
+        Return vResponse.Content.ReadAsStringAsync().Result
+    End Function
+End Class
+
+<CollectionDefinition("Site")>
+Public Class SiteCollection
+    Implements ICollectionFixture(Of Site)
+End Class
