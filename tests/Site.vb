@@ -110,6 +110,12 @@ Public Class Browser
         Return Read(mClient.PostAsync(vUrl, New FormUrlEncodedContent(vForm)).Result)
     End Function
 
+    ' Logs in through the login page as the browser does; returns the page it lands on.
+    Public Function Login(ByVal vUser As String, ByVal vPassword As String) As String
+        Return PostBack("default.aspx", [Get]("default.aspx"), New Dictionary(Of String, String) From {
+            {"GetUsuario", vUser}, {"GetSenha", vPassword}, {"cmdOK.x", "1"}, {"cmdOK.y", "1"}})
+    End Function
+
     Private Function Read(ByVal vResponse As HttpResponseMessage) As String
         LastUrl = vResponse.RequestMessage.RequestUri
         Return vResponse.Content.ReadAsStringAsync().Result
