@@ -1,0 +1,29 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="frm_setup.aspx.vb" Inherits="garroTo.frm_setup" %>
+<%@ Register Assembly="AjaxControlToolkit" Namespace="AjaxControlToolkit" TagPrefix="ajaxToolkit" %>
+<!DOCTYPE html>
+<html>
+<head>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:ScriptManager ID="ScriptManager1" runat="server" />
+    <div id="pnlLogin" runat="server">
+      <asp:TextBox ID="GetUsuario" runat="server" />
+      <asp:CustomValidator ID="ValGetUsuario" runat="server" ControlToValidate="GetUsuario" />
+      <ajaxToolkit:ValidatorCalloutExtender ID="ValGetUsuarioR" runat="server" TargetControlID="ValGetUsuario" />
+      <asp:TextBox ID="txtSenha" runat="server" />
+      <asp:TextBox ID="txtDataBaseName" runat="server" />
+      <asp:TextBox ID="txtServerName" runat="server" />
+      <asp:TextBox ID="txtPathFoto" runat="server" />
+      <asp:CustomValidator ID="Val_txtPathFoto" runat="server" ControlToValidate="txtPathFoto" />
+      <ajaxToolkit:ValidatorCalloutExtender ID="Val_txtPathFotoR" runat="server" TargetControlID="Val_txtPathFoto" />
+      <asp:ImageButton ID="cmdSair" runat="server" />
+      <asp:ImageButton ID="cmdOK" runat="server" />
+      <asp:ImageButton ID="cmdSair0" runat="server" />
+    </div>
+    <div id="PnlLicenca" runat="server">
+      <asp:Label ID="lblLicenca" runat="server" />
+    </div>
+  </form>
+</body>
+</html>

@@ -1,0 +1,1 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ServCRM_comanda.aspx.vb" Inherits="garroTo.servcomanda" %>

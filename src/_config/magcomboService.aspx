@@ -1,0 +1,1 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="magcomboService.aspx.vb" Inherits="garroTo.MagComboService" %>

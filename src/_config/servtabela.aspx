@@ -1,0 +1,1 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="servtabela.aspx.vb" Inherits="garroTo.servtabela" %>

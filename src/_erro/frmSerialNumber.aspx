@@ -1,0 +1,9 @@
+<%@ Page Language="vb" %>
+<!DOCTYPE html>
+<html>
+<head>
+</head>
+<body>
+  <p><%= Server.HtmlEncode(Session("Message")) %></p>
+</body>
+</html>
