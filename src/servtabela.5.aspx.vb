@@ -48,10 +48,9 @@ Partial Class servtabela
             If sCodPrd <> "" Then
                 strSql = ""
                 strSql = strSql & "SELECT stCadpro.Codprd,  "
-                ' CodInt and NovoCodigo are in the result only when gParCodMatInt is nonzero. Any
-                ' read of these columns depends on that setting.
+                strSql = strSql & "       stCadpro.CodInt, "
+                ' NovoCodigo is in the result only when gParCodMatInt is nonzero.
                 If gParCodMatInt <> 0 Then
-                    strSql = strSql & "       stCadpro.CodInt, "
                     strSql = strSql & "       stCadpro.NovoCodigo, "
                 End If
                 strSql = strSql & "       stCadpro.DT_INC, "
