@@ -116,6 +116,16 @@ Public Class Browser
             {"GetUsuario", vUser}, {"GetSenha", vPassword}, {"cmdOK.x", "1"}, {"cmdOK.y", "1"}})
     End Function
 
+    ' Posts a raw text body, as a client script's XMLHttpRequest.send(text) does.
+    Public Function PostText(ByVal vUrl As String, ByVal vBody As String) As String
+        Return Read(mClient.PostAsync(vUrl, New StringContent(vBody)).Result)
+    End Function
+
+    ' The response body as bytes (images).
+    Public Function GetBytes(ByVal vUrl As String) As Byte()
+        Return mClient.GetByteArrayAsync(vUrl).Result
+    End Function
+
     Private Function Read(ByVal vResponse As HttpResponseMessage) As String
         LastUrl = vResponse.RequestMessage.RequestUri
         Return vResponse.Content.ReadAsStringAsync().Result

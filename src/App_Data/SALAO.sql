@@ -941,6 +941,7 @@ CREATE TABLE AgeCliente (
     FlaComanda  int         NULL,
     CodElradex  varchar(10) NULL,
     OBS         varchar(255) NULL,
+    CodSeq      varchar(20) NULL,
     CONSTRAINT PK_AgeCliente PRIMARY KEY (SeqReg)
 )
 GO
@@ -1269,6 +1270,44 @@ AS
    SET TxAdm = Inserted.TaxaAdm, DesCart = Inserted.DesCart
    FROM Inserted
    WHERE SysOpCartao.SeqReg = Inserted.CodCart
+GO
+
+/* Records a new exit document in this connection's SysControle row: the product-withdrawal
+   screen inserts the day's header and reads it back through SysControle. */
+CREATE TRIGGER StMovSaidaIns ON StMovSaida
+FOR INSERT
+AS
+   DECLARE @SeqReg int
+   SELECT @SeqReg = MAX(SeqReg) FROM Inserted
+   EXEC GravaControle @Identidade = @SeqReg
+GO
+
+/* Change logs that the comanda conference report reads (LGMVCORP, LGMVITEM): the comanda's
+   value when it is closed, and every item added, changed or deleted, stamped yyyyMMddHHmmss. */
+CREATE TRIGGER HIMVCORPLog ON HIMVCORP
+FOR UPDATE
+AS
+   INSERT INTO LGMVCORP (SALAO, CODIGO, DATA, DataLog, VALOR, VALORDESC)
+   SELECT Inserted.SALAO, Inserted.CODIGO, Inserted.DATA,
+          CONVERT(char(8), GETDATE(), 112) + REPLACE(CONVERT(char(8), GETDATE(), 108), ':', ''),
+          Inserted.VLTOTAL, Inserted.VLDESC
+   FROM Inserted
+   JOIN Deleted ON Deleted.SALAO = Inserted.SALAO AND Deleted.CODIGO = Inserted.CODIGO
+   WHERE COALESCE(Inserted.FlaFechado, 0) = 1 AND COALESCE(Deleted.FlaFechado, 0) <> 1
+GO
+
+CREATE TRIGGER HIMVITEMLog ON HIMVITEM
+FOR INSERT, UPDATE, DELETE
+AS
+   DECLARE @DataLog varchar(14), @Movto varchar(10)
+   SELECT @DataLog = CONVERT(char(8), GETDATE(), 112) + REPLACE(CONVERT(char(8), GETDATE(), 108), ':', '')
+   SELECT @Movto = 'INC'
+   IF EXISTS (SELECT * FROM Deleted) SELECT @Movto = 'ALT'
+   INSERT INTO LGMVITEM (SALAO, CODIGO, SERV, CODAJU, CodUsu, DataLog, MOVTO, VALOR, VALOR_TOT)
+   SELECT SALAO, CODIGO, SERV, CODAJU, CODFUNC, @DataLog, @Movto, VALOR, VALOR_TOT FROM Inserted
+   IF NOT EXISTS (SELECT * FROM Inserted)
+      INSERT INTO LGMVITEM (SALAO, CODIGO, SERV, CODAJU, CodUsu, DataLog, MOVTO, VALOR, VALOR_TOT)
+      SELECT SALAO, CODIGO, SERV, CODAJU, CODFUNC, @DataLog, 'DEL', VALOR, VALOR_TOT FROM Deleted
 GO
 
 /* ------------------------------------------------------------------

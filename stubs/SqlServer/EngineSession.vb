@@ -1087,6 +1087,10 @@ Public Class EngineSession
         Dim tn = tr.ResolveTable(s.SchemaObjectName)
         RequireTable(tn)
         For Each c In s.Definition.ColumnDefinitions
+            If c.IdentityOptions IsNot Nothing Then
+                AddIdentityColumn(tn, c, tr)
+                Continue For
+            End If
             Raw("ALTER TABLE " & tn.Sql & " ADD COLUMN " & ColumnSql(c, tr, False, True))
             Engine.InvalidateSchema()
         Next
@@ -1098,6 +1102,27 @@ Public Class EngineSession
             Raw("CREATE UNIQUE INDEX " & Translator.Q(tn.Schema) & "." & Translator.Q(tn.Name & "$" & nm) & " ON " & Translator.Q(tn.Name) & " (" & cols & ")")
             Engine.InvalidateSchema()
         Next
+    End Sub
+
+    ' SQLite cannot add an autoincrement column, so the table is rebuilt with it; existing rows are
+    ' numbered in rowid order, as SQL Server numbers them when it adds an IDENTITY column.
+    Private Sub AddIdentityColumn(tn As TableName, c As ColumnDefinition, tr As Translator)
+        If GetTable(tn.Schema, tn.Name).Identity IsNot Nothing Then Throw New TsqlException(2744, "Multiple identity columns specified for table '" & tn.Name & "'. Only one identity column per table is allowed.")
+        Dim master = Translator.Q(tn.Schema) & ".sqlite_master"
+        Dim create = CStr(Scalar("SELECT sql FROM " & master & " WHERE type = 'table' AND name = " & Translator.Lit(tn.Name) & " COLLATE NOCASE"))
+        Dim names As List(Of String) = Nothing, decls As List(Of String) = Nothing
+        Dim indexes = Rows("SELECT sql FROM " & master & " WHERE type = 'index' AND sql IS NOT NULL AND tbl_name = " & Translator.Lit(tn.Name) & " COLLATE NOCASE", Nothing, names, decls)
+        Dim cols = String.Join(", ", GetTable(tn.Schema, tn.Name).Columns.Select(Function(x) Translator.Q(x.Name)))
+        Dim tmp = Translator.Q(tn.Schema) & "." & Translator.Q(tn.Name & "$identity")
+        Dim body = create.Substring(create.IndexOf("("c)).Replace("PRIMARY KEY (", "UNIQUE (")
+        Raw("CREATE TABLE " & tmp & " " & body.Substring(0, body.LastIndexOf(")"c)) & ", " & ColumnSql(c, tr, True, False) & ")")
+        Raw("INSERT INTO " & tmp & " (" & cols & ") SELECT " & cols & " FROM " & tn.Sql & " ORDER BY rowid")
+        Raw("DROP TABLE " & tn.Sql)
+        Raw("ALTER TABLE " & tmp & " RENAME TO " & Translator.Q(tn.Name))
+        For Each ix In indexes
+            Raw(CStr(ix(0)).Replace("CREATE INDEX ", "CREATE INDEX " & Translator.Q(tn.Schema) & ".").Replace("CREATE UNIQUE INDEX ", "CREATE UNIQUE INDEX " & Translator.Q(tn.Schema) & "."))
+        Next
+        Engine.InvalidateSchema()
     End Sub
 
     Private Sub StoreObject(body As TSqlStatement, type As String, name As String, table As String, isAlter As Boolean)

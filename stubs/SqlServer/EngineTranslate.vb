@@ -715,6 +715,9 @@ Friend Class Translator
             End Select
             sql = a & op & c
             If b.OrderByClause IsNot Nothing Then
+                ' SQLite resolves a compound ORDER BY with COLLATE against the member queries;
+                ' sorting the compound as a subquery sorts on its output columns, as T-SQL does.
+                sql = "SELECT * FROM (" & sql & ")"
                 PushScope()
                 Scopes.Last().Add(New ScopeEntry With {.AliasName = "", .Cols = New Dictionary(Of String, TType)(StringComparer.OrdinalIgnoreCase)})
                 For i = 0 To names.Count - 1
