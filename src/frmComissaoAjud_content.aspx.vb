@@ -169,6 +169,7 @@ Partial Public Class frmComissaoAjud_content
             dbSQL = dbSQL & "      ##ApuraTotalPrazoServAju.VlrCreCom + "
             dbSQL = dbSQL & "      ##ApuraTotalPrazoServAju.VlrChqCom "
             dbSQL = dbSQL & "   ))  AS VlrPrazoComPos, "
+            dbSQL = dbSQL & "   0 AS VlrPrazoCom,  "
 
             dbSQL = dbSQL & "   SUM(##ApuraTotalPrazoServAju.TxaDeb) AS TxaDebito,  "
             dbSQL = dbSQL & "   SUM(##ApuraTotalPrazoServAju.TxaCre) AS TxaCartao  "

@@ -114,7 +114,7 @@ Partial Public Class frmFechaDetAjud_content
 
             lsSql = ""
             lsSql = lsSql & "SELECT "
-            lsSql = lsSql & "   ##ApuraTotalServAju.CodAju, "
+            lsSql = lsSql & "   ##ApuraTotalServAju.CodAju AS CodFunc, "
             lsSql = lsSql & "   ##ApuraTotalServAju.Salao,"
             lsSql = lsSql & "   ##ApuraTotalServAju.Codigo,"
             lsSql = lsSql & "   COALESCE(HICDFUNC.Nome, HICDFUNC_OLD.Nome) AS NomeFunc, "

@@ -36,7 +36,7 @@ Partial Public Class frmFechaMesProf_content
         rowTable = New TableRow
         colTable = New TableCell
 
-        perMesHead01 = "Fechamento do Mês - Salão: " & Mid(MesAno, 1, 2) & "/" & Mid(MesAno, 3, 4)
+        perMesHead01 = "Fechamento do Mês - Salão: " & Mid(MesAno, 1, 2) & "/" & Mid(MesAno, 4, 4)
 
         header_print.InnerText = perMesHead01
 

@@ -3,6 +3,7 @@
 <!DOCTYPE html>
 <html>
 <head>
+  <script type="text/javascript" src="../js/frmFechamento.js"></script>
 </head>
 <body>
   <form id="form1" runat="server">
@@ -35,8 +36,8 @@
       <asp:DropDownList ID="cboProfiss" runat="server" />
     </div>
     <div id="divFilFatura" runat="server"></div>
-    <div id="BtnRelatorio" runat="server"></div>
-    <div id="BtnExcel" runat="server"></div>
+    <div id="BtnRelatorio" runat="server">Relatório</div>
+    <div id="BtnExcel" runat="server">Excel</div>
     <ajaxToolkit:CalendarExtender ID="CalendarExtender_DataFat" runat="server" TargetControlID="DataFat" />
     <ajaxToolkit:MaskedEditExtender ID="MaskedEditExtender_DataFat" runat="server" TargetControlID="DataFat" />
     <asp:CustomValidator ID="Val_DataFat" runat="server" ControlToValidate="DataFat" />

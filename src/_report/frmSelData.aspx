@@ -25,7 +25,7 @@
     <asp:DropDownList ID="cboProfiss" runat="server" />
   </div>
   <div id="divFilFatura" runat="server"></div>
-  <div id="BtnRelatorio" runat="server"></div>
+  <div id="BtnRelatorio" runat="server">Relatório</div>
   <ajaxToolkit:CalendarExtender ID="CalendarExtender_DataFat" runat="server" TargetControlID="DataFat" />
   <ajaxToolkit:MaskedEditExtender ID="MaskedEditExtender_DataFat" runat="server" TargetControlID="DataFat" />
   <asp:CustomValidator ID="Val_DataFat" runat="server" ControlToValidate="DataFat" />
