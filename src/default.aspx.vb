@@ -144,6 +144,7 @@ Public Class _default
                 If rdoAdm.Read Then
                     Session("gnSeqReg_SESSION") = gFunMostra(rdoAdm, "Identidade", 0)
                 End If
+                rdoAdm.Close()
             End If
 
 

@@ -83,7 +83,7 @@ Public Class frm_setup
         Cn.Close()
 
         '---- grava dados no arquivo web.config --------------------------
-        Dim configurationFile As System.Configuration.Configuration = WebConfigurationManager.OpenWebConfiguration("/")
+        Dim configurationFile As System.Configuration.Configuration = ConfigurationManager.OpenMappedExeConfiguration(New ExeConfigurationFileMap With {.ExeConfigFilename = Server.MapPath("~/web.config")}, ConfigurationUserLevel.None)
         configurationFile.AppSettings.Settings("UserID").Value = GetUsuario.Text
         configurationFile.AppSettings.Settings("Password").Value = Crypt(txtSenha.Text, gWordCrypt)
         configurationFile.AppSettings.Settings("ServerName").Value = txtServerName.Text

@@ -25,11 +25,11 @@
   <asp:DropDownList ID="cboTabPreco" runat="server" />
   <asp:TextBox ID="txtPROFISSAO" runat="server" />
   <asp:Image ID="imgFoto_cli" runat="server" />
-  <magcombo:MagCombo ID="txtESTADO" runat="server" />
-  <magcombo:MagCombo ID="txtCIDADE" runat="server" />
-  <magcombo:MagCombo ID="txtBAIRRO" runat="server" />
+  <magcombo:MagCombo ID="txtESTADO" runat="server" SQL="SELECT * FROM CEP_UF" CampoTexto="UF_UF" CampoCodigo="UF_UF" CampoTexto1="NOME_UF" />
+  <magcombo:MagCombo ID="txtCIDADE" runat="server" SQL="SELECT * FROM CEP_LOC" CampoTexto="NOME_LOC" CampoCodigo="CHAVE_LOC" QtdReg="20" />
+  <magcombo:MagCombo ID="txtBAIRRO" runat="server" SQL="SELECT * FROM CEP_BAI" CampoTexto="EXTENSO_BAI" CampoCodigo="CHAVE_BAI" QtdReg="20" />
   <asp:TextBox ID="txtLOGRAD" runat="server" />
-  <magcombo:MagCombo ID="txtENDERECO" runat="server" />
+  <magcombo:MagCombo ID="txtENDERECO" runat="server" SQL="SELECT A.NOME_LOG, B.EXTENSO_BAI, A.CEP8_LOG FROM CEP_LOG A LEFT JOIN CEP_BAI B ON B.UF_BAI = A.UF_LOG AND B.CHVLOC_BAI = A.CHVLOCAL_LOG AND B.CHAVE_BAI = A.CHVBAI1_LOG" CampoTexto="NOME_LOG" CampoCodigo="CEP8_LOG" CampoTexto1="EXTENSO_BAI" CampoTexto2="CEP8_LOG" QtdReg="20" />
   <asp:TextBox ID="txtNUMERO" runat="server" />
   <asp:TextBox ID="txtCEP" runat="server" />
   <ajaxToolkit:MaskedEditExtender ID="txtCEP_MaskedEditExtender" runat="server" TargetControlID="txtCEP" />

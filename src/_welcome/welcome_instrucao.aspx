@@ -2,11 +2,12 @@
 <!DOCTYPE html>
 <html>
 <head>
+    <title>Instruções</title>
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:Label ID="lblMyIP" runat="server" />
-    <asp:ImageButton ID="cmdIniciar" runat="server" />
+    <p>Endereço deste servidor: <asp:Label ID="lblMyIP" runat="server" /></p>
+    <asp:ImageButton ID="cmdIniciar" runat="server" AlternateText="Iniciar" />
     <div id="PnlLicenca" runat="server">
       <asp:Label ID="lblLicenca" runat="server" />
     </div>
