@@ -230,7 +230,7 @@ Partial Public Class servcomanda
 
                     Dim mArquivoFoto1 As String
 
-                    mArquivoFoto1 = gFunSubDirExt(gPathFoto & "_foto" & "\" & "CLI" & "\", CLng(mCodCli), False) & "\" & Trim(mCodCli) & ".PNG"
+                    mArquivoFoto1 = gFunSubDirExt(gPathFoto & "_foto" & "\" & "CLI" & "\", Val(mCodCli), False) & "\" & Trim(mCodCli) & ".PNG"
 
                     If Dir(mArquivoFoto1) <> "" Then
                         mArquivoFoto1 = "../_imgfoto/frmGrap.aspx?ID_FOTO=" & "C" & mCodCli & ""

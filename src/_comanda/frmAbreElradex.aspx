@@ -101,11 +101,11 @@
     <asp:TextBox ID="txtCodCgcCpf" runat="server" />
     <asp:CustomValidator ID="ValtxtCodCgcCpf" runat="server" ControlToValidate="txtCodCgcCpf" />
     <ajaxToolkit:ValidatorCalloutExtender ID="ValtxtCodCgcCpfR" runat="server" TargetControlID="ValtxtCodCgcCpf" />
-    <magcombo:MagCombo ID="txtESTADO" runat="server" />
-    <magcombo:MagCombo ID="txtCIDADE" runat="server" />
-    <magcombo:MagCombo ID="txtBAIRRO" runat="server" />
+    <magcombo:MagCombo ID="txtESTADO" runat="server" CampoTexto="UF_UF" CampoCodigo="UF_UF" CampoTexto1="NOME_UF" />
+    <magcombo:MagCombo ID="txtCIDADE" runat="server" CampoTexto="NOME_LOC" CampoCodigo="CHAVE_LOC" QtdReg="20" />
+    <magcombo:MagCombo ID="txtBAIRRO" runat="server" CampoTexto="EXTENSO_BAI" CampoCodigo="CHAVE_BAI" QtdReg="20" />
     <asp:TextBox ID="txtLOGRAD" runat="server" />
-    <magcombo:MagCombo ID="txtENDERECO" runat="server" />
+    <magcombo:MagCombo ID="txtENDERECO" runat="server" CampoTexto="NOME_LOG" CampoCodigo="CEP8_LOG" CampoTexto1="EXTENSO_BAI" CampoTexto2="CEP8_LOG" QtdReg="20" />
     <asp:TextBox ID="txtNUMERO" runat="server" />
     <asp:TextBox ID="txtCEP" runat="server" />
     <ajaxToolkit:MaskedEditExtender ID="txtCEP_MaskedEditExtender" runat="server" TargetControlID="txtCEP" />
@@ -115,8 +115,8 @@
     <asp:TextBox ID="txtPROFISSAO" runat="server" />
     <input type="checkbox" id="chkEmail" runat="server" />
     <asp:TextBox ID="txtEMAIL" runat="server" />
-    <magcombo:MagCombo ID="cboTipo1" runat="server" />
-    <magcombo:MagCombo ID="cboTipo2" runat="server" />
+    <magcombo:MagCombo ID="cboTipo1" runat="server" SQL="SELECT SeqReg, Descricao FROM TabExtend" Condicao="NomCampo = 'FlaTipo1'" CampoTexto="Descricao" CampoCodigo="SeqReg" NoMatch="false" />
+    <magcombo:MagCombo ID="cboTipo2" runat="server" SQL="SELECT SeqReg, Descricao FROM TabExtend" Condicao="NomCampo = 'FlaTipo2'" CampoTexto="Descricao" CampoCodigo="SeqReg" NoMatch="false" />
     <asp:Image ID="imgFoto_cli" runat="server" />
     <asp:TextBox ID="GetUsuario" runat="server" />
     <asp:TextBox ID="GetSenha" runat="server" />
@@ -133,7 +133,7 @@
       <asp:DropDownList ID="txtColSol_saiPro" runat="server" />
       <asp:DropDownList ID="txtColTip_saiPro" runat="server" />
       <asp:TextBox ID="txtColCodigo_saiPro" runat="server" />
-      <magcombo:MagCombo ID="txtColDesc_saiPro" runat="server" />
+      <magcombo:MagCombo ID="txtColDesc_saiPro" runat="server" SQL="SELECT CodPrd, Descricao, UN FROM StCadPro" CampoTexto="Descricao" CampoCodigo="CodPrd" CampoTexto1="UN" QtdReg="20" />
       <asp:TextBox ID="txtColUND_saiPro" runat="server" />
       <asp:TextBox ID="txtColQtd_saiPro" runat="server" />
       <asp:TextBox ID="txtColVlrUnitario_saiPro" runat="server" />
@@ -152,7 +152,7 @@
     <asp:TextBox ID="txtCod" runat="server" />
     <asp:CustomValidator ID="ValtxtCod" runat="server" ControlToValidate="txtCod" />
     <ajaxToolkit:ValidatorCalloutExtender ID="ValtxtCodR" runat="server" TargetControlID="ValtxtCod" />
-    <magcombo:MagCombo ID="txtNome" runat="server" />
+    <magcombo:MagCombo ID="txtNome" runat="server" SQL="SELECT CodCli, NomCli FROM StCliente" CampoTexto="NomCli" CampoCodigo="CodCli" QtdReg="20" />
     <img id="BtnEdtCli" runat="server" />
     <asp:DropDownList ID="cboTabPreco" runat="server" />
     <asp:HiddenField ID="CodTabPreco" runat="server" />
@@ -161,7 +161,7 @@
     <asp:TextBox ID="txtCod_cliPend" runat="server" />
     <asp:CustomValidator ID="ValtxtCod_cliPend" runat="server" ControlToValidate="txtCod_cliPend" />
     <ajaxToolkit:ValidatorCalloutExtender ID="ValtxtCod_cliPendR" runat="server" TargetControlID="ValtxtCod_cliPend" />
-    <magcombo:MagCombo ID="txtNomePend" runat="server" />
+    <magcombo:MagCombo ID="txtNomePend" runat="server" SQL="SELECT CodCli, NomCli FROM StCliente" CampoTexto="NomCli" CampoCodigo="CodCli" QtdReg="20" />
     <ajaxToolkit:TabContainer ID="TabContainer1" runat="server">
       <ajaxToolkit:TabPanel ID="TabPanel1" runat="server">
         <ContentTemplate>
@@ -190,7 +190,7 @@
             <div id="pnlLinha" runat="server">
               <asp:TextBox ID="txtColLabel" runat="server" />
               <asp:TextBox ID="txtColCodigo" runat="server" />
-              <magcombo:MagCombo ID="txtColDesc" runat="server" />
+              <magcombo:MagCombo ID="txtColDesc" runat="server" SQL="SELECT CodPrd, Descricao, UN FROM StCadPro" CampoTexto="Descricao" CampoCodigo="CodPrd" CampoTexto1="UN" QtdReg="20" />
               <asp:TextBox ID="txtColQtd" runat="server" />
               <asp:TextBox ID="txtColVlrUnitario" runat="server" />
               <asp:TextBox ID="txtColPerDesc" runat="server" />
