@@ -2738,9 +2738,9 @@ Module modAtuaDB
         ' Option Strict Off lets the string pieces pass to DateSerial as numbers.
         gLic_DataUso = DateSerial(Mid(vDtaValidade, 1, 4), Mid(vDtaValidade, 5, 2), Mid(vDtaValidade, 7, 2))
 
-        gFunVerificaModoLicenca()
-
         gLic_Modo = vTipLic
+
+        gFunVerificaModoLicenca()
 
         gSubVerificaNumSerie = True
     End Function

@@ -6,6 +6,13 @@
 <html>
 <head>
   <script type="text/javascript" src="../js/magcombo.js"></script>
+  <script type="text/javascript">
+    // named by the code-behind as the client combo's onChange: the chosen client's code goes to
+    // txtCodCli, which AGE_GravaAgeCli reads (empty makes a provisional client of the typed name)
+    function txtNomCli_onchange() {
+      document.getElementById('txtCodCli').value = document.getElementById('txtNomCli_txtCodigo').value;
+    }
+  </script>
 </head>
 <body>
   <form id="form1" runat="server">
@@ -38,7 +45,7 @@
     <asp:TextBox ID="txtCodCli" runat="server" />
     <asp:CustomValidator ID="ValtxtCodCli" runat="server" ControlToValidate="txtCodCli" />
     <ajaxToolkit:ValidatorCalloutExtender ID="ValtxtCodCliR" runat="server" TargetControlID="ValtxtCodCli" />
-    <magcombo:MagCombo ID="txtNomCli" runat="server" />
+    <magcombo:MagCombo ID="txtNomCli" runat="server" SQL="SELECT CodCli, NomCli FROM StCliente" CampoTexto="NomCli" CampoCodigo="CodCli" QtdReg="20" />
     <asp:TextBox ID="txtObs" runat="server" />
     <asp:HiddenField ID="vAgenda_SeqReg" runat="server" />
     <asp:HiddenField ID="vAgenda_Data" runat="server" />
