@@ -46,7 +46,7 @@ Partial Public Class servcomanda
             ' unused.
             ReDim DiasDaSemana(8)
 
-            ' These hours stay in effect when the salon-hours query fails or returns no row.
+            ' These hours stay in effect when the salon-hours query fails or finds no hours.
             sHorIni = 600
             sHorFim = 2300
             iQtdCli = 0
@@ -112,8 +112,8 @@ Partial Public Class servcomanda
 
             If gSubOpenDynaset(cn, sSQL, dr) = True Then
                 If dr.Read = True Then
-                    sHorIni = gFunMostra(dr, "HorIni", "")
-                    sHorFim = gFunMostra(dr, "HorFim", "")
+                    sHorIni = gFunMostra(dr, "HorIni", sHorIni)
+                    sHorFim = gFunMostra(dr, "HorFim", sHorFim)
                 End If
                 dr.Close()
             End If
