@@ -7,33 +7,10 @@ Imports System.Xml.Linq
 ' The data is made through the service pages as the screens make it; each test works on its own
 ' professional and on a Saturday of its own in 2031 (the salon's Saturday hours are set by the tests).
 Friend Module AgendaCalls
-    Friend Function Master(ByVal vSite As Site) As Browser
-        Dim vBrowser = vSite.NewBrowser()
-        vBrowser.Login("MASTER", "master")
-        Return vBrowser
-    End Function
-
-    Private Function Ask(ByVal vBrowser As Browser, ByVal vPage As String, ByVal vTipo As String, ByVal vArgs As String()) As XElement
-        Dim vUrl = vPage & "?tipo=" & vTipo
-        For i = 0 To vArgs.Length - 1 Step 2
-            vUrl &= "&" & vArgs(i) & "=" & Uri.EscapeDataString(vArgs(i + 1))
-        Next
-        Return XDocument.Parse(vBrowser.Get(vUrl)).Root
-    End Function
-
-    ' servcomanda.aspx?tipo=NAME&key=value...: the XML answer's root (xmldata).
-    Friend Function Cmd(ByVal vBrowser As Browser, ByVal vTipo As String, ByVal ParamArray vArgs As String()) As XElement
-        Return Ask(vBrowser, "_comanda/servcomanda.aspx", vTipo, vArgs)
-    End Function
-
-    Friend Function Tab(ByVal vBrowser As Browser, ByVal vTipo As String, ByVal ParamArray vArgs As String()) As XElement
-        Return Ask(vBrowser, "_config/servtabela.aspx", vTipo, vArgs)
-    End Function
-
     ' A professional (FLAGPROF P, two attendances an hour: 30-minute slots) working Saturdays
     ' 09:00-18:00, made with the staff screen's save; returns the code.
     Friend Function NewProf(ByVal vMaster As Browser, ByVal vAbrev As String, ByVal vNome As String, Optional ByVal vSenha As String = "") As String
-        Dim vUser = Tab(vMaster, "USU_Grava", "txtCodigo", "", "txtAbrev", vAbrev, "txtNome", vNome, "cboTipoProf", "P", "cboQtdAte", "2",
+        Dim vUser = vMaster.Tab("USU_Grava", "txtCodigo", "", "txtAbrev", vAbrev, "txtNome", vNome, "cboTipoProf", "P", "cboQtdAte", "2",
                         "txtSenha", vSenha, "chkHabWeb", "1", "txtHorIni1_7", "09:00", "txtHorFim1_7", "18:00").Element("user")
         Assert.Equal(vAbrev, vUser.Element("nome").Value)
         Return vUser.Element("codigo").Value
@@ -43,36 +20,36 @@ Friend Module AgendaCalls
     ' given settings changed.
     Friend Sub SaveCompany(ByVal vMaster As Browser, ByVal ParamArray vChanges As String())
         Dim vArgs As New Dictionary(Of String, String)
-        For Each vField In Tab(vMaster, "EMP_MostraTela").Element("sysempresa").Elements()
+        For Each vField In vMaster.Tab("EMP_MostraTela").Element("sysempresa").Elements()
             vArgs(vField.Name.LocalName) = vField.Value
         Next
         vArgs("txtHorIni7") = "08:00" : vArgs("txtHorFim7") = "20:00"
         For i = 0 To vChanges.Length - 1 Step 2
             vArgs(vChanges(i)) = vChanges(i + 1)
         Next
-        Assert.Equal("0", Tab(vMaster, "EMP_Grava", vArgs.SelectMany(Function(p) {p.Key, p.Value}).ToArray()).Element("erro").Value)
+        Assert.Equal("0", vMaster.Tab("EMP_Grava", vArgs.SelectMany(Function(p) {p.Key, p.Value}).ToArray()).Element("erro").Value)
     End Sub
 
     ' Books a client (A) or a notice (S) through the agenda's save; returns the AgeCliente answered.
     Friend Function Book(ByVal vMaster As Browser, ByVal vProf As String, ByVal vData As String, ByVal vHora As String, ByVal vNome As String,
                          Optional ByVal vDuracao As String = "1", Optional ByVal vDDD As String = "", Optional ByVal vTel As String = "",
                          Optional ByVal vTipo As String = "A", Optional ByVal vObs As String = "") As XElement
-        Return Cmd(vMaster, "AGE_GravaAgeCli", "cbotipoAgenda", vTipo, "vAgenda_SeqReg", "0", "vAgenda_CodProf", vProf, "vAgenda_Data", vData,
+        Return vMaster.Cmd("AGE_GravaAgeCli", "cbotipoAgenda", vTipo, "vAgenda_SeqReg", "0", "vAgenda_CodProf", vProf, "vAgenda_Data", vData,
                    "vAgenda_Hora", vHora, "txtNomCli_txtTexto", vNome, "txtCodCli", "", "txtDDD", vDDD, "txtTel", vTel,
                    "cboDuracao", vDuracao, "txtObs", vObs, "chkSemPref", "0", "chkEncaixe", "0")
     End Function
 
     ' Blocks a period (F) of the professional's day.
     Friend Function Block(ByVal vMaster As Browser, ByVal vProf As String, ByVal vData As String, ByVal vIni As String, ByVal vFim As String, ByVal vMotivo As String) As XElement
-        Return Cmd(vMaster, "AGE_GravaAgeCli", "cbotipoAgenda", "F", "vAgenda_SeqReg", "0", "vAgenda_CodProf", vProf, "vAgenda_Data", vData,
+        Return vMaster.Cmd("AGE_GravaAgeCli", "cbotipoAgenda", "F", "vAgenda_SeqReg", "0", "vAgenda_CodProf", vProf, "vAgenda_Data", vData,
                    "txtHora", vIni, "txtHoraFim", vFim, "txtMotivo", vMotivo)
     End Function
 
     ' Opens a comanda on day vDia (dd/MM/yyyy) for a booking, its attendance ticked (the comanda
     ' screen's first save); returns the comanda's code.
     Friend Function OpenComanda(ByVal vMaster As Browser, ByVal vAge As XElement, ByVal vNome As String, ByVal vDia As String) As String
-        Cmd(vMaster, "DPI_AlteraData", "Data", vDia)
-        Return Cmd(vMaster, "DPI_GravaElradex001", "CodElradex", "", "txtCod", vAge.Element("CodCli").Value, "txtNomCli", vNome, "cboProf", "-1",
+        vMaster.Cmd("DPI_AlteraData", "Data", vDia)
+        Return vMaster.Cmd("DPI_GravaElradex001", "CodElradex", "", "txtCod", vAge.Element("CodCli").Value, "txtNomCli", vNome, "cboProf", "-1",
                    "ChkAteProf_1", "1", "SeqRegAge_1", vAge.Element("SeqReg").Value).Element("sayCodElradex").Value
     End Function
 
@@ -108,12 +85,12 @@ Public Class AgendaTests
 
     <Fact>
     Public Sub DayOpensWithProfessionalsSalonHoursAndDaysOff()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGINICIA", "Iris Campos")
         SaveCompany(vMaster)
-        Cmd(vMaster, "AGE_GravaHoraEsp", "vHorEsp_CodProf", vProf, "vHorEsp_Data", "20310104", "cbotipoHoraEsp", "S", "txtMotivoEsp", "Congresso")
+        vMaster.Cmd("AGE_GravaHoraEsp", "vHorEsp_CodProf", vProf, "vHorEsp_Data", "20310104", "cbotipoHoraEsp", "S", "txtMotivoEsp", "Congresso")
 
-        Dim vDia = Cmd(vMaster, "AGE_Inicia", "Data", "20310104")
+        Dim vDia = vMaster.Cmd("AGE_Inicia", "Data", "20310104")
         Dim vItem = vDia.Element("profissional").Elements("item_prof").Single(Function(x) x.Element("Codigo").Value = vProf)
         Assert.Equal("Aginicia", vItem.Element("Abrev").Value)
         Assert.Equal("2", vItem.Element("QtdAte").Value.Trim())
@@ -126,12 +103,12 @@ Public Class AgendaTests
 
     <Fact>
     Public Sub DayListsBookingsAndBlockedPeriods()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGLISTA", "Lia Torres")
         Book(vMaster, vProf, "20310111", "1000", "Beatriz Lima", "2", "011", "987654321", vObs:="corte")
         Block(vMaster, vProf, "20310111", "14:00", "15:30", "Medico")
 
-        Dim vItens = Cmd(vMaster, "AGE_ListaAgenda", "Data", "20310111").Elements("AgeCliente").Where(Function(x) x.Element("CodProf").Value = vProf).ToList()
+        Dim vItens = vMaster.Cmd("AGE_ListaAgenda", "Data", "20310111").Elements("AgeCliente").Where(Function(x) x.Element("CodProf").Value = vProf).ToList()
         Assert.Equal({"A", "F"}, vItens.Select(Function(x) x.Element("Tipo").Value))
         Assert.Equal({"1000", "Beatriz", "Beatriz Lima", "(011)987654321", "corte"},
                      {"Hora", "NomCli", "NomCli_comp", "NumTel", "Obs"}.Select(Function(n) vItens(0).Element(n).Value))
@@ -143,12 +120,12 @@ Public Class AgendaTests
 
     <Fact>
     Public Sub FreeSlotsSkipBookedOnesWithinTheProfessionalsHours()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGLIVRE", "Rita Luz")
         SaveCompany(vMaster)
         Book(vMaster, vProf, "20310118", "1000", "Caio Prado", "2")
 
-        Dim vHoras = Cmd(vMaster, "AGE_ListaHoraLivre", "Data", "20310118", "CodProf", vProf, "SeqReg", "0").Elements("item_Hora").Select(Function(x) x.Attribute("id").Value)
+        Dim vHoras = vMaster.Cmd("AGE_ListaHoraLivre", "Data", "20310118", "CodProf", vProf, "SeqReg", "0").Elements("item_Hora").Select(Function(x) x.Attribute("id").Value)
         ' salon 08:00-20:00, professional 09:00-18:00, 10:00 taken for two slots; then the fit-in
         Dim vEsperado = Enumerable.Range(18, 19).Select(Function(i) (i \ 2).ToString("00") & If(i Mod 2 = 0, "00", "30")).Where(Function(h) h <> "1000" AndAlso h <> "1030").ToList()
         vEsperado.Add("XXXX")
@@ -157,56 +134,56 @@ Public Class AgendaTests
 
     <Fact>
     Public Sub HourCheckGivesTheFitInMinuteOrTheNextFreeHour()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGHORA", "Vera Sol")
         SaveCompany(vMaster)
         Book(vMaster, vProf, "20310125", "1000", "Davi Reis")
 
-        Dim vEncaixe = Cmd(vMaster, "AGE_HoraLivre", "Data", "20310125", "CodProf", vProf, "Hora", "1000").Element("Agenda_cli")
+        Dim vEncaixe = vMaster.Cmd("AGE_HoraLivre", "Data", "20310125", "CodProf", vProf, "Hora", "1000").Element("Agenda_cli")
         Assert.Equal({"Vera Sol", "1001", "1", "1"}, {"NomProf", "Hora", "FlaEncaixe", "HorPadrao"}.Select(Function(n) vEncaixe.Element(n).Value))
         ' 10:10 is off the 30-minute grid: the next free hour is suggested
-        Dim vFora = Cmd(vMaster, "AGE_HoraLivre", "Data", "20310125", "CodProf", vProf, "Hora", "1010").Element("Agenda_cli")
+        Dim vFora = vMaster.Cmd("AGE_HoraLivre", "Data", "20310125", "CodProf", vProf, "Hora", "1010").Element("Agenda_cli")
         Assert.Equal({"0", "0", "1030"}, {"FlaEncaixe", "HorPadrao", "HorSugerida"}.Select(Function(n) vFora.Element(n).Value))
     End Sub
 
     <Fact>
     Public Sub HourCheckAlertsWhenNoFitInIsLeftOrPastClosing()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGLIMITE", "Zeca Dias")
         SaveCompany(vMaster)
         Book(vMaster, vProf, "20310201", "1000", "Ana Melo")
         Book(vMaster, vProf, "20310201", "1029", "Bia Melo")
 
-        Assert.Equal("Nao existem mais encaixes disponiveis", Msg(Cmd(vMaster, "AGE_HoraLivre", "Data", "20310201", "CodProf", vProf, "Hora", "1000")))
-        Assert.Equal("Horario acima do permitido", Msg(Cmd(vMaster, "AGE_HoraLivre", "Data", "20310201", "CodProf", vProf, "Hora", "1900")))
+        Assert.Equal("Nao existem mais encaixes disponiveis", Msg(vMaster.Cmd("AGE_HoraLivre", "Data", "20310201", "CodProf", vProf, "Hora", "1000")))
+        Assert.Equal("Horario acima do permitido", Msg(vMaster.Cmd("AGE_HoraLivre", "Data", "20310201", "CodProf", vProf, "Hora", "1900")))
     End Sub
 
     <Fact>
     Public Sub BookingAndBlockAreShownForEditing()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGMOSTRA", "Olga Reis")
         Dim vAge = Book(vMaster, vProf, "20310208", "1000", "Caio Mendes", "2", "011", "33334444", vObs:="barba").Element("AgeCliente")
         Dim vFolga = Block(vMaster, vProf, "20310208", "14:00", "15:00", "Banco").Element("AgeCliente")
 
-        Dim vTela = Cmd(vMaster, "AGE_MostraAgeCli", "SeqReg", vAge.Element("SeqReg").Value, "vTipo", "A")
+        Dim vTela = vMaster.Cmd("AGE_MostraAgeCli", "SeqReg", vAge.Element("SeqReg").Value, "vTipo", "A")
         Assert.Equal({vProf, "Olga Reis", "20310208", "1000", "011", "33334444", vAge.Element("CodCli").Value, "Caio Mendes", "2", "barba"},
                      {"CodProf", "NomFunc", "Data", "Hora", "NumDDD", "NumTel", "CodCli", "NomCli", "Duracao", "Obs"}.Select(Function(n) vTela.Element(n).Value))
-        vTela = Cmd(vMaster, "AGE_MostraAgeCli", "SeqReg", vFolga.Element("SeqReg").Value, "vTipo", "F")
+        vTela = vMaster.Cmd("AGE_MostraAgeCli", "SeqReg", vFolga.Element("SeqReg").Value, "vTipo", "F")
         Assert.Equal({vProf, "1400", "1500", "Banco"}, {"CodProf", "Hora", "HoraFim", "Motivo"}.Select(Function(n) vTela.Element(n).Value))
     End Sub
 
     <Fact>
     Public Sub BookingANewNameMakesAProvisionalClientAndEditsKeepTheRecord()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGGRAVA", "Ivo Lins")
         Dim vAge = Book(vMaster, vProf, "20310215", "1000", "Davi Rocha").Element("AgeCliente")
         Assert.Equal("A", vAge.Element("Tipo").Value)
         Dim vCodCli = vAge.Element("CodCli").Value
         Assert.Matches("^01\d{6}$", vCodCli)
         ' the provisional client is on file under that code
-        Assert.Equal("Davi Rocha", Cmd(vMaster, "TER_MostraTelaElradex", "CodEquipe", vProf, "CodElradex", "", "CodCli", vCodCli).Element("Elradex").Element("NomCli").Value)
+        Assert.Equal("Davi Rocha", vMaster.Cmd("TER_MostraTelaElradex", "CodEquipe", vProf, "CodElradex", "", "CodCli", vCodCli).Element("Elradex").Element("NomCli").Value)
 
-        Dim vEdit = Cmd(vMaster, "AGE_GravaAgeCli", "cbotipoAgenda", "A", "vAgenda_SeqReg", vAge.Element("SeqReg").Value, "vAgenda_CodProf", vProf,
+        Dim vEdit = vMaster.Cmd("AGE_GravaAgeCli", "cbotipoAgenda", "A", "vAgenda_SeqReg", vAge.Element("SeqReg").Value, "vAgenda_CodProf", vProf,
                         "vAgenda_Data", "20310215", "vAgenda_Hora", "1100", "txtNomCli_txtTexto", "Davi Rocha", "txtCodCli", vCodCli, "cboDuracao", "3").Element("AgeCliente")
         Assert.Equal({vAge.Element("SeqReg").Value, "1100", vCodCli}, {"SeqReg", "Hora", "CodCli"}.Select(Function(n) vEdit.Element(n).Value))
         Assert.Equal(3D, Num(vEdit.Element("Duracao").Value))
@@ -219,7 +196,7 @@ Public Class AgendaTests
 
     <Fact>
     Public Sub BookingOrBlockOnATakenTimeIsRefused()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGCHOQUE", "Ema Cruz")
         Book(vMaster, vProf, "20310222", "1000", "Gabi Lopes")
         Assert.Equal("Ja tem agendamento neste horario", Msg(Book(vMaster, vProf, "20310222", "1000", "", vTipo:="S")))
@@ -229,50 +206,50 @@ Public Class AgendaTests
 
     <Fact>
     Public Sub BookingAndBlockAreDeleted()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGEXCLUI", "Ugo Sena")
         Dim vAge = Book(vMaster, vProf, "20310301", "1000", "Hugo Alves").Element("AgeCliente")
         Dim vFolga = Block(vMaster, vProf, "20310301", "14:00", "15:00", "Dentista").Element("AgeCliente")
 
-        Assert.Equal("0", Cmd(vMaster, "AGE_ExcluiAgeCli", "SeqReg", vAge.Element("SeqReg").Value, "vTipo", "A").Element("erro").Value)
-        Assert.Equal("0", Cmd(vMaster, "AGE_ExcluiAgeCli", "SeqReg", vFolga.Element("SeqReg").Value, "vTipo", "F").Element("erro").Value)
-        Assert.DoesNotContain(Cmd(vMaster, "AGE_ListaAgenda", "Data", "20310301").Elements("AgeCliente"), Function(x) x.Element("CodProf").Value = vProf)
+        Assert.Equal("0", vMaster.Cmd("AGE_ExcluiAgeCli", "SeqReg", vAge.Element("SeqReg").Value, "vTipo", "A").Element("erro").Value)
+        Assert.Equal("0", vMaster.Cmd("AGE_ExcluiAgeCli", "SeqReg", vFolga.Element("SeqReg").Value, "vTipo", "F").Element("erro").Value)
+        Assert.DoesNotContain(vMaster.Cmd("AGE_ListaAgenda", "Data", "20310301").Elements("AgeCliente"), Function(x) x.Element("CodProf").Value = vProf)
     End Sub
 
     <Fact>
     Public Sub BookingWithAnOpenComandaIsNotDeleted()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGABERTA", "Rui Paz")
         Dim vAge = Book(vMaster, vProf, "20310308", "1000", "Ines Prado").Element("AgeCliente")
         Dim vComanda = OpenComanda(vMaster, vAge, "Ines Prado", "08/03/2031")
 
         Assert.Equal("Este agendamento nao pode ser excluida pois ja foi aberto a Comanda para ele",
-                     Msg(Cmd(vMaster, "AGE_ExcluiAgeCli", "SeqReg", vAge.Element("SeqReg").Value, "vTipo", "A")))
+                     Msg(vMaster.Cmd("AGE_ExcluiAgeCli", "SeqReg", vAge.Element("SeqReg").Value, "vTipo", "A")))
         Assert.Equal("Este agendamento nao pode ser alterada ou excluida pois ja foi aberto a Comanda para ele [" & vComanda & "]",
-                     Msg(Cmd(vMaster, "AGE_MostraAgeCli", "SeqReg", vAge.Element("SeqReg").Value, "vTipo", "A")))
+                     Msg(vMaster.Cmd("AGE_MostraAgeCli", "SeqReg", vAge.Element("SeqReg").Value, "vTipo", "A")))
     End Sub
 
     <Fact>
     Public Sub SpecialHoursAndDayOffAreSavedAndShown()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGESPEC", "Leo Maia")
-        Cmd(vMaster, "AGE_GravaHoraEsp", "vHorEsp_CodProf", vProf, "vHorEsp_Data", "20310315", "cbotipoHoraEsp", "H",
+        vMaster.Cmd("AGE_GravaHoraEsp", "vHorEsp_CodProf", vProf, "vHorEsp_Data", "20310315", "cbotipoHoraEsp", "H",
             "txtHoraIni1", "07:00", "txtHoraFim1", "12:00", "txtHoraIni2", "13:00", "txtHoraFim2", "21:00")
-        Dim vEsp = Cmd(vMaster, "AGE_MostraHoraEsp", "CodProf", vProf, "Data", "20310315")
+        Dim vEsp = vMaster.Cmd("AGE_MostraHoraEsp", "CodProf", vProf, "Data", "20310315")
         Assert.Equal({"H", "07:00", "12:00", "13:00", "21:00"}, {"Tipo", "HoraIni1", "HoraFim1", "HoraIni2", "HoraFim2"}.Select(Function(n) vEsp.Element(n).Value))
 
         ' a day off replaces the special hours of that day
-        Cmd(vMaster, "AGE_GravaHoraEsp", "vHorEsp_CodProf", vProf, "vHorEsp_Data", "20310315", "cbotipoHoraEsp", "S", "txtMotivoEsp", "Ferias")
-        vEsp = Cmd(vMaster, "AGE_MostraHoraEsp", "CodProf", vProf, "Data", "20310315")
+        vMaster.Cmd("AGE_GravaHoraEsp", "vHorEsp_CodProf", vProf, "vHorEsp_Data", "20310315", "cbotipoHoraEsp", "S", "txtMotivoEsp", "Ferias")
+        vEsp = vMaster.Cmd("AGE_MostraHoraEsp", "CodProf", vProf, "Data", "20310315")
         Assert.Equal({"S", "Ferias"}, {"Tipo", "Motivo"}.Select(Function(n) vEsp.Element(n).Value))
         Assert.Null(vEsp.Element("HoraIni1"))
     End Sub
 
     <Fact>
     Public Sub ProfessionalsNameIsGiven()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vProf = NewProf(vMaster, "AGNOME", "Nora Prado")
-        Dim vNome = Cmd(vMaster, "AGE_PegaNomeProf", "CodProf", vProf)
+        Dim vNome = vMaster.Cmd("AGE_PegaNomeProf", "CodProf", vProf)
         Assert.Equal({"AGNOME", "Nora Prado"}, {vNome.Element("NomFuncAbr").Value, vNome.Element("NomFunc").Value})
     End Sub
 
@@ -286,18 +263,18 @@ Public Class AgendaTests
 
     <Fact>
     Public Sub ClientsAreFoundByPhoneAlsoWithoutTheMobileNine()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vCodCli = ClientWithPhone(vMaster, "AGFONE", "20310322", "Gil Santos", "87654321")
-        Dim vAchados = Cmd(vMaster, "AGE_obj_txtTel_LostFocus", "txtDDD", "11", "txtTel", "987654321").Element("Clientes").Elements("Item_cli")
+        Dim vAchados = vMaster.Cmd("AGE_obj_txtTel_LostFocus", "txtDDD", "11", "txtTel", "987654321").Element("Clientes").Elements("Item_cli")
         Assert.Equal({vCodCli & ":Gil Santos"}, vAchados.Select(Function(x) x.Attribute("id").Value & ":" & x.Value))
     End Sub
 
     <Fact>
     Public Sub PhoneIsUnlinkedFromTheClient()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vCodCli = ClientWithPhone(vMaster, "AGSEMFON", "20310329", "Tais Rocha", "87650000")
-        Assert.Equal("0", Cmd(vMaster, "AGE_obj_lstCliente_del", "txtDDD", "11", "txtTel", "987650000", "CodCli", vCodCli).Element("erro").Value)
-        Assert.Empty(Cmd(vMaster, "AGE_obj_txtTel_LostFocus", "txtDDD", "11", "txtTel", "87650000").Element("Clientes").Elements())
+        Assert.Equal("0", vMaster.Cmd("AGE_obj_lstCliente_del", "txtDDD", "11", "txtTel", "987650000", "CodCli", vCodCli).Element("erro").Value)
+        Assert.Empty(vMaster.Cmd("AGE_obj_txtTel_LostFocus", "txtDDD", "11", "txtTel", "87650000").Element("Clientes").Elements())
     End Sub
 End Class
 
@@ -313,12 +290,12 @@ Public Class TermProfTests
         mSite = vSite
         SyncLock mLock
             If mServ IsNot Nothing Then Return
-            Dim vMaster = Master(vSite)
+            Dim vMaster = vSite.Master()
             mProf = NewProf(vMaster, "TPLIA", "Lia Moura", "lia7")
-            mAss1 = Tab(vMaster, "USU_Grava", "txtCodigo", "", "txtAbrev", "TPBIA", "txtNome", "Bia Assis", "cboTipoProf", "A", "chkHabWeb", "0").Element("user").Element("codigo").Value
-            mAss2 = Tab(vMaster, "USU_Grava", "txtCodigo", "", "txtAbrev", "TPCAIO", "txtNome", "Caio Assis", "cboTipoProf", "A", "chkHabWeb", "0").Element("user").Element("codigo").Value
-            Tab(vMaster, "TAB_GravaGrupo", "SeqReg", "", "txtCodGrupo", "T7", "txtDescGrupo", "Escova", "txtOrdGrupo", "70")
-            mServ = Tab(vMaster, "SER_Grava", "SeqReg", "", "cboGrupo", "T7", "cboGrupo_text", "Escova", "txtEspecifica", "Escova longa",
+            mAss1 = vMaster.Tab("USU_Grava", "txtCodigo", "", "txtAbrev", "TPBIA", "txtNome", "Bia Assis", "cboTipoProf", "A", "chkHabWeb", "0").Element("user").Element("codigo").Value
+            mAss2 = vMaster.Tab("USU_Grava", "txtCodigo", "", "txtAbrev", "TPCAIO", "txtNome", "Caio Assis", "cboTipoProf", "A", "chkHabWeb", "0").Element("user").Element("codigo").Value
+            vMaster.Tab("TAB_GravaGrupo", "SeqReg", "", "txtCodGrupo", "T7", "txtDescGrupo", "Escova", "txtOrdGrupo", "70")
+            mServ = vMaster.Tab("SER_Grava", "SeqReg", "", "cboGrupo", "T7", "cboGrupo_text", "Escova", "txtEspecifica", "Escova longa",
                         "txtResumido", "Escova", "txtPreco", "50", "txtVlrMax", "80", "txtVlrMin", "40").Element("servico").Element("item_servico").Element("codigo").Value
         End SyncLock
     End Sub
@@ -336,11 +313,11 @@ Public Class TermProfTests
         For Each vCod In vAssist
             vArgs.AddRange({"ChkAssist_" & vCod, "1"})
         Next
-        Assert.Equal("0", Cmd(vMaster, "DPI_GravaItem", vArgs.ToArray()).Element("erro").Value)
+        Assert.Equal("0", vMaster.Cmd("DPI_GravaItem", vArgs.ToArray()).Element("erro").Value)
     End Sub
 
     Private Function Tela(ByVal vMaster As Browser, ByVal vComanda As String) As XElement
-        Return Cmd(vMaster, "TER_MostraTelaElradex", "CodEquipe", mProf, "CodElradex", vComanda, "CodCli", "")
+        Return vMaster.Cmd("TER_MostraTelaElradex", "CodEquipe", mProf, "CodElradex", vComanda, "CodCli", "")
     End Function
 
     <Fact>
@@ -362,8 +339,8 @@ Public Class TermProfTests
     ' terminal licensed (vStandAlone 0), not fall back to stand-alone.
     <Fact>
     Public Sub TerminalIsLicensedForTheFirstLoginAfterARestart()
-        Dim vMaster = Master(mSite)
-        Dim vAntes = Tab(vMaster, "EMP_MostraTela").Element("sysempresa").Element("cbogStandAlone").Value
+        Dim vMaster = mSite.Master()
+        Dim vAntes = vMaster.Tab("EMP_MostraTela").Element("sysempresa").Element("cbogStandAlone").Value
         SaveCompany(vMaster, "cbogStandAlone", "0")
         Try
             Dim vBrowser = mSite.NewBrowser()
@@ -374,7 +351,7 @@ Public Class TermProfTests
             Assert.Equal("/_comanda/frmTermProf.aspx", vBrowser.LastUrl.AbsolutePath)
             Assert.Contains("id=""vStandAlone"" name=""vStandAlone"" value=""0""", vPage)
         Finally
-            Dim vBack = Master(mSite)
+            Dim vBack = mSite.Master()
             SaveCompany(vBack, "cbogStandAlone", vAntes)
             Restart(vBack)
         End Try
@@ -392,7 +369,7 @@ Public Class TermProfTests
 
     <Fact>
     Public Sub ComandaIsLoadedForTheProfessionalWithAssistantsNames()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vComanda = Comanda(vMaster, "20310405", "Joana Lima")
         Item(vMaster, vComanda, mAss1, mAss2)
 
@@ -404,35 +381,35 @@ Public Class TermProfTests
 
     <Fact>
     Public Sub AttendanceStatusIsSaved()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vComanda = Comanda(vMaster, "20310412", "Katia Ramos")
-        Assert.Equal("0", Cmd(vMaster, "TER_SalvaStatus", "CodElradex", vComanda.Codigo, "CodProf", mProf, "Status", "2").Element("erro").Value)
+        Assert.Equal("0", vMaster.Cmd("TER_SalvaStatus", "CodElradex", vComanda.Codigo, "CodProf", mProf, "Status", "2").Element("erro").Value)
         Assert.Equal("2", Tela(vMaster, vComanda.Codigo).Element("Elradex").Element("FlaAberto").Value)
     End Sub
 
     <Fact>
     Public Sub AttendanceStatusOfAPaidComandaIsRefused()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         Dim vComanda = Comanda(vMaster, "20310419", "Luana Dias")
         Item(vMaster, vComanda)
-        Cmd(vMaster, "TER_SalvaStatus", "CodElradex", vComanda.Codigo, "CodProf", mProf, "Status", "2")
-        Assert.Equal("0", Cmd(vMaster, "DPI_GravaElradex004", "CodElradex", vComanda.Codigo, "txtPrecoTotal", "50", "txtPrecoSubTotal", "50",
+        vMaster.Cmd("TER_SalvaStatus", "CodElradex", vComanda.Codigo, "CodProf", mProf, "Status", "2")
+        Assert.Equal("0", vMaster.Cmd("DPI_GravaElradex004", "CodElradex", vComanda.Codigo, "txtPrecoTotal", "50", "txtPrecoSubTotal", "50",
                               "txtVlrPago", "50", "txtVlrDinCheque", "50").Element("erro").Value)
 
         Assert.Equal("Esta comanda nao pode ser alterado pois ja foi efetuado o pagamento",
-                     Msg(Cmd(vMaster, "TER_SalvaStatus", "CodElradex", vComanda.Codigo, "CodProf", mProf, "Status", "1")))
+                     Msg(vMaster.Cmd("TER_SalvaStatus", "CodElradex", vComanda.Codigo, "CodProf", mProf, "Status", "1")))
         Assert.Equal("3", Tela(vMaster, vComanda.Codigo).Element("Elradex").Element("FlaAberto").Value)
     End Sub
 
     <Fact>
     Public Sub ProfessionalsDaysListHoursDaysOffAndBookings()
-        Dim vMaster = Master(mSite)
+        Dim vMaster = mSite.Master()
         SaveCompany(vMaster)
         Book(vMaster, mProf, "20310428", "0930", "Mara Lins", "3")
-        Cmd(vMaster, "AGE_GravaHoraEsp", "vHorEsp_CodProf", mProf, "vHorEsp_Data", "20310429", "cbotipoHoraEsp", "S", "txtMotivoEsp", "Curso")
-        Cmd(vMaster, "DPI_AlteraData", "Data", "26/04/2031")
+        vMaster.Cmd("AGE_GravaHoraEsp", "vHorEsp_CodProf", mProf, "vHorEsp_Data", "20310429", "cbotipoHoraEsp", "S", "txtMotivoEsp", "Curso")
+        vMaster.Cmd("DPI_AlteraData", "Data", "26/04/2031")
 
-        Dim vDias = Cmd(vMaster, "AGE_Inicia_prof", "CodEquipe", mProf, "QtdDia", "6")
+        Dim vDias = vMaster.Cmd("AGE_Inicia_prof", "CodEquipe", mProf, "QtdDia", "6")
         Assert.Equal({"Sab26", "Dom27", "Seg28", "Ter29", "Qua30", "Qui01", "Sex02"},
                      vDias.Element("vHeadprof").Elements().Select(Function(x) x.Element("DiaSem").Value & x.Element("Data").Value))
         Assert.Equal("2", vDias.Element("Salao").Element("vQtdAte").Value)

@@ -17,19 +17,11 @@ Public Class Caixa
     End Sub
 
     Public Function Cmd(ByVal vTipo As String, ByVal ParamArray vArgs As String()) As XElement
-        Return Ask("_comanda/servcomanda.aspx", vTipo, vArgs)
+        Return Browser.Cmd(vTipo, vArgs)
     End Function
 
     Public Function Tab(ByVal vTipo As String, ByVal ParamArray vArgs As String()) As XElement
-        Return Ask("_config/servtabela.aspx", vTipo, vArgs)
-    End Function
-
-    Private Function Ask(ByVal vPage As String, ByVal vTipo As String, ByVal vArgs As String()) As XElement
-        Dim vUrl = vPage & "?tipo=" & vTipo
-        For i = 0 To vArgs.Length - 1 Step 2
-            vUrl &= "&" & Uri.EscapeDataString(vArgs(i)) & "=" & Uri.EscapeDataString(vArgs(i + 1))
-        Next
-        Return XElement.Parse(Browser.Get(vUrl))
+        Return Browser.Tab(vTipo, vArgs)
     End Function
 
     ' A new client (the comanda's client form save); returns its code.

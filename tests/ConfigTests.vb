@@ -11,12 +11,6 @@ Public Class ConfigTests
         mSite = vSite
     End Sub
 
-    Private Function Master() As Browser
-        Dim vBrowser = mSite.NewBrowser()
-        vBrowser.Login("MASTER", "master")
-        Return vBrowser
-    End Function
-
     ' GET servtabela.aspx?tipo=... and parse the XML it answers.
     Private Shared Function Svc(ByVal vBrowser As Browser, ByVal vQuery As String) As XElement
         Return XDocument.Parse(vBrowser.Get("_config/servtabela.aspx?tipo=" & vQuery)).Root
@@ -29,7 +23,7 @@ Public Class ConfigTests
         Assert.Equal("/default.aspx", vAnon.LastUrl.AbsolutePath)
         Assert.Equal("9", Svc(vAnon, "USU_Lista").Element("erro").Value)
 
-        Dim vMaster = Master()
+        Dim vMaster = mSite.Master()
         For Each vPage In {"frmConSalao", "frmConTabela", "frmConUsers", "frmConServico", "frmConProduto", "frmConFornecedor", "frmConCliente"}
             Dim vHtml = vMaster.Get("_config/" & vPage & ".aspx")
             Assert.Equal("/_config/" & vPage & ".aspx", vMaster.LastUrl.AbsolutePath)
@@ -55,7 +49,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub SalonSettingsAreSavedAndShown()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vAntes = Svc(vBrowser, "EMP_MostraTela").Element("sysempresa")
         ' the settings the rest of the site reads go back unchanged; the company row, two
         ' parameters nothing else reads and Sunday's hours change
@@ -82,7 +76,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub StaffAreListedShownSavedAndDeleted()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vUser = Svc(vBrowser, "USU_Grava&txtCodigo=&txtAbrev=T9ANA&txtNome=Ana%20Teste&cboTipoProf=P&cboQtdAte=2&txtComiss=40&txtComissAssi=10,5&chkHabWeb=1&cboEquipe=000&txtHorIni1_2=09:00&txtHorFim1_2=18:00").Element("user")
         Dim vCodigo = vUser.Element("codigo").Value
         Assert.Equal("T9ANA", vUser.Element("nome").Value)
@@ -104,7 +98,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub StaffRefusesADuplicateAbbreviationAndDeletingTheMaster()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vDup = Svc(vBrowser, "USU_Grava&txtCodigo=&txtAbrev=MASTER&txtNome=Outro")
         Assert.Equal("1", vDup.Element("erro").Value)
         Assert.Equal("UserID duplicado", vDup.Element("msgerr").Value)
@@ -116,7 +110,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub AuxiliaryTablesAreSavedShownAndDeleted()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vCasos = {
             ({"HICDCARGO", "NomCar=T9Cargo&CodOrd=7", "<SeqReg>{0}</SeqReg><NomCar>T9Cargo</NomCar><CodOrd>7</CodOrd>"}),
             ({"HIESTAC", "HORA=23:45&VALOR=6,5", "<SeqReg>{0}</SeqReg><HORA>23:45</HORA><VALOR>6,50</VALOR>"}),
@@ -142,7 +136,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub CardOperatorsAndServiceGroupsAreSavedAndShown()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vCredito = Svc(vBrowser, "TAB_GravaCartao&Tabela=TabCartao&SeqReg=&txtDesCartao=T9Visa&txtTxAdm=3,5&txtTxAdmPre=4,2&cboQtdPar=3&cboCodCtaDep=1").Element("SeqReg").Value
         Dim vCartao = Svc(vBrowser, "TAB_MostraCartao&NomTab=TabCartao&SeqReg=" & vCredito).Element("CartaoCred")
         Assert.Equal("T9Visa|3,50|4,20|3|1", String.Join("|", {"DesCart", "TaxaAdm", "TxAdmPre", "QtdParc", "CodCtaDep"}.Select(Function(n) vCartao.Element(n).Value)))
@@ -162,7 +156,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub ServicesAreSavedShownAndListed()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vItem = Svc(vBrowser, "SER_Grava&SeqReg=&cboGrupo=87&cboGrupo_text=T9&txtEspecifica=T9%20Corte&txtResumido=T9Corte&txtPreco=45,5&txtVlrMax=60&txtVlrMin=40&txtVlrEstac=0").Descendants("item_servico").Single()
         Dim vCodigo = vItem.Element("codigo").Value
         Assert.Equal("870001", vCodigo)
@@ -176,7 +170,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub ProductsAreSavedWithInitialStockShownListedAndChecked()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Const Campos = "&GetUN=UN&chkInterno=0&getPreco_Comp=10&getPreco_Func=12&txtQtdeMin=2&txtQtdeMax=20"
         Dim vItem = Svc(vBrowser, "PRO_Grava&CodPrd=&txtCodPrd=990901&getDescricao=T9%20Shampoo&getPreco_Vend=25,9&txtQtdIni=8" & Campos).Descendants("item_produto").Single()
         Assert.Equal("990901|25,90|8|2", String.Join("|", {"CODPRD", "Preco_Vend", "Qtde", "QtdeMin"}.Select(Function(n) vItem.Element(n).Value)))
@@ -199,7 +193,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub SuppliersAreSavedShownAndListed()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vSeqReg = Trim(Svc(vBrowser, "FOR_Grava&SeqReg=&txtCodCgcCpf=11222333000181&txtNomFor=T9%20Distribuidora&txtEndCid=Campinas&txtEndUF=SP&txtEndCEP=13000000&txtContato=Joana&txtEmail=j@t9.com").Descendants("SeqReg").Single().Value)
         Dim vTela = Svc(vBrowser, "FOR_MostraTela&SeqReg=" & vSeqReg).Element("StFornec")
         Assert.Equal("T9 Distribuidora|Campinas|13000000|Joana", String.Join("|", {"txtNomFor", "txtEndCid", "txtEndCEP", "txtContato"}.Select(Function(n) vTela.Element(n).Value)))
@@ -210,7 +204,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub ClientsAreSavedShownAndFiltered()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vItem = Svc(vBrowser, "CLI_Grava&SeqReg=&txtNomCli=zuleica%20tavares&txtCodCgcCpf=529.982.247-25&txtDT_NASC=14/02/1985&txtTEL_CEL=19999998888&txtCEP=13015-000&txtCIDADE_txtTexto=Campinas&txtLOGRAD=Rua&txtENDERECO_txtTexto=Barao&txtNUMERO=10").Descendants("item_cliente").Single()
         Dim vSeqReg = Trim(vItem.Element("SeqReg").Value)
         Assert.Equal("Zuleica Tavares|14/02|19999998888(Cel)", vItem.Element("NomCli").Value & "|" & vItem.Element("DtaNasc").Value & "|" & vItem.Element("Numtel").Value)
@@ -229,7 +223,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub ClientsRefuseAnInvalidCpfAndAnEmptyName()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Assert.Equal("CPF invalido", Svc(vBrowser, "CLI_Grava&SeqReg=&txtNomCli=Joao&txtCodCgcCpf=123.456.789-00").Element("msgerr").Value)
         Assert.Equal("CNPJ invalido", Svc(vBrowser, "CLI_Grava&SeqReg=&txtNomCli=Joao&txtCodCgcCpf=11222333000100").Element("msgerr").Value)
         Assert.Equal("Nome invalido", Svc(vBrowser, "CLI_Grava&SeqReg=&txtNomCli=%20").Element("msgerr").Value)

@@ -35,8 +35,7 @@ Public Class MagComboTests
 
     <Fact>
     Public Sub ComboPagesRenderTheirCombosAndLoadTheScript()
-        Dim vBrowser = mSite.NewBrowser()
-        vBrowser.Login("MASTER", "master")
+        Dim vBrowser = mSite.Master()
         For Each vCase In {("_comanda/frmAbreElradex.aspx", "txtESTADO txtCIDADE txtBAIRRO txtENDERECO cboTipo1 cboTipo2 txtColDesc_saiPro txtNome txtNomePend txtColDesc"),
                            ("_comanda/frmAgenda.aspx", "txtNomCli"),
                            ("_config/frmConCliente.aspx", "txtESTADO txtCIDADE txtBAIRRO txtENDERECO")}
@@ -51,8 +50,7 @@ Public Class MagComboTests
 
     <Fact>
     Public Sub TypedTextListsClientsFromThereInOrderKeysStepAndStarSearchesInside()
-        Dim vBrowser = mSite.NewBrowser()
-        vBrowser.Login("MASTER", "master")
+        Dim vBrowser = mSite.Master()
         Dim vCris = NewClient(vBrowser, "Qzmc Cris Lirio"), vAna = NewClient(vBrowser, "Qzmc Ana Lirio")
         Dim vBia = NewClient(vBrowser, "Qzmc Bia Rosa"), vPaula = NewClient(vBrowser, "Paula Qzmc Lirio")
         Dim vArgs = Settings(vBrowser.Get("_comanda/frmAbreElradex.aspx"), "txtNome")
@@ -69,8 +67,7 @@ Public Class MagComboTests
     ' that never logged in still has one, and its search runs with the settings it sends.
     <Fact>
     Public Sub SearchWithoutLoggingInRunsOnTheLoginSessionStartGives()
-        Dim vBrowser = mSite.NewBrowser()
-        vBrowser.Login("MASTER", "master")
+        Dim vBrowser = mSite.Master()
         Dim vName = NewClient(vBrowser, "Qzmd Sem Login")
         Dim vArgs = Settings(vBrowser.Get("_comanda/frmAgenda.aspx"), "txtNomCli")
 
@@ -81,8 +78,7 @@ Public Class MagComboTests
 
     <Fact>
     Public Sub AbrevAbbreviatesStreetTypesFromTheCepDatabase()
-        Dim vBrowser = mSite.NewBrowser()
-        vBrowser.Login("MASTER", "master")
+        Dim vBrowser = mSite.Master()
         Dim vArgs = Settings(vBrowser.Get("_config/frmConCliente.aspx"), "ctl00_ContentPlaceHolder1_txtENDERECO")
 
         Dim vXml = Ask(vBrowser, "ABREV", vArgs, "&Texto=ALAMEDA+DAS+ROSAS+DO+SUL")

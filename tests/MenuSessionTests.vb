@@ -11,12 +11,6 @@ Public Class MenuSessionTests
         mSite = vSite
     End Sub
 
-    Private Function Master() As Browser
-        Dim vBrowser = mSite.NewBrowser()
-        vBrowser.Login("MASTER", "master")
-        Return vBrowser
-    End Function
-
     ' GET servcomanda.aspx?tipo=... and parse the XML it answers.
     Private Shared Function Svc(ByVal vBrowser As Browser, ByVal vQuery As String) As XElement
         Return XDocument.Parse(vBrowser.Get("_comanda/servcomanda.aspx?tipo=" & vQuery)).Root
@@ -26,7 +20,7 @@ Public Class MenuSessionTests
     ' only, discounts up to 10% on services and 5% on products; made once through the staff endpoint.
     Private Sub Operador()
         If mOperador Then Return
-        Dim vAnswer = XDocument.Parse(Master().Get("_config/servtabela.aspx?tipo=USU_Grava&txtCodigo=&txtAbrev=T5OPER&txtNome=Operador&txtSenha=oper5" &
+        Dim vAnswer = XDocument.Parse(mSite.Master().Get("_config/servtabela.aspx?tipo=USU_Grava&txtCodigo=&txtAbrev=T5OPER&txtNome=Operador&txtSenha=oper5" &
             "&cboTipoProf=P&chkHabWeb=1&txtPerDesSer=10&txtPerDesPro=5&HABI_1000=1&HABI_7000=1")).Root
         Assert.Equal("T5OPER", vAnswer.Element("user").Element("nome").Value)
         mOperador = True
@@ -39,7 +33,7 @@ Public Class MenuSessionTests
         vAnon.Get("frmMenu.aspx")
         Assert.Equal("/default.aspx", vAnon.LastUrl.AbsolutePath)
 
-        Dim vMenu = Master().Get("frmMenu.aspx")
+        Dim vMenu = mSite.Master().Get("frmMenu.aspx")
         Assert.Contains("<span id=""UserID"">Master</span>", vMenu)
         For Each vLink In {"_comanda/frmAbreElradex.aspx", "_comanda/frmAgenda.aspx", "_report/frmFechamento.aspx",
                            "_report/frmReport.aspx", "_report/frmEstatistica.aspx", "_config/frmConSalao.aspx"}
@@ -62,7 +56,7 @@ Public Class MenuSessionTests
     <Fact>
     Public Sub SignInSwitchesTheOperator()
         Operador()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vXml = Svc(vBrowser, "SEG_Login&GetUsuario=T5OPER&GetSenha=oper5&Modo=0")
         Assert.Equal("0", vXml.Element("erro").Value)
         Assert.Equal("T5oper", vXml.Element("gsNomUsuCxa").Value)
@@ -76,7 +70,7 @@ Public Class MenuSessionTests
 
     <Fact>
     Public Sub SignInWithAWrongPasswordIsRefused()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vXml = Svc(vBrowser, "SEG_Login&GetUsuario=001&GetSenha=errada&Modo=0")
         Assert.Equal("1", vXml.Element("erro").Value)
         Assert.Equal("Senha Invalida", vXml.Element("msgerr").Value)
@@ -86,7 +80,7 @@ Public Class MenuSessionTests
     <Fact>
     Public Sub DiscountNeedsASupervisorWithinHisLimitAndTheDiscountRight()
         Operador()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vOper = Svc(vBrowser, "SEG_Login&GetUsuario=T5OPER&GetSenha=oper5&Modo=3&PerDesc=8").Element("gCodFunVal").Value
         Dim vXml = Svc(vBrowser, "SEG_Login&GetUsuario=T5OPER&GetSenha=oper5&Modo=4&PerDesc=6")
         Assert.Equal("Desconto acima do permitido para este usuario [5,00%]", vXml.Element("msgerr").Value)
@@ -99,12 +93,12 @@ Public Class MenuSessionTests
 
     <Fact>
     Public Sub KeepAliveAnswersWhileSignedIn()
-        Assert.Equal("<xmldata><erro>0</erro></xmldata>", Svc(Master(), "SESSION_OK").ToString(SaveOptions.DisableFormatting))
+        Assert.Equal("<xmldata><erro>0</erro></xmldata>", Svc(mSite.Master(), "SESSION_OK").ToString(SaveOptions.DisableFormatting))
     End Sub
 
     <Fact>
     Public Sub SignOffEndsTheOperatorsSession()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Assert.Equal("0", Svc(vBrowser, "SEG_Logoff").Element("erro").Value)
         Assert.Equal("9", Svc(vBrowser, "SESSION_OK").Element("erro").Value)
         vBrowser.Get("frmMenu.aspx")
@@ -125,14 +119,14 @@ Public Class MenuSessionTests
 
     <Fact>
     Public Sub ChangingTheWorkingDateChangesTheComandasDate()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Assert.Equal("0", Svc(vBrowser, "DPI_AlteraData&Data=05/03/2024").Element("erro").Value)
         Assert.Equal("05/03/2024", Svc(vBrowser, "DPI_ListaComanda&Modo=1").Element("DataAtual").Value)
     End Sub
 
     <Fact>
     Public Sub ABadWorkingDateIsRefused()
-        Dim vBrowser = Master()
+        Dim vBrowser = mSite.Master()
         Dim vXml = Svc(vBrowser, "DPI_AlteraData&Data=31/02/2024")
         Assert.Equal("1", vXml.Element("erro").Value)
         Assert.Equal("Data Invalida", vXml.Element("msgerr").Value)

@@ -246,8 +246,7 @@ Public Class ReportData
     Public Serv, Prod, Prof, ProfAbrev, Assist, Client, Comanda1, Comanda2 As String
 
     Public Sub New(ByVal vSite As Site)
-        Browser = vSite.NewBrowser()
-        Browser.Login("MASTER", "master")
+        Browser = vSite.Master()
         Const T = "_config/servtabela.aspx?tipo="
         Const C = "_comanda/servcomanda.aspx?tipo="
         ' catalogue: group, service, product, professional (40% / assistant 10%), assistant, cashier

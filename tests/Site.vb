@@ -4,6 +4,7 @@ Imports System.Net
 Imports System.Net.Http
 Imports System.Net.Sockets
 Imports System.Text.RegularExpressions
+Imports System.Xml.Linq
 
 ' Starts the site the way the README does (host/start), on free ports, from a copy of src/
 ' whose web.config points at the SQL Server stand-in's port, with its own data folder and HOME.
@@ -46,6 +47,13 @@ Public Class Site
 
     Public Function NewBrowser() As Browser
         Return New Browser(BaseUrl)
+    End Function
+
+    ' A browser logged in as the master user.
+    Public Function Master() As Browser
+        Dim vBrowser = NewBrowser()
+        vBrowser.Login("MASTER", "master")
+        Return vBrowser
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -124,6 +132,24 @@ Public Class Browser
     ' The response body as bytes (images).
     Public Function GetBytes(ByVal vUrl As String) As Byte()
         Return mClient.GetByteArrayAsync(vUrl).Result
+    End Function
+
+    ' servcomanda.aspx?tipo=NAME&key=value...: the XML answer's root (xmldata).
+    Public Function Cmd(ByVal vTipo As String, ByVal ParamArray vArgs As String()) As XElement
+        Return Ask("_comanda/servcomanda.aspx", vTipo, vArgs)
+    End Function
+
+    ' servtabela.aspx?tipo=NAME&key=value...: the XML answer's root.
+    Public Function Tab(ByVal vTipo As String, ByVal ParamArray vArgs As String()) As XElement
+        Return Ask("_config/servtabela.aspx", vTipo, vArgs)
+    End Function
+
+    Private Function Ask(ByVal vPage As String, ByVal vTipo As String, ByVal vArgs As String()) As XElement
+        Dim vUrl = vPage & "?tipo=" & vTipo
+        For i = 0 To vArgs.Length - 1 Step 2
+            vUrl &= "&" & Uri.EscapeDataString(vArgs(i)) & "=" & Uri.EscapeDataString(vArgs(i + 1))
+        Next
+        Return XElement.Parse([Get](vUrl))
     End Function
 
     Private Function Read(ByVal vResponse As HttpResponseMessage) As String

@@ -29,11 +29,6 @@ Public Class TelaTrabalho
                      "&getDescricao=" & Uri.EscapeDataString(vDescricao) & "&getPreco_Comp=10&getPreco_Vend=20&getPreco_Func=12,50")
     End Sub
 
-    Public Shared Function Logado(ByVal vSite As Site) As Browser
-        Dim vBrowser = vSite.NewBrowser()
-        vBrowser.Login("MASTER", "master")
-        Return vBrowser
-    End Function
 End Class
 
 <Collection("Site")>
@@ -41,7 +36,7 @@ Public Class ClienteTests
     Private ReadOnly mBrowser As Browser
 
     Public Sub New(ByVal vSite As Site)
-        mBrowser = TelaTrabalho.Logado(vSite)
+        mBrowser = vSite.Master()
     End Sub
 
     <Fact>
@@ -121,7 +116,7 @@ Public Class SaidaProdutoTests
     Private ReadOnly mBrowser As Browser
 
     Public Sub New(ByVal vSite As Site)
-        mBrowser = TelaTrabalho.Logado(vSite)
+        mBrowser = vSite.Master()
     End Sub
 
     Private Function ItensDoDia() As String
@@ -166,7 +161,7 @@ Public Class FotoTests
 
     Public Sub New(ByVal vSite As Site)
         mSite = vSite
-        mBrowser = TelaTrabalho.Logado(vSite)
+        mBrowser = vSite.Master()
     End Sub
 
     Private Function Salva(ByVal vCli As String, ByVal vComanda As String, ByVal vPng As String) As String
