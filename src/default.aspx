@@ -22,8 +22,8 @@
                 <ajaxToolkit:ValidatorCalloutExtender ID="ValGetSenhaR" runat="server" TargetControlID="ValGetSenha" />
             </p>
             <p>
-                <asp:ImageButton ID="cmdTool" runat="server" Visible="False" AlternateText="Configurar" ImageUrl="~/img/tool.gif" />
-                <asp:ImageButton ID="cmdOK" runat="server" AlternateText="Entrar" ImageUrl="~/img/ok.gif" />
+                <asp:ImageButton ID="cmdTool" runat="server" Visible="False" AlternateText="Configurar" />
+                <asp:ImageButton ID="cmdOK" runat="server" AlternateText="Entrar" />
             </p>
         </div>
         <div id="PnlLicenca" runat="server">

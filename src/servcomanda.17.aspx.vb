@@ -46,7 +46,7 @@ Partial Public Class servcomanda
             ' unused.
             ReDim DiasDaSemana(8)
 
-            ' These hours stay in effect when the salon-hours query fails or finds no hours.
+            ' These hours stay in effect when the salon-hours query fails or returns no row.
             sHorIni = 600
             sHorFim = 2300
             iQtdCli = 0

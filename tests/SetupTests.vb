@@ -31,8 +31,8 @@ Public Class SetupTests
         Assert.Matches("value=""127\.0\.0\.1,\d+"" name=""txtServerName""", vPage)
         Assert.Contains("name=""txtSenha"" id=""txtSenha"" value=""Salao2026""", vPage)
 
-        Post(vBrowser, vPage, "cmdOK", "Salao2026", vFolder)
-        Assert.EndsWith("/default.aspx", vBrowser.LastUrl.AbsolutePath)
+        Dim vAnswer = Post(vBrowser, vPage, "cmdOK", "Salao2026", vFolder)
+        Assert.True(vBrowser.LastUrl.AbsolutePath.EndsWith("/default.aspx"), vAnswer)
         Dim vWritten = File.ReadAllText(vConfig)
         Assert.Contains("key=""PathFoto"" value=""" & vFolder & """", vWritten)
         Assert.Contains("key=""Password"" value=""10292D2F28776F7F73""", vWritten)

@@ -490,11 +490,6 @@ Public Module TsqlValues
                                              If e <= a Then Return ""
                                              Return s.Substring(CInt(a - 1), CInt(e - a))
                                          End Function)
-        cn.CreateFunction("t_left", Function(v As Object, n As Object) As Object
-                                        If IsNull(v) OrElse IsNull(n) Then Return DBNull.Value
-                                        Dim s = TxtOf(v), k = CInt(ToLong(n))
-                                        Return If(k >= s.Length, s, s.Substring(0, Math.Max(k, 0)))
-                                    End Function)
         cn.CreateFunction("t_right", Function(v As Object, n As Object) As Object
                                          If IsNull(v) OrElse IsNull(n) Then Return DBNull.Value
                                          Dim s = TxtOf(v), k = CInt(ToLong(n))
@@ -522,16 +517,6 @@ Public Module TsqlValues
                                          If TypeOf v Is Long Then Return CLng(r)
                                          Return r
                                      End Function)
-        cn.CreateFunction("t_floor", Function(v As Object) As Object
-                                         If IsNull(v) Then Return DBNull.Value
-                                         If TypeOf v Is Long Then Return v
-                                         Return Math.Floor(ToDouble(v))
-                                     End Function)
-        cn.CreateFunction("t_ceiling", Function(v As Object) As Object
-                                           If IsNull(v) Then Return DBNull.Value
-                                           If TypeOf v Is Long Then Return v
-                                           Return Math.Ceiling(ToDouble(v))
-                                       End Function)
         cn.CreateFunction("t_charindex", Function(f As Object, v As Object, st As Object) As Object
                                              If IsNull(f) OrElse IsNull(v) Then Return DBNull.Value
                                              Dim s = TxtOf(v), a = If(IsNull(st), 1, Math.Max(1, CInt(ToLong(st))))
@@ -575,10 +560,6 @@ Public Module TsqlValues
         cn.CreateFunction("t_rtrim", Function(v As Object) As Object
                                          If IsNull(v) Then Return DBNull.Value
                                          Return TxtOf(v).TrimEnd(" "c)
-                                     End Function)
-        cn.CreateFunction("t_ascii", Function(v As Object) As Object
-                                         If IsNull(v) OrElse TxtOf(v) = "" Then Return DBNull.Value
-                                         Return CLng(AscW(TxtOf(v)(0)))
                                      End Function)
         cn.CreateFunction("t_char", Function(v As Object) As Object
                                         If IsNull(v) Then Return DBNull.Value

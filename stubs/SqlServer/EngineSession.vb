@@ -451,10 +451,9 @@ Public Class EngineSession
                 End If
                 Return Flow.Return
             Case TypeOf st Is RaiseErrorStatement : ExecRaiseError(DirectCast(st, RaiseErrorStatement), fr) : Return Flow.Normal
-            Case TypeOf st Is PrintStatement, TypeOf st Is WaitForStatement, TypeOf st Is UseStatement,
-                 TypeOf st Is SetIdentityInsertStatement, TypeOf st Is SetTransactionIsolationLevelStatement,
-                 TypeOf st Is SetCommandStatement, TypeOf st Is SaveTransactionStatement,
-                 TypeOf st Is CreateDatabaseStatement, TypeOf st Is AlterTableAlterColumnStatement
+            Case TypeOf st Is PrintStatement, TypeOf st Is UseStatement,
+                 TypeOf st Is SetIdentityInsertStatement, TypeOf st Is SetCommandStatement,
+                 TypeOf st Is AlterTableAlterColumnStatement
             Case TypeOf st Is PredicateSetStatement
                 Dim s = DirectCast(st, PredicateSetStatement)
                 If (s.Options And SetOptions.NoCount) = SetOptions.NoCount Then NoCount = s.IsOn
@@ -556,9 +555,6 @@ Public Class EngineSession
                     End If
                     Engine.InvalidateSchema()
                 Next
-            Case TypeOf st Is TruncateTableStatement
-                Dim tn = New Translator(Me, fr).ResolveTable(DirectCast(st, TruncateTableStatement).TableName)
-                Raw("DELETE FROM " & tn.Sql)
             Case TypeOf st Is ProcedureStatementBody : StoreObject(DirectCast(st, ProcedureStatementBody), "P", DirectCast(st, ProcedureStatementBody).ProcedureReference.Name.BaseIdentifier.Value, Nothing, TypeOf st Is AlterProcedureStatement)
             Case TypeOf st Is FunctionStatementBody : StoreObject(DirectCast(st, FunctionStatementBody), "FN", DirectCast(st, FunctionStatementBody).Name.BaseIdentifier.Value, Nothing, TypeOf st Is AlterFunctionStatement)
             Case TypeOf st Is TriggerStatementBody

@@ -412,7 +412,7 @@ Friend Class Translator
         End If
         Dim a = Function(i As Integer) Expr(ps(i), Nothing)
         Select Case name
-            Case "GETDATE", "CURRENT_TIMESTAMP", "GETUTCDATE", "SYSDATETIME"
+            Case "GETDATE"
                 t = TType.DateTime : Return "t_getdate()"
             Case "DATEADD"
                 t = TType.DateTime : Return "t_dateadd(" & DatePartArg(ps(0)) & "," & a(1) & "," & DateArg(ps(2)) & ")"
@@ -422,24 +422,13 @@ Friend Class Translator
                 t = TType.Int : Return "t_datepart(" & DatePartArg(ps(0)) & "," & DateArg(ps(1)) & ")"
             Case "DAY" : t = TType.Int : Return "t_datepart('d'," & DateArg(ps(0)) & ")"
             Case "MONTH" : t = TType.Int : Return "t_datepart('m'," & DateArg(ps(0)) & ")"
-            Case "YEAR" : t = TType.Int : Return "t_datepart('yy'," & DateArg(ps(0)) & ")"
-            Case "ISNULL"
-                Dim t2 As TType
-                Dim x = Expr(ps(0), t)
-                Dim y = Expr(ps(1), t2)
-                If t = TType.Unknown Then t = t2
-                Return "coalesce(" & x & "," & y & ")"
             Case "SUBSTRING" : t = TType.Text : Return "t_substring(" & a(0) & "," & a(1) & "," & a(2) & ")"
-            Case "LEFT" : t = TType.Text : Return "t_left(" & a(0) & "," & a(1) & ")"
             Case "RIGHT" : t = TType.Text : Return "t_right(" & a(0) & "," & a(1) & ")"
             Case "LEN" : t = TType.Int : Return "t_len(" & a(0) & ")"
             Case "DATALENGTH" : t = TType.Int : Return "t_datalength(" & a(0) & ")"
             Case "ROUND"
                 Dim x = Expr(ps(0), t)
                 Return "t_round(" & x & "," & a(1) & "," & If(ps.Count > 2, a(2), "NULL") & ")"
-            Case "ABS" : Return "abs(" & Expr(ps(0), t) & ")"
-            Case "FLOOR" : Return "t_floor(" & Expr(ps(0), t) & ")"
-            Case "CEILING" : Return "t_ceiling(" & Expr(ps(0), t) & ")"
             Case "CHARINDEX" : t = TType.Int : Return "t_charindex(" & a(0) & "," & a(1) & "," & If(ps.Count > 2, a(2), "NULL") & ")"
             Case "REPLACE" : t = TType.Text : Return "t_replace(" & a(0) & "," & a(1) & "," & a(2) & ")"
             Case "REPLICATE" : t = TType.Text : Return "t_replicate(" & a(0) & "," & a(1) & ")"
@@ -449,48 +438,24 @@ Friend Class Translator
             Case "RTRIM" : t = TType.Text : Return "t_rtrim(" & a(0) & ")"
             Case "UPPER" : t = TType.Text : Return "t_upper(" & a(0) & ")"
             Case "LOWER" : t = TType.Text : Return "t_lower(" & a(0) & ")"
-            Case "ASCII" : t = TType.Int : Return "t_ascii(" & a(0) & ")"
-            Case "CHAR", "NCHAR" : t = TType.Text : Return "t_char(" & a(0) & ")"
+            Case "CHAR" : t = TType.Text : Return "t_char(" & a(0) & ")"
             Case "ISNUMERIC" : t = TType.Int : Return "t_isnumeric(" & a(0) & ")"
             Case "ISDATE" : t = TType.Int : Return "t_isdate(" & a(0) & ")"
-            Case "SCOPE_IDENTITY", "IDENT_CURRENT"
+            Case "IDENT_CURRENT"
                 t = TType.Money
-                If name = "SCOPE_IDENTITY" Then Return If(Ses.LastIdentity.HasValue, Ses.LastIdentity.Value.ToString(), "NULL")
                 Dim tn = If(TypeOf ps(0) Is StringLiteral, DirectCast(ps(0), StringLiteral).Value, "")
                 Dim v = Ses.IdentCurrent(tn.Split("."c).Last())
                 Return If(v.HasValue, v.Value.ToString(), "NULL")
-            Case "OBJECT_ID"
-                t = TType.Int
-                Dim tn = If(TypeOf ps(0) Is StringLiteral, DirectCast(ps(0), StringLiteral).Value, "")
-                Dim parts = tn.Split("."c)
-                Dim bn = parts.Last().Trim("["c, "]"c)
-                If bn.StartsWith("#") Then Return "(SELECT id FROM temp.[tempdb_sysobjects] WHERE name = " & Lit(bn) & " COLLATE NOCASE)"
-                Return "(SELECT id FROM temp.[sysobjects] WHERE name = " & Lit(bn) & " COLLATE NOCASE)"
-            Case "COL_LENGTH"
-                t = TType.Int
-                Dim tn = DirectCast(ps(0), StringLiteral).Value.Split("."c).Last()
-                Dim cn = DirectCast(ps(1), StringLiteral).Value
-                Dim info = Ses.GetTable("main", tn)
-                Dim col As TableColumn = Nothing
-                If info Is Nothing OrElse Not info.ByName.TryGetValue(cn, col) Then Return "NULL"
-                Return Math.Max(col.Length, 4).ToString()
-            Case "COUNT", "COUNT_BIG"
+            Case "COUNT"
                 t = TType.Int
                 If ps.Count = 1 AndAlso TypeOf ps(0) Is ColumnReferenceExpression AndAlso DirectCast(ps(0), ColumnReferenceExpression).ColumnType = SD.ColumnType.Wildcard Then Return "count(*)"
                 Return "count(" & If(f.UniqueRowFilter = UniqueRowFilter.Distinct, "DISTINCT ", "") & a(0) & ")"
-            Case "SUM", "MIN", "MAX", "AVG"
+            Case "SUM", "MIN", "MAX"
                 Dim x = Expr(ps(0), t)
                 If t = TType.Bit AndAlso name = "SUM" Then t = TType.Int
-                Dim coll = If(t = TType.Text AndAlso name <> "SUM" AndAlso name <> "AVG", " COLLATE TSQL", "")
+                Dim coll = If(t = TType.Text AndAlso name <> "SUM", " COLLATE TSQL", "")
                 Dim body = If(f.UniqueRowFilter = UniqueRowFilter.Distinct, "DISTINCT ", "") & x & coll
-                If name = "AVG" AndAlso (t = TType.Int OrElse t = TType.BigInt) Then Return "CAST(avg(" & body & ") AS INTEGER)"
                 Return name.ToLowerInvariant() & "(" & body & ")"
-            Case "NEWID"
-                t = TType.Text : Return "lower(hex(randomblob(16)))"
-            Case "USER_NAME", "SUSER_SNAME", "SYSTEM_USER", "DB_NAME", "HOST_NAME", "APP_NAME"
-                t = TType.Text
-                If name = "DB_NAME" Then Return Lit(Ses.Database)
-                Return "'dbo'"
         End Select
         ' A user function called without the dbo. prefix.
         If Ses.Engine.GetObject(Ses.Database, f.FunctionName.Value, "FN") IsNot Nothing Then Return Udf(f, t)
