@@ -827,16 +827,9 @@ Public Class EngineSession
         Dim spec = s.UpdateSpecification
         Dim tr As New Translator(Me, fr)
         Dim targetRef = DirectCast(spec.Target, NamedTableReference)
-        Dim targetName = targetRef.SchemaObject.BaseIdentifier.Value
         Dim refs = If(spec.FromClause IsNot Nothing, spec.FromClause.TableReferences, Nothing)
         Dim al As String = Nothing
-        Dim tn As TableName
-        If refs IsNot Nothing Then al = Translator.FindTargetAlias(refs, targetName)
-        If al IsNot Nothing Then
-            tn = tr.ResolveTable(Translator.FindAliasTable(refs, al))
-        Else
-            tn = tr.ResolveTable(targetRef.SchemaObject)
-        End If
+        Dim tn = DmlTarget(targetRef, refs, tr, al)
         Dim info = RequireTable(tn)
         Dim setCols As New List(Of String), setVals As New List(Of String)
         Dim updated As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
@@ -883,20 +876,21 @@ Public Class EngineSession
         RunDml(tn, "UPDATE", sql, tr.Params, rowidSql, updated, info, fr)
     End Sub
 
+    ' The table an UPDATE or DELETE writes; al gets the alias it has in the statement's FROM clause,
+    ' or stays Nothing when the clause doesn't name it.
+    Private Function DmlTarget(targetRef As NamedTableReference, refs As IList(Of TableReference), tr As Translator, ByRef al As String) As TableName
+        If refs IsNot Nothing Then al = Translator.FindTargetAlias(refs, targetRef.SchemaObject.BaseIdentifier.Value)
+        If al IsNot Nothing Then Return tr.ResolveTable(Translator.FindAliasTable(refs, al))
+        Return tr.ResolveTable(targetRef.SchemaObject)
+    End Function
+
     Private Sub ExecDelete(s As DeleteStatement, fr As Frame)
         Dim spec = s.DeleteSpecification
         Dim tr As New Translator(Me, fr)
         Dim targetRef = DirectCast(spec.Target, NamedTableReference)
-        Dim targetName = targetRef.SchemaObject.BaseIdentifier.Value
         Dim refs = If(spec.FromClause IsNot Nothing, spec.FromClause.TableReferences, Nothing)
         Dim al As String = Nothing
-        Dim tn As TableName
-        If refs IsNot Nothing Then al = Translator.FindTargetAlias(refs, targetName)
-        If al IsNot Nothing Then
-            tn = tr.ResolveTable(Translator.FindAliasTable(refs, al))
-        Else
-            tn = tr.ResolveTable(targetRef.SchemaObject)
-        End If
+        Dim tn = DmlTarget(targetRef, refs, tr, al)
         Dim info = RequireTable(tn)
         Dim fromSql As String = Nothing
         If refs IsNot Nothing Then
