@@ -83,7 +83,9 @@ Public Class frm_setup
         Cn.Close()
 
         '---- grava dados no arquivo web.config --------------------------
-        Dim configurationFile As System.Configuration.Configuration = ConfigurationManager.OpenMappedExeConfiguration(New ExeConfigurationFileMap With {.ExeConfigFilename = Server.MapPath("~/web.config")}, ConfigurationUserLevel.None)
+        Dim vMapa As New WebConfigurationFileMap
+        vMapa.VirtualDirectories.Add("/", New VirtualDirectoryMapping(HttpRuntime.AppDomainAppPath.TrimEnd("/"c), True))
+        Dim configurationFile As System.Configuration.Configuration = WebConfigurationManager.OpenMappedWebConfiguration(vMapa, "/")
         configurationFile.AppSettings.Settings("UserID").Value = GetUsuario.Text
         configurationFile.AppSettings.Settings("Password").Value = Crypt(txtSenha.Text, gWordCrypt)
         configurationFile.AppSettings.Settings("ServerName").Value = txtServerName.Text
