@@ -879,9 +879,10 @@ Public Class EngineSession
     ' The table an UPDATE or DELETE writes; al gets the alias it has in the statement's FROM clause,
     ' or stays Nothing when the clause doesn't name it.
     Private Function DmlTarget(targetRef As NamedTableReference, refs As IList(Of TableReference), tr As Translator, ByRef al As String) As TableName
-        If refs IsNot Nothing Then al = Translator.FindTargetAlias(refs, targetRef.SchemaObject.BaseIdentifier.Value)
-        If al IsNot Nothing Then Return tr.ResolveTable(Translator.FindAliasTable(refs, al))
-        Return tr.ResolveTable(targetRef.SchemaObject)
+        Dim hit = If(refs IsNot Nothing, Translator.FindTarget(refs, targetRef.SchemaObject.BaseIdentifier.Value), Nothing)
+        If hit Is Nothing Then Return tr.ResolveTable(targetRef.SchemaObject)
+        al = Translator.AliasOf(hit)
+        Return tr.ResolveTable(hit.SchemaObject)
     End Function
 
     Private Sub ExecDelete(s As DeleteStatement, fr As Frame)

@@ -846,21 +846,20 @@ Friend Class Translator
         If Scopes.Count > 0 Then PopScope()
     End Sub
 
-    ' Finds the alias in a FROM clause that names the target table, or Nothing.
-    Public Shared Function FindTargetAlias(refs As IList(Of TableReference), target As String) As String
+    ' The table reference in a FROM clause that names the target table (by alias or by name), or Nothing.
+    Public Shared Function FindTarget(refs As IList(Of TableReference), target As String) As NamedTableReference
         For Each r In refs
-            Dim a = FindIn(r, target)
-            If a IsNot Nothing Then Return a
+            Dim n = FindIn(r, target)
+            If n IsNot Nothing Then Return n
         Next
         Return Nothing
     End Function
 
-    Private Shared Function FindIn(r As TableReference, target As String) As String
+    Private Shared Function FindIn(r As TableReference, target As String) As NamedTableReference
         If TypeOf r Is NamedTableReference Then
             Dim n = DirectCast(r, NamedTableReference)
-            Dim al = If(n.Alias IsNot Nothing, n.Alias.Value, n.SchemaObject.BaseIdentifier.Value)
-            If al.Equals(target, StringComparison.OrdinalIgnoreCase) Then Return al
-            If n.SchemaObject.BaseIdentifier.Value.Equals(target, StringComparison.OrdinalIgnoreCase) Then Return al
+            If AliasOf(n).Equals(target, StringComparison.OrdinalIgnoreCase) Then Return n
+            If n.SchemaObject.BaseIdentifier.Value.Equals(target, StringComparison.OrdinalIgnoreCase) Then Return n
         ElseIf TypeOf r Is JoinTableReference Then
             Dim j = DirectCast(r, JoinTableReference)
             Return If(FindIn(j.FirstTableReference, target), FindIn(j.SecondTableReference, target))
@@ -870,26 +869,8 @@ Friend Class Translator
         Return Nothing
     End Function
 
-    ' The real table an alias in a FROM clause stands for.
-    Public Shared Function FindAliasTable(refs As IList(Of TableReference), aliasName As String) As SchemaObjectName
-        For Each r In refs
-            Dim a = FindAliasIn(r, aliasName)
-            If a IsNot Nothing Then Return a
-        Next
-        Return Nothing
-    End Function
-
-    Private Shared Function FindAliasIn(r As TableReference, aliasName As String) As SchemaObjectName
-        If TypeOf r Is NamedTableReference Then
-            Dim n = DirectCast(r, NamedTableReference)
-            Dim al = If(n.Alias IsNot Nothing, n.Alias.Value, n.SchemaObject.BaseIdentifier.Value)
-            If al.Equals(aliasName, StringComparison.OrdinalIgnoreCase) Then Return n.SchemaObject
-        ElseIf TypeOf r Is JoinTableReference Then
-            Dim j = DirectCast(r, JoinTableReference)
-            Return If(FindAliasIn(j.FirstTableReference, aliasName), FindAliasIn(j.SecondTableReference, aliasName))
-        ElseIf TypeOf r Is JoinParenthesisTableReference Then
-            Return FindAliasIn(DirectCast(r, JoinParenthesisTableReference).Join, aliasName)
-        End If
-        Return Nothing
+    ' The name a table reference goes by in its query: its alias, else its table name.
+    Public Shared Function AliasOf(n As NamedTableReference) As String
+        Return If(n.Alias IsNot Nothing, n.Alias.Value, n.SchemaObject.BaseIdentifier.Value)
     End Function
 End Class
