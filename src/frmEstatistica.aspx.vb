@@ -12,7 +12,7 @@ Public Class frmEstatistica
         ' Response.Redirect ends the response here, so nothing below runs for a request with no
         ' logged-in user.
         If Session.Item("gsUserID") = "" Then
-            Response.Redirect("../default.aspx?urldest=" & Server.UrlEncode("_report/frmFechamento.aspx"))
+            Response.Redirect("../default.aspx?urldest=" & Server.UrlEncode("_report/frmEstatistica.aspx"))
         End If
         gsCodUsuCxa.Value = Crypt(Session.Item("gsUserID"), gWordCrypt)
         UserID.InnerHtml = Session.Item("gsUserName")

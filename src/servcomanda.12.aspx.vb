@@ -205,7 +205,8 @@ Partial Public Class servcomanda
             '--- Verificar Caso o Pagamento tenha sido Efetuado em Comanda Anterior
             sSql = ""
             sSql += "SELECT "
-            sSql += "   HIMVPAGT.CodDocPag "
+            sSql += "   HIMVPAGT.CodDocPag, "
+            sSql += "   HIMVPAGT.DATAREC AS DATA "
             sSql += "FROM "
             sSql += "   HIMVPAGT "
             sSql += "   LEFT JOIN HIMVCORP "

@@ -188,7 +188,7 @@ Partial Public Class servcomanda
             vSql = vSql & "   HorSal.CodProf = '000' "
             If gSubOpenDynaset(vDbSys, vSql, vDbLinha) Then
                 If vDbLinha.Read Then
-                    vHorFim = gFunMostra(vDbLinha, "HorFim", "")
+                    vHorFim = Format(gFunMostra(vDbLinha, "HorFim", 0), "0000")
                 End If
                 vDbLinha.Close()
             End If

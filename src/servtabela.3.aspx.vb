@@ -255,7 +255,7 @@ Partial Public Class servtabela
         End If
     End Sub
 
-    'Deletes the row of the auxiliary table (Tabela, SeqReg) that TAB_Grava writes.
+    'Deletes the row of the auxiliary table (Tabela, SeqReg) that TAB_Grava, TAB_GravaCartao or TAB_GravaGrupo writes.
     Public Sub TAB_Exclui()
         Dim nsdbOrcamentoCab As New SqlConnection
         Dim sSeqReg As String = Trim(Request.QueryString("SeqReg"))
@@ -267,6 +267,9 @@ Partial Public Class servtabela
             Case "StTipPreco" : sSQL = "DELETE Stpreco WHERE SeqPre = @Chave DELETE StTipPreco WHERE SeqReg = @Chave "
             Case "HIESTAC" : sSQL = "DELETE HIESTAC WHERE HORA = @Chave " : vChave = Mid(sSeqReg, 1, 2) & ":" & Mid(sSeqReg, 3, 2)
             Case "StFamilia" : sSQL = "DELETE StFamilia WHERE CodFam = @Chave " : vChave = sSeqReg
+            Case "TabCartao" : sSQL = "DELETE TabParcela WHERE Tipo = 'C' AND Codigo = @Chave DELETE SysOpCartDep WHERE SeqCar = @Chave DELETE SysOpCartao WHERE SeqReg = @Chave DELETE TabCartao WHERE CodCart = @Chave "
+            Case "TabCartEle" : sSQL = "DELETE SysOpCartDep WHERE SeqCar = @Chave + 100 DELETE SysOpCartao WHERE SeqReg = @Chave + 100 DELETE TabCartEle WHERE CodCart = @Chave "
+            Case "TabGrpElradex" : sSQL = "DELETE TabGrpElradex WHERE CodGrp = @Chave " : vChave = sSeqReg
         End Select
 
         If gSubAbreDatabase(CStr(Session("UserDB")), CStr(Session("Password")), nsdbOrcamentoCab) Then

@@ -202,6 +202,8 @@ Partial Public Class servtabela
         strSQL = strSQL & "UPDATE SysParametro SET Valor = '" & gFunTrataAspa(Trim(Request.QueryString("cbogImprCart"))) & "' WHERE Parametro = 'gImprCart' "
 
         gSubExecutaSQL(db, strSQL)
+        ' empties the settings cache, so the next session reads what was saved
+        ReDim gParametro(0)
         ' renova gN
         gStandAlone = Val(Request.QueryString("cbogStandAlone"))
         If Not gLic_TerProf Then gStandAlone = 1

@@ -144,6 +144,10 @@ Public Class AgendaTests
         ' 10:10 is off the 30-minute grid: the next free hour is suggested
         Dim vFora = vMaster.Cmd("AGE_HoraLivre", "Data", "20310125", "CodProf", vProf, "Hora", "1010").Element("Agenda_cli")
         Assert.Equal({"0", "0", "1030"}, {"FlaEncaixe", "HorPadrao", "HorSugerida"}.Select(Function(n) vFora.Element(n).Value))
+        ' special hours 08:00-09:30: the durations end at 09:30
+        vMaster.Cmd("AGE_GravaHoraEsp", "vHorEsp_CodProf", vProf, "vHorEsp_Data", "20310503", "cbotipoHoraEsp", "H", "txtHoraIni1", "08:00", "txtHoraFim1", "09:30")
+        Dim vDuracao = vMaster.Cmd("AGE_HoraLivre", "Data", "20310503", "CodProf", vProf, "Hora", "0800").Element("duracao").Elements().Select(Function(x) x.Value)
+        Assert.Equal({"00:30", "01:00", "01:30"}, vDuracao)
     End Sub
 
     <Fact>

@@ -380,6 +380,7 @@ Public Class ComandaTests
         Dim vEmpresa = vCx.Tab("EMP_MostraTela").Element("sysempresa").Elements().ToDictionary(Function(x) x.Name.LocalName, Function(x) x.Value)
         vEmpresa("cbogCxaAjud") = "1"
         vCx.Tab("EMP_Grava", vEmpresa.SelectMany(Function(p) {p.Key, p.Value}).ToArray())
+        vCx = New Caixa(mSite) ' a new session goes on with the saved setting
         Assert.Contains(vCx.Cmd("DPI_ListaCaixinha").Elements("lista_caixinha"), Function(x) x.Element("COD_PROF").Value = mCat.Prof AndAlso x.Element("TIPO").Value = "P")
         Dim vRateio = vCx.Cmd("DPI_PreencheCaixinha", "CodElradex", vCod, "txtCaixinha", "10.01").Elements("rat_caixinha").ToList()
         Assert.Equal({"VLR_CAIXINHA_" & mCat.Prof & mCat.Prof, "VLR_CAIXINHA_" & mCat.Prof2 & mCat.Prof2}, vRateio.Select(Function(x) x.Element("CODIGO").Value).OrderBy(Function(s) s))
@@ -455,5 +456,11 @@ Public Class ComandaTests
         Assert.Equal("15,00", V(vOutraPaga, "txtVlrCheque"))
         Assert.Equal("7,50", V(vOutraPaga, "txtVlrParChq0"))
         Assert.Contains("foi pago pela  comanda", V(vCx.Cmd("DPI_obj_cmdCancPagto_Click", "CodElradex", vOutra, "UserID", vCx.UserID), "msgerr"))
+
+        ' the tab is settled on a third comanda: the paying one's payment can no longer be cancelled
+        Dim vTerceira = vCx.NovaComanda(vCli, "Gina C6", mCat.Prof)
+        Assert.Equal("0", V(vCx.Paga(vTerceira, vCli, "ChkCtaCli_" & vPagadora, "1", "txtTotalPend", "20", "txtPrecoTotal", "20", "txtVlrPago", "20", "txtVlrDinCheque", "20"), "erro"))
+        Assert.Contains("foi efetuado na comanda Num.:[" & vTerceira & "] na data de " & Date.Today.ToString("dd/MM/yy"),
+                        V(vCx.Cmd("DPI_obj_cmdCancPagto_Click", "CodElradex", vPagadora, "UserID", vCx.UserID), "msgerr"))
     End Sub
 End Class

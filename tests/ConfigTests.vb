@@ -152,6 +152,11 @@ Public Class ConfigTests
         Svc(vBrowser, "TAB_GravaGrupo&SeqReg=86&txtDescGrupo=T9Unhas&txtOrdGrupo=40&txtAliISS=2")
         Dim vGrupo = Svc(vBrowser, "TAB_MostraGrupo&NomTab=TabGrpElradex&SeqReg=86").Element("TabGrpElradex")
         Assert.Equal("T9Unhas|2,00|", vGrupo.Element("DESGRP").Value & "|" & vGrupo.Element("AliISS").Value & "|" & vGrupo.Element("CodSerNFE").Value)
+
+        For Each vCaso In {"TabCartao&SeqReg=" & vCredito, "TabCartEle&SeqReg=" & vDebito, "TabGrpElradex&SeqReg=86"}
+            Assert.Equal("0", Svc(vBrowser, "TAB_Exclui&Tabela=" & vCaso).Element("erro").Value)
+        Next
+        Assert.DoesNotMatch("T9Visa|T9Maestro|T9Unhas", vBrowser.Get("_config/servtabela.aspx?tipo=TAB_MostraTela"))
     End Sub
 
     <Fact>

@@ -1,5 +1,6 @@
 Imports System.Net
 Imports System.Text.RegularExpressions
+Imports System.Xml.Linq
 
 ' The report launchers, the filter page and the report pages of _report/, run on one day of
 ' data made through the service pages as the screens call them: a service, a product, a
@@ -60,6 +61,9 @@ Public Class ReportTests
     <Fact>
     Public Sub StatisticsLauncherListsItsSixReports()
         ' K4
+        Dim vAnon = mSite.NewBrowser()
+        vAnon.Get("_report/frmEstatistica.aspx")
+        Assert.Contains("urldest=_report%2ffrmEstatistica.aspx", vAnon.LastUrl.Query)
         Dim vPage = D.Browser.Get("_report/frmEstatistica.aspx")
         Assert.Equal({"EstCli", "EstSer", "EstHor", "EstCliMes", "EstSerMes", "EstHorMes"}, Options(vPage, "SelListagem"))
         Assert.Contains(D.Prof, Options(vPage, "cboProfiss"))
@@ -172,8 +176,8 @@ Public Class ReportTests
     <Fact>
     Public Sub ProductsWithdrawnByProfessionals()
         ' K17: one unit at the professional's price 20
-        Dim vText = Text(ReportPage("_report/frmComProdProf_content.aspx?DataDe=" & D.Day & "&DataAte=" & D.Day & "&cboProfiss=000"))
-        Assert.Contains("Creme RelK -20,00 -1,00 20,00 Total 20,00", vText)
+        Dim vText = Text(ReportPage("_report/frmComProdProf_content.aspx?DataDe=" & D.Day & "&DataAte=" & D.Day & "&cboProfiss=" & D.Prof))
+        Assert.Contains("Profissional : Ana RelK Creme RelK -20,00 -1,00 20,00 Total 20,00", vText)
     End Sub
 
     <Fact>
@@ -276,7 +280,8 @@ Public Class ReportData
            "&UserID=" & vUser & "&txtDesc=0&lblPrecoItemSemDesc=50&lblPrecoItem=50")
         Pay(Comanda2, Client, 50, 0, "&txtVlrPago=50&txtVlrPendura=50&txtVlrDinCheque=0&txtVlrCheque=0&cboParChq=0&txtVlrCartao=0&txtCaixinha=0")
         ' one unit of the product withdrawn by the professional
-        Ok(C & "SAI_AdicionaItem&CodSol=" & Val(Prof) & "&Codigo=" & Prod & "&TipMov=S")
+        Dim vSolic = XElement.Parse(Browser.Get(C & "SAI_MostraTela")).Descendants("item_cboSolic").First(Function(x) x.Value = "Ana RelK")
+        Ok(C & "SAI_AdicionaItem&CodSol=" & vSolic.Attribute("id").Value & "&Codigo=" & Prod & "&TipMov=S")
     End Sub
 
     ' Closes the comanda's totals (003) and pays it (004), as the cashier screen does.

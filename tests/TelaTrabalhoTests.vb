@@ -123,27 +123,34 @@ Public Class SaidaProdutoTests
         Return TelaTrabalho.Svc(mBrowser, "SAI_MostraTela", "")
     End Function
 
+    ' The requester the screen's list offers for the master user (id 0 is "(nenhum)").
+    Private Function Solicitante() As String
+        Return Regex.Match(ItensDoDia(), "<item_cboSolic id=""(\d+)"">MASTER</item_cboSolic>").Groups(1).Value
+    End Function
+
     <Fact>
     Public Sub AdicionaItensNaSaidaDoDia()
         TelaTrabalho.NovoProduto(mBrowser, "008302", "Creme Saida")
-        Dim vItem1 = TelaTrabalho.Svc(mBrowser, "SAI_AdicionaItem", "Codigo=008302&CodSol=801&TipMov=SAIP")
-        Dim vItem2 = TelaTrabalho.Svc(mBrowser, "SAI_AdicionaItem", "Codigo=008302&CodSol=801&TipMov=SAIP")
-        Assert.Equal("801", TelaTrabalho.Tag(vItem1, "CodProf"))
+        Dim vSol = Solicitante()
+        Assert.Contains("<msgerr>Solicitante inv", TelaTrabalho.Svc(mBrowser, "SAI_AdicionaItem", "Codigo=008302&CodSol=0&TipMov=S"))
+        Dim vItem1 = TelaTrabalho.Svc(mBrowser, "SAI_AdicionaItem", "Codigo=008302&CodSol=" & vSol & "&TipMov=S")
+        Dim vItem2 = TelaTrabalho.Svc(mBrowser, "SAI_AdicionaItem", "Codigo=008302&CodSol=" & vSol & "&TipMov=S")
+        Assert.Equal("MASTER", TelaTrabalho.Tag(vItem1, "NomProf"))
         Assert.Equal("Creme Saida", TelaTrabalho.Tag(vItem1, "Descricao"))
         Assert.Equal("12,50", TelaTrabalho.Tag(vItem1, "VlrUnit"))
         Assert.Equal("1,00", TelaTrabalho.Tag(vItem1, "Qtde"))
 
-        ' both items hang on the day's one header of professional 801
+        ' both items hang on the day's one header of the requester
         Dim vDia = ItensDoDia()
         For Each vItem In {vItem1, vItem2}
-            Assert.Contains("<item_saiprod><SeqReg>" & TelaTrabalho.Tag(vItem, "SeqReg") & "</SeqReg><CodLoj>0</CodLoj><NomProf></NomProf><CodProf>801</CodProf><TipMov>SAIP</TipMov><CodMat>008302</CodMat>", vDia)
+            Assert.Contains("<item_saiprod><SeqReg>" & TelaTrabalho.Tag(vItem, "SeqReg") & "</SeqReg><CodLoj>0</CodLoj><NomProf>MASTER</NomProf><CodProf>" & vSol & "</CodProf><TipMov>S</TipMov><CodMat>008302</CodMat>", vDia)
         Next
     End Sub
 
     <Fact>
     Public Sub AlteraEExcluiItem()
         TelaTrabalho.NovoProduto(mBrowser, "008303", "Gel Saida")
-        Dim vSeq = TelaTrabalho.Tag(TelaTrabalho.Svc(mBrowser, "SAI_AdicionaItem", "Codigo=008303&CodSol=802&TipMov=SAIP"), "SeqReg")
+        Dim vSeq = TelaTrabalho.Tag(TelaTrabalho.Svc(mBrowser, "SAI_AdicionaItem", "Codigo=008303&CodSol=" & Solicitante() & "&TipMov=S"), "SeqReg")
 
         Dim vXml = TelaTrabalho.Svc(mBrowser, "SAI_Altera", "SeqReg=" & vSeq & "&Qtde=3")
         Assert.Equal("37,50", TelaTrabalho.Tag(vXml, "VlrTotal"))

@@ -1272,6 +1272,23 @@ AS
    WHERE SysOpCartao.SeqReg = Inserted.CodCart
 GO
 
+/* Mirrors each staff member (HICDFUNC) in SysSubContaContabil as a sub-account of the salon's
+   stock account (salon + 100, gCtaCtbEstoque) coded salon + '0' + code and named after him:
+   the product-withdrawal screen lists these as requesters, and the withdrawals report shows
+   their names. */
+CREATE TRIGGER HICDFUNCSubCta ON HICDFUNC
+FOR INSERT, UPDATE
+AS
+   INSERT INTO SysSubContaContabil (SeqCta, CodSubCta, NomSubCta)
+   SELECT CAST(SALAO AS int) + 100, SALAO + '0' + CODIGO, NOME
+   FROM Inserted
+   WHERE NOT EXISTS (SELECT * FROM SysSubContaContabil A WHERE A.CodSubCta = Inserted.SALAO + '0' + Inserted.CODIGO)
+   UPDATE SysSubContaContabil
+   SET NomSubCta = Inserted.NOME
+   FROM Inserted
+   WHERE SysSubContaContabil.CodSubCta = Inserted.SALAO + '0' + Inserted.CODIGO
+GO
+
 /* Records a new exit document in this connection's SysControle row: the product-withdrawal
    screen inserts the day's header and reads it back through SysControle. */
 CREATE TRIGGER StMovSaidaIns ON StMovSaida

@@ -131,7 +131,7 @@
     <ajaxToolkit:ValidatorCalloutExtender ID="txtDtaAltValR" runat="server" TargetControlID="txtDtaAltVal" />
     <div id="pnlLinhaSaiProd" runat="server">
       <asp:DropDownList ID="txtColSol_saiPro" runat="server" />
-      <asp:DropDownList ID="txtColTip_saiPro" runat="server" />
+      <asp:DropDownList ID="txtColTip_saiPro" runat="server"><asp:ListItem Value="S">Saída</asp:ListItem></asp:DropDownList>
       <asp:TextBox ID="txtColCodigo_saiPro" runat="server" />
       <magcombo:MagCombo ID="txtColDesc_saiPro" runat="server" SQL="SELECT CodPrd, Descricao, UN FROM StCadPro" CampoTexto="Descricao" CampoCodigo="CodPrd" CampoTexto1="UN" QtdReg="20" />
       <asp:TextBox ID="txtColUND_saiPro" runat="server" />

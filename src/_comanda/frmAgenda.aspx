@@ -18,7 +18,7 @@
   <form id="form1" runat="server">
     <asp:ScriptManager ID="ScriptManager1" runat="server" />
     <magcombopanel:MagCombo_panel ID="MagCombo_panel1" runat="server" />
-    <asp:DropDownList ID="cbotipoHoraEsp" runat="server" />
+    <asp:DropDownList ID="cbotipoHoraEsp" runat="server"><asp:ListItem Value="H">Horário especial</asp:ListItem><asp:ListItem Value="S">Folga</asp:ListItem></asp:DropDownList>
     <asp:TextBox ID="txtHoraIni1" runat="server" />
     <ajaxToolkit:MaskedEditExtender ID="MaskedEditExtender1" runat="server" TargetControlID="txtHoraIni1" />
     <asp:TextBox ID="txtHoraFim1" runat="server" />
@@ -31,7 +31,7 @@
     <asp:HiddenField ID="vHorEsp_CodProf" runat="server" />
     <asp:HiddenField ID="vHorEsp_Data" runat="server" />
     <asp:TextBox ID="txtNomProf" runat="server" />
-    <asp:DropDownList ID="cbotipoAgenda" runat="server" />
+    <asp:DropDownList ID="cbotipoAgenda" runat="server"><asp:ListItem Value="A">Agenda</asp:ListItem><asp:ListItem Value="S">Aviso</asp:ListItem><asp:ListItem Value="F">Folga</asp:ListItem></asp:DropDownList>
     <asp:TextBox ID="txtData" runat="server" />
     <asp:TextBox ID="txtHora" runat="server" />
     <ajaxToolkit:MaskedEditExtender ID="txtHora_MaskedEditExtender" runat="server" TargetControlID="txtHora" />
