@@ -145,7 +145,6 @@ Friend Class TriggerCtx
     Public Table As TableName
     Public InsertedName As String
     Public DeletedName As String
-    Public UpdatedColumns As HashSet(Of String)
 End Class
 
 Friend Class CursorState

@@ -365,17 +365,10 @@ Public Module TsqlValues
 
     Private Function PartOf(p As String) As String
         Select Case p.ToLowerInvariant().Trim("'"c)
-            Case "d", "dd", "day" : Return "d"
-            Case "m", "mm", "month" : Return "m"
-            Case "yy", "yyyy", "year" : Return "y"
-            Case "hh", "hour" : Return "h"
-            Case "mi", "n", "minute" : Return "n"
-            Case "ss", "s", "second" : Return "s"
-            Case "ms", "millisecond" : Return "ms"
-            Case "dw", "weekday" : Return "dw"
-            Case "dy", "y", "dayofyear" : Return "dy"
-            Case "wk", "ww", "week" : Return "wk"
-            Case "qq", "q", "quarter" : Return "q"
+            Case "d", "day" : Return "d"
+            Case "m" : Return "m"
+            Case "mi" : Return "n"
+            Case "dw" : Return "dw"
             Case Else : Throw New TsqlException(155, "'" & p & "' is not a recognized datepart option.")
         End Select
     End Function
@@ -386,15 +379,9 @@ Public Module TsqlValues
         Dim k = ToDouble(n)
         Dim i = CInt(Math.Truncate(k))
         Select Case PartOf(part)
-            Case "d", "dy", "dw" : dt = dt.AddDays(i)
+            Case "d", "dw" : dt = dt.AddDays(i)
             Case "m" : dt = dt.AddMonths(i)
-            Case "y" : dt = dt.AddYears(i)
-            Case "h" : dt = dt.AddHours(i)
             Case "n" : dt = dt.AddMinutes(i)
-            Case "s" : dt = dt.AddSeconds(i)
-            Case "ms" : dt = dt.AddMilliseconds(i)
-            Case "wk" : dt = dt.AddDays(7 * i)
-            Case "q" : dt = dt.AddMonths(3 * i)
         End Select
         Return DateToIso(dt)
     End Function
@@ -403,15 +390,9 @@ Public Module TsqlValues
         If IsNull(a) OrElse IsNull(b) Then Return DBNull.Value
         Dim x = CDate(IsoToDate(a)), y = CDate(IsoToDate(b))
         Select Case PartOf(part)
-            Case "d", "dy", "dw" : Return CLng((y.Date - x.Date).TotalDays)
+            Case "d", "dw" : Return CLng((y.Date - x.Date).TotalDays)
             Case "m" : Return CLng((y.Year - x.Year) * 12 + y.Month - x.Month)
-            Case "y" : Return CLng(y.Year - x.Year)
-            Case "q" : Return CLng((y.Year - x.Year) * 4 + (y.Month - 1) \ 3 - (x.Month - 1) \ 3)
-            Case "wk" : Return CLng((y.Date.AddDays(-CInt(y.DayOfWeek)) - x.Date.AddDays(-CInt(x.DayOfWeek))).TotalDays / 7)
-            Case "h" : Return CLng(Math.Floor((Trunc(y, TimeSpan.TicksPerHour) - Trunc(x, TimeSpan.TicksPerHour)) / TimeSpan.TicksPerHour))
-            Case "n" : Return CLng(Math.Floor((Trunc(y, TimeSpan.TicksPerMinute) - Trunc(x, TimeSpan.TicksPerMinute)) / TimeSpan.TicksPerMinute))
-            Case "s" : Return CLng(Math.Floor((Trunc(y, TimeSpan.TicksPerSecond) - Trunc(x, TimeSpan.TicksPerSecond)) / TimeSpan.TicksPerSecond))
-            Case Else : Return CLng((y - x).TotalMilliseconds)
+            Case Else : Return CLng(Math.Floor((Trunc(y, TimeSpan.TicksPerMinute) - Trunc(x, TimeSpan.TicksPerMinute)) / TimeSpan.TicksPerMinute))
         End Select
     End Function
 
@@ -425,15 +406,8 @@ Public Module TsqlValues
         Select Case PartOf(part)
             Case "d" : Return CLng(dt.Day)
             Case "m" : Return CLng(dt.Month)
-            Case "y" : Return CLng(dt.Year)
-            Case "h" : Return CLng(dt.Hour)
             Case "n" : Return CLng(dt.Minute)
-            Case "s" : Return CLng(dt.Second)
-            Case "ms" : Return CLng(dt.Millisecond)
             Case "dw" : Return CLng(CInt(dt.DayOfWeek) + 1)
-            Case "dy" : Return CLng(dt.DayOfYear)
-            Case "q" : Return CLng((dt.Month - 1) \ 3 + 1)
-            Case "wk" : Return CLng((dt.DayOfYear + CInt(New Date(dt.Year, 1, 1).DayOfWeek) - 1) \ 7 + 1)
         End Select
         Return DBNull.Value
     End Function

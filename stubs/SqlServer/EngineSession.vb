@@ -20,12 +20,9 @@ Public Class EngineSession
     Private ReadOnly GlobalTemps As New List(Of String)
 
     Friend LastRowCount As Long
-    Friend LastError As Integer
-    Friend TranCount As Integer
     Friend FetchStatus As Integer = -1
     Friend LastIdentity As Long?
     Friend RowCountLimit As Integer
-    Friend NoCount As Boolean
 
     Public ReadOnly Property Spid As Integer
         Get
@@ -50,7 +47,7 @@ Public Class EngineSession
         If spid <> 0 Then Raw("PRAGMA journal_mode = WAL")
         Raw("CREATE TABLE IF NOT EXISTS main.__tsql_objects (id INTEGER PRIMARY KEY AUTOINCREMENT, name TEXT COLLATE NOCASE, type TEXT, tbl TEXT COLLATE NOCASE, body TEXT)")
         Raw("ATTACH DATABASE " & Translator.Lit(Path.Combine(engine.DataFolder, "tempdb.db")) & " AS tempdb")
-        Raw("CREATE TEMP VIEW sysobjects AS SELECT name AS name, rowid AS id, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS xtype, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS type, 1 AS uid FROM main.sqlite_master WHERE type IN ('table','view') AND substr(name,1,7) <> 'sqlite_' AND name <> '__tsql_objects' " &
+        Raw("CREATE TEMP VIEW sysobjects AS SELECT name AS name, rowid AS id, 'U' AS xtype, 'U' AS type, 1 AS uid FROM main.sqlite_master WHERE type = 'table' AND substr(name,1,7) <> 'sqlite_' AND name <> '__tsql_objects' " &
             "UNION ALL SELECT name, id + 1000000, type, type, 1 FROM main.__tsql_objects")
         Raw("CREATE TEMP VIEW syscolumns AS SELECT p.name AS name, m.rowid AS id, p.type AS xtype, p.cid + 1 AS colid FROM main.sqlite_master m JOIN pragma_table_info(m.name, 'main') p WHERE m.type = 'table'")
         Raw("CREATE TEMP VIEW sysindexes AS SELECT CASE WHEN instr(i.name,'$') > 0 THEN substr(i.name, instr(i.name,'$') + 1) ELSE i.name END AS name, m.rowid AS id FROM main.sqlite_master i JOIN main.sqlite_master m ON m.name = i.tbl_name AND m.type = 'table' WHERE i.type = 'index' AND substr(i.name,1,17) <> 'sqlite_autoindex_'")
@@ -105,11 +102,6 @@ Public Class EngineSession
     Public Sub Reset()
         SyncLock Engine.ExecLock
             Try
-                If TranCount > 0 Then Raw("ROLLBACK")
-            Catch
-            End Try
-            TranCount = 0
-            Try
                 Dim temps As New List(Of String)
                 Using cmd = Cn.CreateCommand()
                     cmd.CommandText = "SELECT name FROM temp.sqlite_master WHERE type = 'table' AND substr(name,1,1) = '#'"
@@ -124,17 +116,12 @@ Public Class EngineSession
             Catch
             End Try
             RowCountLimit = 0
-            NoCount = False
             LastIdentity = Nothing
         End SyncLock
     End Sub
 
     Public Sub Close()
         SyncLock Engine.ExecLock
-            Try
-                If TranCount > 0 Then Raw("ROLLBACK")
-            Catch
-            End Try
             For Each t In GlobalTemps
                 Try
                     Raw("DROP TABLE IF EXISTS tempdb." & Translator.Q(t))
@@ -286,7 +273,6 @@ Public Class EngineSession
     ' ---------- errors ----------
 
     Private Sub AddError(number As Integer, message As String, severity As Integer, fr As Frame)
-        LastError = number
         Out.Add(New ErrorItem With {.Number = number, .Message = message, .Severity = severity, .Procedure = If(fr IsNot Nothing, fr.ProcName, "")})
     End Sub
 
@@ -376,7 +362,6 @@ Public Class EngineSession
     Private Function ExecStmt(st As TSqlStatement, fr As Frame) As Flow
         Try
             Dim f = ExecInner(st, fr)
-            If Not (TypeOf st Is IfStatement OrElse TypeOf st Is BeginEndBlockStatement OrElse TypeOf st Is WhileStatement OrElse TypeOf st Is RaiseErrorStatement OrElse TypeOf st Is ExecuteStatement) Then LastError = 0
             Return f
         Catch ex As BatchAbortException
             Throw
@@ -454,29 +439,13 @@ Public Class EngineSession
             Case TypeOf st Is PrintStatement, TypeOf st Is UseStatement,
                  TypeOf st Is SetIdentityInsertStatement, TypeOf st Is SetCommandStatement,
                  TypeOf st Is AlterTableAlterColumnStatement
-            Case TypeOf st Is PredicateSetStatement
-                Dim s = DirectCast(st, PredicateSetStatement)
-                If (s.Options And SetOptions.NoCount) = SetOptions.NoCount Then NoCount = s.IsOn
             Case TypeOf st Is SetRowCountStatement
                 Dim t As TType
                 RowCountLimit = CInt(ToLong(Eval(DirectCast(st, SetRowCountStatement).NumberRows, fr, t)))
             Case TypeOf st Is SetOnOffStatement
-            Case TypeOf st Is BeginTransactionStatement
-                If TranCount = 0 Then Raw("BEGIN IMMEDIATE")
-                TranCount += 1
-            Case TypeOf st Is CommitTransactionStatement
-                If TranCount = 0 Then Throw New TsqlException(3902, "The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.")
-                TranCount -= 1
-                If TranCount = 0 Then Raw("COMMIT")
-            Case TypeOf st Is RollbackTransactionStatement
-                If TriggerStack.Count > 0 Then
-                    ' The trigger goes on to its end; then the statement is undone and the batch stops.
-                    TriggerRolledBack = True
-                    Return Flow.Normal
-                End If
-                If TranCount = 0 Then Throw New TsqlException(3903, "The ROLLBACK TRANSACTION request has no corresponding BEGIN TRANSACTION.")
-                Raw("ROLLBACK")
-                TranCount = 0
+            Case TypeOf st Is RollbackTransactionStatement AndAlso TriggerStack.Count > 0
+                ' The trigger goes on to its end; then the statement is undone and the batch stops.
+                TriggerRolledBack = True
             Case TypeOf st Is ExecuteStatement : ExecExecute(DirectCast(st, ExecuteStatement), fr)
             Case TypeOf st Is DeclareCursorStatement
                 Dim s = DirectCast(st, DeclareCursorStatement)
@@ -555,28 +524,17 @@ Public Class EngineSession
                     End If
                     Engine.InvalidateSchema()
                 Next
-            Case TypeOf st Is ProcedureStatementBody : StoreObject(DirectCast(st, ProcedureStatementBody), "P", DirectCast(st, ProcedureStatementBody).ProcedureReference.Name.BaseIdentifier.Value, Nothing, TypeOf st Is AlterProcedureStatement)
-            Case TypeOf st Is FunctionStatementBody : StoreObject(DirectCast(st, FunctionStatementBody), "FN", DirectCast(st, FunctionStatementBody).Name.BaseIdentifier.Value, Nothing, TypeOf st Is AlterFunctionStatement)
-            Case TypeOf st Is TriggerStatementBody
+            Case TypeOf st Is CreateProcedureStatement : StoreObject(DirectCast(st, ProcedureStatementBody), "P", DirectCast(st, ProcedureStatementBody).ProcedureReference.Name.BaseIdentifier.Value, Nothing)
+            Case TypeOf st Is CreateFunctionStatement : StoreObject(DirectCast(st, FunctionStatementBody), "FN", DirectCast(st, FunctionStatementBody).Name.BaseIdentifier.Value, Nothing)
+            Case TypeOf st Is CreateTriggerStatement
                 Dim s = DirectCast(st, TriggerStatementBody)
-                StoreObject(s, "TR", s.Name.BaseIdentifier.Value, s.TriggerObject.Name.BaseIdentifier.Value, TypeOf st Is AlterTriggerStatement)
+                StoreObject(s, "TR", s.Name.BaseIdentifier.Value, s.TriggerObject.Name.BaseIdentifier.Value)
             Case TypeOf st Is DropProcedureStatement
                 For Each so In DirectCast(st, DropProcedureStatement).Objects : DropObject(so.BaseIdentifier.Value, "P", True) : Next
             Case TypeOf st Is DropFunctionStatement
                 For Each so In DirectCast(st, DropFunctionStatement).Objects : DropObject(so.BaseIdentifier.Value, "FN", True) : Next
             Case TypeOf st Is DropTriggerStatement
                 For Each so In DirectCast(st, DropTriggerStatement).Objects : DropObject(so.BaseIdentifier.Value, "TR", True) : Next
-            Case TypeOf st Is DropViewStatement
-                For Each so In DirectCast(st, DropViewStatement).Objects
-                    Raw("DROP VIEW " & Translator.Q(so.BaseIdentifier.Value))
-                Next
-                Engine.InvalidateSchema()
-            Case TypeOf st Is CreateViewStatement
-                Dim s = DirectCast(st, CreateViewStatement)
-                Dim tr As New Translator(Me, fr)
-                Dim types As New List(Of TType), names As New List(Of String)
-                Raw("CREATE VIEW " & Translator.Q(s.SchemaObjectName.BaseIdentifier.Value) & " AS " & tr.Query(s.SelectStatement.QueryExpression, types, names, False))
-                Engine.InvalidateSchema()
             Case Else
                 ' Other SET options (TEXTSIZE, DATEFIRST, ...) change nothing here.
                 If st.GetType().Name.StartsWith("Set") Then Return Flow.Normal
@@ -652,7 +610,6 @@ Public Class EngineSession
             End While
             msg = sb.ToString()
         End If
-        LastError = number
         Out.Add(New ErrorItem With {.Number = number, .Severity = sev, .State = Math.Max(state, 0), .Message = msg, .Procedure = fr.ProcName})
     End Sub
 
@@ -759,7 +716,7 @@ Public Class EngineSession
 
     Private Sub AddCount(n As Long, fr As Frame)
         If fr.Kind = FrameKind.Func OrElse fr.Kind = FrameKind.Trigger OrElse TriggerStack.Count > 0 Then Return
-        Out.Add(New RowCount With {.Count = If(NoCount, -1, CInt(n))})
+        Out.Add(New RowCount With {.Count = CInt(n)})
     End Sub
 
     ' ---------- INSERT / UPDATE / DELETE ----------
@@ -797,20 +754,16 @@ Public Class EngineSession
         Dim src As String
         If TypeOf spec.InsertSource Is ValuesInsertSource Then
             Dim vs = DirectCast(spec.InsertSource, ValuesInsertSource)
-            If vs.IsDefaultValues Then
-                src = "DEFAULT VALUES" : colSql = ""
-            Else
-                Dim rowsSql As New List(Of String)
-                For Each rv In vs.RowValues
-                    If rv.ColumnValues.Count <> cols.Count Then Throw New TsqlException(110, "There are fewer columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement.", 15)
-                    Dim vals As New List(Of String)
-                    For i = 0 To cols.Count - 1
-                        vals.Add(tr.ValueFor(rv.ColumnValues(i), cols(i)))
-                    Next
-                    rowsSql.Add("(" & String.Join(", ", vals) & ")")
+            Dim rowsSql As New List(Of String)
+            For Each rv In vs.RowValues
+                If rv.ColumnValues.Count <> cols.Count Then Throw New TsqlException(110, "There are fewer columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement.", 15)
+                Dim vals As New List(Of String)
+                For i = 0 To cols.Count - 1
+                    vals.Add(tr.ValueFor(rv.ColumnValues(i), cols(i)))
                 Next
-                src = "VALUES " & String.Join(", ", rowsSql)
-            End If
+                rowsSql.Add("(" & String.Join(", ", vals) & ")")
+            Next
+            src = "VALUES " & String.Join(", ", rowsSql)
         ElseIf TypeOf spec.InsertSource Is SelectInsertSource Then
             Dim types As New List(Of TType), names As New List(Of String)
             tr.InsertTargets = cols
@@ -820,7 +773,7 @@ Public Class EngineSession
             Throw New TsqlException(50000, "INSERT ... EXEC is not supported by the stand-in")
         End If
         Dim sql = "INSERT INTO " & tn.Sql & " " & colSql & " " & src
-        RunDml(tn, "INSERT", sql, tr.Params, Nothing, Nothing, info, fr)
+        RunDml(tn, "INSERT", sql, tr.Params, Nothing, info, fr)
     End Sub
 
     Private Sub ExecUpdate(s As UpdateStatement, fr As Frame)
@@ -832,7 +785,6 @@ Public Class EngineSession
         Dim tn = DmlTarget(targetRef, refs, tr, al)
         Dim info = RequireTable(tn)
         Dim setCols As New List(Of String), setVals As New List(Of String)
-        Dim updated As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Dim fromSql As String = Nothing
         If refs IsNot Nothing Then
             fromSql = tr.FromScope(refs)
@@ -858,7 +810,6 @@ Public Class EngineSession
             End If
             setCols.Add(Translator.Q(col.Name))
             setVals.Add(v)
-            updated.Add(col.Name)
         Next
         Dim where = If(spec.WhereClause IsNot Nothing AndAlso spec.WhereClause.SearchCondition IsNot Nothing, " WHERE " & tr.Bool(spec.WhereClause.SearchCondition), "")
         tr.EndScope()
@@ -873,7 +824,7 @@ Public Class EngineSession
             sql = "UPDATE " & tn.Sql & " AS __t SET " & sets & " FROM (" & inner & ") AS __u WHERE __t.rowid = __u.__rid"
             rowidSql = "SELECT __rid FROM (" & inner & ")"
         End If
-        RunDml(tn, "UPDATE", sql, tr.Params, rowidSql, updated, info, fr)
+        RunDml(tn, "UPDATE", sql, tr.Params, rowidSql, info, fr)
     End Sub
 
     ' The table an UPDATE or DELETE writes; al gets the alias it has in the statement's FROM clause,
@@ -919,11 +870,11 @@ Public Class EngineSession
         Else
             sql = "DELETE FROM " & tn.Sql & " WHERE rowid IN (" & rowidSql & ")"
         End If
-        RunDml(tn, "DELETE", sql, tr.Params, rowidSql, Nothing, info, fr)
+        RunDml(tn, "DELETE", sql, tr.Params, rowidSql, info, fr)
     End Sub
 
     ' Runs an INSERT/UPDATE/DELETE, firing the table's triggers with Inserted/Deleted.
-    Private Sub RunDml(tn As TableName, kind As String, sql As String, params As Dictionary(Of String, Object), rowidSql As String, updated As HashSet(Of String), info As TableInfo, fr As Frame)
+    Private Sub RunDml(tn As TableName, kind As String, sql As String, params As Dictionary(Of String, Object), rowidSql As String, info As TableInfo, fr As Frame)
         Dim triggers As New List(Of DbObject)
         If tn.Schema = "main" Then
             For Each t In Engine.TriggersFor(_db, tn.Name)
@@ -969,7 +920,7 @@ Public Class EngineSession
             AddCount(n, fr)
             For Each t In triggers
                 Dim tf As New Frame With {.Kind = FrameKind.Trigger, .ProcName = t.Name,
-                    .Trigger = New TriggerCtx With {.Table = tn, .InsertedName = ins, .DeletedName = del, .UpdatedColumns = If(kind = "INSERT", Nothing, updated)}}
+                    .Trigger = New TriggerCtx With {.Table = tn, .InsertedName = ins, .DeletedName = del}}
                 TriggerStack.Add(t.Name)
                 Try
                     LastRowCount = n
@@ -987,7 +938,6 @@ Public Class EngineSession
             Raw("ROLLBACK TO " & sp)
             Raw("RELEASE " & sp)
             If TriggerStack.Count > 0 Then Throw
-            If TranCount > 0 Then Raw("ROLLBACK") : TranCount = 0
             TriggerRolledBack = False
             Throw New BatchAbortException(3609, "The transaction ended in the trigger. The batch has been aborted.")
         Catch ex As Exception
@@ -1116,12 +1066,11 @@ Public Class EngineSession
         Engine.InvalidateSchema()
     End Sub
 
-    Private Sub StoreObject(body As TSqlStatement, type As String, name As String, table As String, isAlter As Boolean)
+    Private Sub StoreObject(body As TSqlStatement, type As String, name As String, table As String)
         Dim text = body.ScriptTokenStream.Skip(body.FirstTokenIndex).Take(body.LastTokenIndex - body.FirstTokenIndex + 1).Select(Function(tk) tk.Text)
         Dim sql = String.Concat(text)
         Dim existing = Engine.GetObject(_db, name, Nothing)
-        If existing IsNot Nothing AndAlso Not isAlter Then Throw New TsqlException(2714, "There is already an object named '" & name & "' in the database.")
-        If isAlter AndAlso existing Is Nothing Then Throw New TsqlException(208, "Invalid object name '" & name & "'.")
+        If existing IsNot Nothing Then Throw New TsqlException(2714, "There is already an object named '" & name & "' in the database.")
         Dim p As New Dictionary(Of String, Object) From {{"@n", name}, {"@t", type}, {"@b", sql}, {"@tb", If(CObj(table), DBNull.Value)}}
         NonQuery("DELETE FROM main.__tsql_objects WHERE name = @n", p)
         NonQuery("INSERT INTO main.__tsql_objects (name, type, tbl, body) VALUES (@n, @t, @tb, @b)", p)
@@ -1206,11 +1155,10 @@ Public Class EngineSession
         Next
         pf.ReturnValue = 0L
         ' SET options made inside a procedure end with it.
-        Dim savedNoCount = NoCount, savedRowCount = RowCountLimit
+        Dim savedRowCount = RowCountLimit
         Try
             ExecList(body.StatementList.Statements, pf)
         Finally
-            NoCount = savedNoCount
             RowCountLimit = savedRowCount
         End Try
         For Each o In outputs

@@ -298,18 +298,10 @@ Friend Class Translator
         Select Case name.ToUpperInvariant()
             Case "@@ROWCOUNT" : Return Ses.LastRowCount.ToString()
             Case "@@SPID" : Return Ses.Spid.ToString()
-            Case "@@ERROR" : Return Ses.LastError.ToString()
-            Case "@@TRANCOUNT" : Return Ses.TranCount.ToString()
             Case "@@FETCH_STATUS" : Return Ses.FetchStatus.ToString()
             Case "@@IDENTITY"
                 t = TType.Money
                 Return If(Ses.LastIdentity.HasValue, Ses.LastIdentity.Value.ToString(), "NULL")
-            Case "@@VERSION"
-                t = TType.Text
-                Return Lit("Microsoft SQL Server 2019 (stand-in on SQLite)")
-            Case "@@DATEFIRST" : Return "7"
-            Case "@@SERVERNAME", "@@SERVICENAME" : t = TType.Text : Return "'SQLSERVER'"
-            Case "@@NESTLEVEL" : Return "0"
         End Select
         Throw Fail("Unsupported global variable " & name)
     End Function
@@ -580,17 +572,8 @@ Friend Class Translator
                 Case BooleanComparisonType.LessThanOrEqualTo : op = "<="
                 Case Else : op = "<>"
             End Select
-            If p.SubqueryComparisonPredicateType = SubqueryComparisonPredicateType.None Then
-                Return Compare(a, ta, op, "(" & sq & ")", If(types.Count > 0, types(0), TType.Unknown))
-            End If
-            Dim isAll = p.SubqueryComparisonPredicateType = SubqueryComparisonPredicateType.All
-            If op = "=" AndAlso Not isAll Then Return "(" & a & " IN (" & sq & "))"
-            If op = "<>" AndAlso isAll Then Return "(" & a & " NOT IN (" & sq & "))"
-            Throw Fail("Unsupported ANY/ALL comparison")
-        ElseIf TypeOf e Is UpdateCall Then
-            Dim col = DirectCast(e, UpdateCall).Identifier.Value
-            If Fr.Trigger Is Nothing Then Return "0"
-            Return If(Fr.Trigger.UpdatedColumns Is Nothing OrElse Fr.Trigger.UpdatedColumns.Contains(col), "1", "0")
+            If p.SubqueryComparisonPredicateType <> SubqueryComparisonPredicateType.None Then Throw Fail("Unsupported ANY/ALL comparison")
+            Return Compare(a, ta, op, "(" & sq & ")", If(types.Count > 0, types(0), TType.Unknown))
         End If
         Throw Fail("Unsupported condition: " & e.GetType().Name)
     End Function
@@ -620,14 +603,10 @@ Friend Class Translator
             Dim kind As String
             Select Case j.QualifiedJoinType
                 Case QualifiedJoinType.LeftOuter : kind = " LEFT JOIN "
-                Case QualifiedJoinType.RightOuter : kind = " RIGHT JOIN "
-                Case QualifiedJoinType.FullOuter : kind = " FULL JOIN "
-                Case Else : kind = " JOIN "
+                Case QualifiedJoinType.Inner : kind = " JOIN "
+                Case Else : Throw Fail("Unsupported join")
             End Select
             Return a & kind & b & " ON " & Bool(j.SearchCondition)
-        ElseIf TypeOf r Is UnqualifiedJoin Then
-            Dim j = DirectCast(r, UnqualifiedJoin)
-            Return TableRef(j.FirstTableReference) & " CROSS JOIN " & TableRef(j.SecondTableReference)
         ElseIf TypeOf r Is JoinParenthesisTableReference Then
             Return "(" & TableRef(DirectCast(r, JoinParenthesisTableReference).Join) & ")"
         ElseIf TypeOf r Is QueryDerivedTable Then
@@ -782,7 +761,7 @@ Friend Class Translator
                 Next
                 sb.Append(" GROUP BY ").Append(String.Join(", ", g))
             End If
-            If s.HavingClause IsNot Nothing Then sb.Append(" HAVING ").Append(Bool(s.HavingClause.SearchCondition))
+            If s.HavingClause IsNot Nothing Then Throw Fail("Unsupported HAVING")
             If s.OrderByClause IsNot Nothing Then
                 ' ORDER BY may name the select list's aliases.
                 Dim al As New ScopeEntry With {.AliasName = "", .Cols = New Dictionary(Of String, TType)(StringComparer.OrdinalIgnoreCase)}

@@ -26,10 +26,10 @@ Public Class ResultSet
     Public Rows As New List(Of Object())   ' DBNull.Value stands for NULL
 End Class
 
-' A statement that returns no rows: DONE, with the count when Count >= 0.
+' A statement that returns no rows: DONE with the count.
 Public Class RowCount
     Inherits BatchItem
-    Public Count As Integer = -1
+    Public Count As Integer
 End Class
 
 ' An ERROR token (the client raises SqlException); the batch may go on after it.

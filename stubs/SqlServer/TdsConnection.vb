@@ -70,7 +70,6 @@ Public Class TdsConnection
             pwd(i) = CByte(((b << 4) Or (b >> 4)) And &HFF)
         Next
         Dim database = field(68)
-        If database = "" Then database = "SALAO"
 
         Dim w As New TdsWriter()
         If Not user.Equals(_user, StringComparison.OrdinalIgnoreCase) OrElse Encoding.Unicode.GetString(pwd) <> _password Then
@@ -271,7 +270,7 @@ Public Class TdsConnection
             Return True
         Else
             Dim count = CType(item, RowCount).Count
-            WriteDone(w, token, more Or If(count >= 0, DoneCount, 0), Math.Max(count, 0))
+            WriteDone(w, token, more Or DoneCount, count)
             Return False
         End If
     End Function
