@@ -1,5 +1,5 @@
-' Stand-in for the AjaxControlToolkit controls the pages declare. Extenders keep the settings the
-' markup gives them and render nothing; TabContainer and TabPanel render their content;
+' Stand-in for the AjaxControlToolkit controls the pages declare, with only the members the markup
+' sets (TargetControlID). Extenders render nothing; TabContainer and TabPanel render their content;
 ' ToolkitScriptManager is a plain ScriptManager.
 Imports System.ComponentModel
 Imports System.Web.UI
@@ -18,20 +18,14 @@ Namespace Global.AjaxControlToolkit
 
     Public Class MaskedEditExtender
         Inherits ExtenderControlBase
-        Public Property Mask As String
-        Public Property MaskType As String
     End Class
 
     Public Class CalendarExtender
         Inherits ExtenderControlBase
-        Public Property Format As String
-        Public Property PopupButtonID As String
     End Class
 
     Public Class PopupControlExtender
         Inherits ExtenderControlBase
-        Public Property PopupControlID As String
-        Public Property Position As String
     End Class
 
     Public Class ToolkitScriptManager
@@ -50,8 +44,6 @@ Namespace Global.AjaxControlToolkit
             End Get
         End Property
 
-        Public Property ActiveTabIndex As Integer
-
         Protected Overrides Sub CreateChildControls()
             For Each vTab As TabPanel In mTabs
                 Controls.Add(vTab)
@@ -67,7 +59,6 @@ Namespace Global.AjaxControlToolkit
     <ParseChildren(True), PersistChildren(False)>
     Public Class TabPanel
         Inherits WebControl
-        Public Property HeaderText As String
 
         <PersistenceMode(PersistenceMode.InnerProperty), TemplateInstance(TemplateInstance.Single), Browsable(False)>
         Public Property ContentTemplate As ITemplate

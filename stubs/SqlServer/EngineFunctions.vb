@@ -366,7 +366,6 @@ Public Module TsqlValues
     Private Function PartOf(p As String) As String
         Select Case p.ToLowerInvariant().Trim("'"c)
             Case "d", "day" : Return "d"
-            Case "m" : Return "m"
             Case "mi" : Return "n"
             Case "dw" : Return "dw"
             Case Else : Throw New TsqlException(155, "'" & p & "' is not a recognized datepart option.")
@@ -380,7 +379,6 @@ Public Module TsqlValues
         Dim i = CInt(Math.Truncate(k))
         Select Case PartOf(part)
             Case "d", "dw" : dt = dt.AddDays(i)
-            Case "m" : dt = dt.AddMonths(i)
             Case "n" : dt = dt.AddMinutes(i)
         End Select
         Return DateToIso(dt)
@@ -391,7 +389,6 @@ Public Module TsqlValues
         Dim x = CDate(IsoToDate(a)), y = CDate(IsoToDate(b))
         Select Case PartOf(part)
             Case "d", "dw" : Return CLng((y.Date - x.Date).TotalDays)
-            Case "m" : Return CLng((y.Year - x.Year) * 12 + y.Month - x.Month)
             Case Else : Return CLng(Math.Floor((Trunc(y, TimeSpan.TicksPerMinute) - Trunc(x, TimeSpan.TicksPerMinute)) / TimeSpan.TicksPerMinute))
         End Select
     End Function
@@ -405,7 +402,6 @@ Public Module TsqlValues
         Dim dt = CDate(IsoToDate(d))
         Select Case PartOf(part)
             Case "d" : Return CLng(dt.Day)
-            Case "m" : Return CLng(dt.Month)
             Case "n" : Return CLng(dt.Minute)
             Case "dw" : Return CLng(CInt(dt.DayOfWeek) + 1)
         End Select

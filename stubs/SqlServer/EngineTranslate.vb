@@ -412,8 +412,6 @@ Friend Class Translator
                 t = TType.Int : Return "t_datediff(" & DatePartArg(ps(0)) & "," & DateArg(ps(1)) & "," & DateArg(ps(2)) & ")"
             Case "DATEPART"
                 t = TType.Int : Return "t_datepart(" & DatePartArg(ps(0)) & "," & DateArg(ps(1)) & ")"
-            Case "DAY" : t = TType.Int : Return "t_datepart('d'," & DateArg(ps(0)) & ")"
-            Case "MONTH" : t = TType.Int : Return "t_datepart('m'," & DateArg(ps(0)) & ")"
             Case "SUBSTRING" : t = TType.Text : Return "t_substring(" & a(0) & "," & a(1) & "," & a(2) & ")"
             Case "RIGHT" : t = TType.Text : Return "t_right(" & a(0) & "," & a(1) & ")"
             Case "LEN" : t = TType.Int : Return "t_len(" & a(0) & ")"
