@@ -7,14 +7,17 @@ Imports System.Xml.Linq
 ' The data is made through the service pages as the screens make it; each test works on its own
 ' professional and on a Saturday of its own in 2031 (the salon's Saturday hours are set by the tests).
 Friend Module AgendaCalls
-    ' A professional (FLAGPROF P, two attendances an hour: 30-minute slots) working Saturdays
-    ' 09:00-18:00, made with the staff screen's save; returns the code.
-    Friend Function NewProf(ByVal vMaster As Browser, ByVal vAbrev As String, ByVal vNome As String, Optional ByVal vSenha As String = "") As String
-        Dim vUser = vMaster.Tab("USU_Grava", "txtCodigo", "", "txtAbrev", vAbrev, "txtNome", vNome, "cboTipoProf", "P", "cboQtdAte", "2",
-                        "txtSenha", vSenha, "chkHabWeb", "1", "txtHorIni1_7", "09:00", "txtHorFim1_7", "18:00").Element("user")
-        Assert.Equal(vAbrev, vUser.Element("nome").Value)
+    ' Staff saved with the staff screen's save (servtabela USU_Grava): the abbreviation, the name and
+    ' the given fields (txtCodigo for one already saved); returns the code.
+    Friend Function NewStaff(ByVal vMaster As Browser, ByVal vAbrev As String, ByVal vNome As String, ByVal ParamArray vFields As String()) As String
+        Dim vUser = vMaster.Tab("USU_Grava", {"txtAbrev", vAbrev, "txtNome", vNome}.Concat(vFields).ToArray()).Element("user")
+        Assert.StartsWith(vAbrev, vUser.Element("nome").Value) ' with [her team] when on another's team
         Return vUser.Element("codigo").Value
     End Function
+
+    ' The agenda's professional (FLAGPROF P, two attendances an hour: 30-minute slots), working
+    ' Saturdays 09:00-18:00.
+    Friend ReadOnly SaturdayProf As String() = {"cboTipoProf", "P", "cboQtdAte", "2", "chkHabWeb", "1", "txtHorIni1_7", "09:00", "txtHorFim1_7", "18:00"}
 
     ' The company screen's save with what it shows, the salon open Saturdays 08:00-20:00 and the
     ' given settings changed.
@@ -86,7 +89,7 @@ Public Class AgendaTests
     <Fact>
     Public Sub DayOpensWithProfessionalsSalonHoursAndDaysOff()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGINICIA", "Iris Campos")
+        Dim vProf = NewStaff(vMaster, "AGINICIA", "Iris Campos", SaturdayProf)
         SaveCompany(vMaster)
         vMaster.Cmd("AGE_GravaHoraEsp", "vHorEsp_CodProf", vProf, "vHorEsp_Data", "20310104", "cbotipoHoraEsp", "S", "txtMotivoEsp", "Congresso")
 
@@ -104,7 +107,7 @@ Public Class AgendaTests
     <Fact>
     Public Sub DayListsBookingsAndBlockedPeriods()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGLISTA", "Lia Torres")
+        Dim vProf = NewStaff(vMaster, "AGLISTA", "Lia Torres", SaturdayProf)
         Book(vMaster, vProf, "20310111", "1000", "Beatriz Lima", "2", "011", "987654321", vObs:="corte")
         Block(vMaster, vProf, "20310111", "14:00", "15:30", "Medico")
 
@@ -121,7 +124,7 @@ Public Class AgendaTests
     <Fact>
     Public Sub FreeSlotsSkipBookedOnesWithinTheProfessionalsHours()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGLIVRE", "Rita Luz")
+        Dim vProf = NewStaff(vMaster, "AGLIVRE", "Rita Luz", SaturdayProf)
         SaveCompany(vMaster)
         Book(vMaster, vProf, "20310118", "1000", "Caio Prado", "2")
 
@@ -135,7 +138,7 @@ Public Class AgendaTests
     <Fact>
     Public Sub HourCheckGivesTheFitInMinuteOrTheNextFreeHour()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGHORA", "Vera Sol")
+        Dim vProf = NewStaff(vMaster, "AGHORA", "Vera Sol", SaturdayProf)
         SaveCompany(vMaster)
         Book(vMaster, vProf, "20310125", "1000", "Davi Reis")
 
@@ -153,7 +156,7 @@ Public Class AgendaTests
     <Fact>
     Public Sub HourCheckAlertsWhenNoFitInIsLeftOrPastClosing()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGLIMITE", "Zeca Dias")
+        Dim vProf = NewStaff(vMaster, "AGLIMITE", "Zeca Dias", SaturdayProf)
         SaveCompany(vMaster)
         Book(vMaster, vProf, "20310201", "1000", "Ana Melo")
         Book(vMaster, vProf, "20310201", "1029", "Bia Melo")
@@ -165,7 +168,7 @@ Public Class AgendaTests
     <Fact>
     Public Sub BookingAndBlockAreShownForEditing()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGMOSTRA", "Olga Reis")
+        Dim vProf = NewStaff(vMaster, "AGMOSTRA", "Olga Reis", SaturdayProf)
         Dim vAge = Book(vMaster, vProf, "20310208", "1000", "Caio Mendes", "2", "011", "33334444", vObs:="barba").Element("AgeCliente")
         Dim vFolga = Block(vMaster, vProf, "20310208", "14:00", "15:00", "Banco").Element("AgeCliente")
 
@@ -179,7 +182,7 @@ Public Class AgendaTests
     <Fact>
     Public Sub BookingANewNameMakesAProvisionalClientAndEditsKeepTheRecord()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGGRAVA", "Ivo Lins")
+        Dim vProf = NewStaff(vMaster, "AGGRAVA", "Ivo Lins", SaturdayProf)
         Dim vAge = Book(vMaster, vProf, "20310215", "1000", "Davi Rocha").Element("AgeCliente")
         Assert.Equal("A", vAge.Element("Tipo").Value)
         Dim vCodCli = vAge.Element("CodCli").Value
@@ -201,7 +204,7 @@ Public Class AgendaTests
     <Fact>
     Public Sub BookingOrBlockOnATakenTimeIsRefused()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGCHOQUE", "Ema Cruz")
+        Dim vProf = NewStaff(vMaster, "AGCHOQUE", "Ema Cruz", SaturdayProf)
         Book(vMaster, vProf, "20310222", "1000", "Gabi Lopes")
         Assert.Equal("Ja tem agendamento neste horario", Msg(Book(vMaster, vProf, "20310222", "1000", "", vTipo:="S")))
         Block(vMaster, vProf, "20310222", "14:00", "15:30", "Curso")
@@ -211,7 +214,7 @@ Public Class AgendaTests
     <Fact>
     Public Sub BookingAndBlockAreDeleted()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGEXCLUI", "Ugo Sena")
+        Dim vProf = NewStaff(vMaster, "AGEXCLUI", "Ugo Sena", SaturdayProf)
         Dim vAge = Book(vMaster, vProf, "20310301", "1000", "Hugo Alves").Element("AgeCliente")
         Dim vFolga = Block(vMaster, vProf, "20310301", "14:00", "15:00", "Dentista").Element("AgeCliente")
 
@@ -223,7 +226,7 @@ Public Class AgendaTests
     <Fact>
     Public Sub BookingWithAnOpenComandaIsNotDeleted()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGABERTA", "Rui Paz")
+        Dim vProf = NewStaff(vMaster, "AGABERTA", "Rui Paz", SaturdayProf)
         Dim vAge = Book(vMaster, vProf, "20310308", "1000", "Ines Prado").Element("AgeCliente")
         Dim vComanda = OpenComanda(vMaster, vAge, "Ines Prado", "08/03/2031")
 
@@ -236,7 +239,7 @@ Public Class AgendaTests
     <Fact>
     Public Sub SpecialHoursAndDayOffAreSavedAndShown()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGESPEC", "Leo Maia")
+        Dim vProf = NewStaff(vMaster, "AGESPEC", "Leo Maia", SaturdayProf)
         vMaster.Cmd("AGE_GravaHoraEsp", "vHorEsp_CodProf", vProf, "vHorEsp_Data", "20310315", "cbotipoHoraEsp", "H",
             "txtHoraIni1", "07:00", "txtHoraFim1", "12:00", "txtHoraIni2", "13:00", "txtHoraFim2", "21:00")
         Dim vEsp = vMaster.Cmd("AGE_MostraHoraEsp", "CodProf", vProf, "Data", "20310315")
@@ -252,14 +255,14 @@ Public Class AgendaTests
     <Fact>
     Public Sub ProfessionalsNameIsGiven()
         Dim vMaster = mSite.Master()
-        Dim vProf = NewProf(vMaster, "AGNOME", "Nora Prado")
+        Dim vProf = NewStaff(vMaster, "AGNOME", "Nora Prado", SaturdayProf)
         Dim vNome = vMaster.Cmd("AGE_PegaNomeProf", "CodProf", vProf)
         Assert.Equal({"AGNOME", "Nora Prado"}, {vNome.Element("NomFuncAbr").Value, vNome.Element("NomFunc").Value})
     End Sub
 
     ' A client whose phone (011) 8765-xxxx the comanda's first save filed for the agenda.
     Private Function ClientWithPhone(ByVal vMaster As Browser, ByVal vAbrev As String, ByVal vData As String, ByVal vNome As String, ByVal vTel As String) As String
-        Dim vProf = NewProf(vMaster, vAbrev, vNome & " Prof")
+        Dim vProf = NewStaff(vMaster, vAbrev, vNome & " Prof", SaturdayProf)
         Dim vAge = Book(vMaster, vProf, vData, "1000", vNome, "1", "011", vTel).Element("AgeCliente")
         OpenComanda(vMaster, vAge, vNome, vData.Substring(6, 2) & "/" & vData.Substring(4, 2) & "/" & vData.Substring(0, 4))
         Return vAge.Element("CodCli").Value
@@ -295,9 +298,9 @@ Public Class TermProfTests
         SyncLock mLock
             If mServ IsNot Nothing Then Return
             Dim vMaster = vSite.Master()
-            mProf = NewProf(vMaster, "TPLIA", "Lia Moura", "lia7")
-            mAss1 = vMaster.Tab("USU_Grava", "txtCodigo", "", "txtAbrev", "TPBIA", "txtNome", "Bia Assis", "cboTipoProf", "A", "chkHabWeb", "0").Element("user").Element("codigo").Value
-            mAss2 = vMaster.Tab("USU_Grava", "txtCodigo", "", "txtAbrev", "TPCAIO", "txtNome", "Caio Assis", "cboTipoProf", "A", "chkHabWeb", "0").Element("user").Element("codigo").Value
+            mProf = NewStaff(vMaster, "TPLIA", "Lia Moura", SaturdayProf.Concat({"txtSenha", "lia7"}).ToArray())
+            mAss1 = NewStaff(vMaster, "TPBIA", "Bia Assis", "cboTipoProf", "A", "chkHabWeb", "0")
+            mAss2 = NewStaff(vMaster, "TPCAIO", "Caio Assis", "cboTipoProf", "A", "chkHabWeb", "0")
             vMaster.Tab("TAB_GravaGrupo", "SeqReg", "", "txtCodGrupo", "T7", "txtDescGrupo", "Escova", "txtOrdGrupo", "70")
             mServ = vMaster.Tab("SER_Grava", "SeqReg", "", "cboGrupo", "T7", "cboGrupo_text", "Escova", "txtEspecifica", "Escova longa",
                         "txtResumido", "Escova", "txtPreco", "50", "txtVlrMax", "80", "txtVlrMin", "40").Element("servico").Element("item_servico").Element("codigo").Value

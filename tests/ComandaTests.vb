@@ -29,8 +29,8 @@ Public Class Caixa
         Return Cmd("CLI_Grava", "txtCod", "", "txtNomCli", vNome).Element("CodCli").Value
     End Function
 
-    ' A new comanda for the client, the professional as seller (first save); returns its code.
-    Public Function NovaComanda(ByVal vCodCli As String, ByVal vNome As String, ByVal vProf As String) As String
+    ' A new comanda for the client, the professional (-1: none) as seller (first save); returns its code.
+    Public Function NovaComanda(ByVal vCodCli As String, ByVal vNome As String, Optional ByVal vProf As String = "-1") As String
         Return Cmd("DPI_GravaElradex001", "CodElradex", "", "txtCod", vCodCli, "txtNomCli", vNome, "cboProf", vProf).Element("sayCodElradex").Value
     End Function
 
@@ -71,11 +71,11 @@ End Class
 
 ' What the tests sell, made once per site through the configuration screens' saves: two service
 ' groups and a package group, a professional with two assistants of her team and a second
-' professional, a product, a price table, a parking hour and a credit card paid in up to three
-' instalments. Nothing writes package contents (HICADSRVPAC): the salon's DBA defines them in
-' SQL, as this does.
+' professional, a product, a price table, a parking hour, a credit card paid in up to three
+' instalments, a debit card and a deposit account. Nothing writes package contents (HICADSRVPAC):
+' the salon's DBA defines them in SQL, as this does.
 Public Class CatalogoComanda
-    Public Corte, Escova, Manicure, Pacote, Prof, Prof2, Assist1, Assist2, TabPreco, Cartao As String
+    Public Corte, Escova, Manicure, Pacote, Prof, Prof2, Assist1, Assist2, TabPreco, Cartao, Debito, Conta As String
     Public Const Produto As String = "760001", Hora As String = "13:37", SenhaProf As String = "c6ana"
 
     Private Shared ReadOnly mLock As New Object
@@ -98,11 +98,11 @@ Public Class CatalogoComanda
         Manicure = NovoServico(vCx, "C7", "Manicure C7", "20")
         Pacote = NovoServico(vCx, "C8", "Pacote 3 escovas", "75")
 
-        Prof = NovoFunc(vCx, "", "C6ANA", "P", "", "SERV_C6", "1", "SERV_C7", "1")
-        NovoFunc(vCx, Prof, "C6ANA", "P", Prof, "txtSenha", SenhaProf, "chkHabWeb", "1") ' her own team
-        Assist1 = NovoFunc(vCx, "", "C6BIA", "A", Prof)
-        Assist2 = NovoFunc(vCx, "", "C6CAU", "A", Prof)
-        Prof2 = NovoFunc(vCx, "", "C6DEB", "P", "")
+        Prof = NewStaff(vCx.Browser, "C6ANA", "C6ANA", "cboTipoProf", "P", "cboQtdAte", "4", "SERV_C6", "1", "SERV_C7", "1")
+        NewStaff(vCx.Browser, "C6ANA", "C6ANA", "txtCodigo", Prof, "cboTipoProf", "P", "cboQtdAte", "4", "cboEquipe", Prof, "txtSenha", SenhaProf, "chkHabWeb", "1") ' her own team
+        Assist1 = NewStaff(vCx.Browser, "C6BIA", "C6BIA", "cboTipoProf", "A", "cboEquipe", Prof)
+        Assist2 = NewStaff(vCx.Browser, "C6CAU", "C6CAU", "cboTipoProf", "A", "cboEquipe", Prof)
+        Prof2 = NewStaff(vCx.Browser, "C6DEB", "C6DEB", "cboTipoProf", "P")
 
         vCx.Tab("PRO_Grava", "CodPrd", "", "txtCodPrd", Produto, "getDescricao", "Creme C6", "GetUN", "UN", "getPreco_Vend", "12.35",
                 "txtCodInterno", "", "chkInterno", "0", "txtCodFam", "", "txtQtdDec", "0", "txtPerICMS", "0", "txtPerIPI", "0",
@@ -111,6 +111,8 @@ Public Class CatalogoComanda
         vCx.Tab("TAB_Grava", "Tabela", "HIESTAC", "SeqReg", "", "HORA", Hora, "VALOR", "8")
         Cartao = vCx.Tab("TAB_GravaCartao", "Tabela", "TabCartao", "SeqReg", "", "txtDesCartao", "C6 Visa", "txtTxAdm", "0",
                          "txtTxAdmPre", "0", "cboCodCtaDep", "0", "cboQtdPar", "3").Element("SeqReg").Value
+        Debito = vCx.Tab("TAB_GravaCartao", "Tabela", "TabCartEle", "SeqReg", "", "txtDesCartao", "C6 Elo", "txtTxAdm", "0", "cboCodCtaDep", "0").Element("SeqReg").Value
+        Conta = vCx.Tab("TAB_Grava", "Tabela", "FinCtaBanco", "SeqReg", "", "CodBanco", "341", "CodAge", "61", "CodCta", "6161", "DesCta", "C6 Conta").Element("SeqReg").Value
 
         Dim vServer = Regex.Match(File.ReadAllText(Path.Combine(vSite.SiteDir, "web.config")), "key=""ServerName"" value=""([^""]*)""").Groups(1).Value
         Using vDb As New SqlConnection("Server=" & vServer & ";Database=SALAO;User ID=salao;Password=Salao2026;Encrypt=False;Pooling=False")
@@ -126,12 +128,6 @@ Public Class CatalogoComanda
     Private Shared Function NovoServico(ByVal vCx As Caixa, ByVal vGrupo As String, ByVal vNome As String, ByVal vPreco As String) As String
         Return vCx.Tab("SER_Grava", "SeqReg", "", "cboGrupo", vGrupo, "cboGrupo_text", vGrupo, "txtEspecifica", vNome, "txtResumido", vNome,
                        "txtPreco", vPreco, "txtVlrMax", "0", "txtVlrMin", "0", "txtVlrEstac", "0").Descendants("codigo").First().Value
-    End Function
-
-    Private Shared Function NovoFunc(ByVal vCx As Caixa, ByVal vCodigo As String, ByVal vAbrev As String, ByVal vTipo As String, ByVal vEquipe As String,
-                                     ByVal ParamArray vMais As String()) As String
-        Return vCx.Tab("USU_Grava", {"txtCodigo", vCodigo, "txtAbrev", vAbrev, "txtNome", vAbrev, "cboTipoProf", vTipo, "cboQtdAte", "4",
-                       "txtComiss", "40", "cboEquipe", vEquipe, "cboCargo", ""}.Concat(vMais).ToArray()).Descendants("codigo").First().Value
     End Function
 End Class
 
@@ -170,9 +166,9 @@ Public Class ComandaTests
         Assert.Contains("value=""" & mCat.TabPreco & """>C6 VIP", Lista(vPage, "cboTabPreco"))
         Assert.Contains("value=""" & mCat.Prof & """>C6ANA", Lista(vPage, "cboProf"))
         Assert.Contains(">" & CatalogoComanda.Hora & "<", Lista(vPage, "cboESTAC"))
-        Assert.Contains(">Conta Principal<", Lista(vPage, "cboCtaDep0"))
+        Assert.Contains("value=""" & mCat.Conta & """>C6 Conta", Lista(vPage, "cboCtaDep0"))
         Assert.Contains("value=""" & mCat.Cartao & """>C6 Visa", Lista(vPage, "cboOperadora0"))
-        Assert.Contains(">Cartao de Debito<", Lista(vPage, "cboOperVista0"))
+        Assert.Contains("value=""" & mCat.Debito & """>C6 Elo", Lista(vPage, "cboOperVista0"))
         Assert.NotEmpty(vCx.UserID)
     End Sub
 
@@ -254,6 +250,11 @@ Public Class ComandaTests
         vItem = vCx.Servico(vCod2, vCli, mCat.Escova, mCat.Prof, "25")
         Assert.Equal("2", V(vItem, "Flapacote"))
         Assert.Equal("0,00", V(vItem, "txtTotalServ")) ' already paid in the package
+        ' her packages: the sessions left (001), and the one used with the comanda it was used on (002)
+        Dim vPacotes = vCx.Cmd("CLI_ListaPacote", "txtCod", vCli).Elements("pac_cliente").ToList()
+        Assert.Equal({"001", mCat.Escova, "Pacote Escovas", "2", "75,00", ""}, {"TIPO", "SERV", "ESPECIFICA", "QTDE", "VALOR_TOT", "CODBAI"}.Select(Function(n) vPacotes(0).Element(n).Value))
+        Assert.Equal({"002", mCat.Escova, vCod2}, {"TIPO", "SERV", "CODBAI"}.Select(Function(n) vPacotes(1).Element(n).Value))
+        Assert.Equal("1", V(vCx.Cmd("CLI_MostraTela", "txtCod", vCli), "FlaTemPac"))
 
         Dim vErro = vCx.Cmd("DPI_ExcluiItem", "CodElradex", vCod, "CodServ", mCat.Pacote)
         Assert.Contains("Este pacote nao pode ser removido", V(vErro, "msgerr"))
@@ -389,7 +390,7 @@ Public Class ComandaTests
         ' 90.35 + 10.01 tip: cash 20.36, debit 20, credit 60 in three instalments
         Dim vPagto = {"txtPrecoTotal", "90.35", "txtPrecoSubTotal", "90.35", "txtVlrPago", "100.36", "txtCaixinha", "10.01", "txtTotalEstac", "8",
                       vRateio(0).Element("CODIGO").Value, "5", vRateio(1).Element("CODIGO").Value, "5.01", "txtVlrDinCheque", "20.36",
-                      "txtVlrCartaoDeb", "20", "cboOperVista0", "1", "VlrPagCartaoDeb0", "20",
+                      "txtVlrCartaoDeb", "20", "cboOperVista0", mCat.Debito, "VlrPagCartaoDeb0", "20",
                       "txtVlrCartao", "60", "cboOperadora0", mCat.Cartao, "cboParcela0", "3", "VlrPagCartao0", "60"}
         Assert.Contains("nao tem autorizacao de fazer o recebimento", V(vProf.Paga(vCod, vCli, vPagto), "msgerr"))
         Assert.Equal("Valor do pagamento invalido", V(vCx.Paga(vCod, vCli, vPagto.Concat({"txtVlrPago", "80"}).ToArray()), "msgerr"))
@@ -437,7 +438,7 @@ Public Class ComandaTests
 
         ' cash 30, deposit 20, two cheques of 15 and 20 on the client's tab
         Assert.Equal("0", V(vCx.Paga(vPagadora, vCli, "ChkDemAdi_" & vOutra, "1", "txtPrecoTotal", "100", "txtPrecoSubTotal", "100", "txtVlrPago", "100",
-                                     "txtVlrDinCheque", "30", "txtVlrDeposito", "20", "cboCtaDep0", "1", "txtVlrPendura", "20", "txtVlrCheque", "30", "cboParChq", "1",
+                                     "txtVlrDinCheque", "30", "txtVlrDeposito", "20", "cboCtaDep0", mCat.Conta, "txtVlrPendura", "20", "txtVlrCheque", "30", "cboParChq", "1",
                                      "txtVlrParChq0", "15", "GetBanco0", "341", "GetNO_CHEQUE0", "1001", "txtData0", "15/01/2027",
                                      "txtVlrParChq1", "15", "GetBanco1", "341", "GetNO_CHEQUE1", "1002", "txtData1", "15/02/2027"), "erro"))
         Dim vPaga = vCx.Cmd("DPI_MostraTelaElradex", "CodElradex", vPagadora)

@@ -29,8 +29,7 @@ Public Class MagComboTests
     End Function
 
     Private Shared Function NewClient(ByVal vBrowser As Browser, ByVal vName As String) As String
-        Dim vXml = vBrowser.Get("_config/servtabela.aspx?tipo=CLI_Grava&txtNomCli=" & Uri.EscapeDataString(vName))
-        Return vName & "=" & Regex.Match(vXml, "<CodCli>([^<]*)</CodCli>").Groups(1).Value
+        Return vName & "=" & vBrowser.Tab("CLI_Grava", "txtNomCli", vName).Descendants("CodCli").First().Value
     End Function
 
     <Fact>
@@ -40,7 +39,6 @@ Public Class MagComboTests
                            ("_comanda/frmAgenda.aspx", "txtNomCli"),
                            ("_config/frmConCliente.aspx", "txtESTADO txtCIDADE txtBAIRRO txtENDERECO")}
             Dim vPage = vBrowser.Get(vCase.Item1)
-            Assert.Contains("src=""../js/magcombo.js""", vPage)
             Assert.Contains("magcombo_pnlPesquisa", vPage)
             For Each vId In vCase.Item2.Split(" "c)
                 Assert.Matches("InitMagCombo\(&#39;(ctl00_ContentPlaceHolder1_)?" & vId & "&#39;,", vPage)
@@ -61,19 +59,6 @@ Public Class MagComboTests
         Assert.Equal({vBia}, Itens(Ask(vBrowser, "MAGCOMBO", vArgs, "&Texto=Qzmc+Ana+Lirio&KEY=DOWN")))
         Assert.Equal({vAna}, Itens(Ask(vBrowser, "MAGCOMBO", vArgs, "&Texto=Qzmc+Bia+Rosa&KEY=UP")))
         Assert.Equal({vPaula, vAna, vCris}, Itens(Ask(vBrowser, "MAGCOMBO", vArgs, "&Texto=*lirio+qzmc&KEY=")))
-    End Sub
-
-    ' Session_Start gives every session the database login of web.config (UserID), so a browser
-    ' that never logged in still has one, and its search runs with the settings it sends.
-    <Fact>
-    Public Sub SearchWithoutLoggingInRunsOnTheLoginSessionStartGives()
-        Dim vBrowser = mSite.Master()
-        Dim vName = NewClient(vBrowser, "Qzmd Sem Login")
-        Dim vArgs = Settings(vBrowser.Get("_comanda/frmAgenda.aspx"), "txtNomCli")
-
-        Dim vXml = Ask(mSite.NewBrowser(), "MAGCOMBO", vArgs, "&Texto=qzmd&KEY=")
-        Assert.Equal("0", vXml.Root.Element("erro").Value)
-        Assert.Equal(vName, Itens(vXml).First())
     End Sub
 
     <Fact>

@@ -11,18 +11,12 @@ Public Class MenuSessionTests
         mSite = vSite
     End Sub
 
-    ' GET servcomanda.aspx?tipo=... and parse the XML it answers.
-    Private Shared Function Svc(ByVal vBrowser As Browser, ByVal vQuery As String) As XElement
-        Return XDocument.Parse(vBrowser.Get("_comanda/servcomanda.aspx?tipo=" & vQuery)).Root
-    End Function
-
     ' Operator T5OPER (password oper5): a professional with the rights CMD (1000) and LIS (7000)
     ' only, discounts up to 10% on services and 5% on products; made once through the staff endpoint.
     Private Sub Operador()
         If mOperador Then Return
-        Dim vAnswer = XDocument.Parse(mSite.Master().Get("_config/servtabela.aspx?tipo=USU_Grava&txtCodigo=&txtAbrev=T5OPER&txtNome=Operador&txtSenha=oper5" &
-            "&cboTipoProf=P&chkHabWeb=1&txtPerDesSer=10&txtPerDesPro=5&HABI_1000=1&HABI_7000=1")).Root
-        Assert.Equal("T5OPER", vAnswer.Element("user").Element("nome").Value)
+        NewStaff(mSite.Master(), "T5OPER", "Operador", "txtSenha", "oper5", "cboTipoProf", "P", "chkHabWeb", "1", "txtPerDesSer", "10", "txtPerDesPro", "5",
+                 "HABI_1000", "1", "HABI_7000", "1")
         mOperador = True
     End Sub
 
@@ -57,7 +51,7 @@ Public Class MenuSessionTests
     Public Sub SignInSwitchesTheOperator()
         Operador()
         Dim vBrowser = mSite.Master()
-        Dim vXml = Svc(vBrowser, "SEG_Login&GetUsuario=T5OPER&GetSenha=oper5&Modo=0")
+        Dim vXml = vBrowser.Cmd("SEG_Login", "GetUsuario", "T5OPER", "GetSenha", "oper5", "Modo", "0")
         Assert.Equal("0", vXml.Element("erro").Value)
         Assert.Equal("T5oper", vXml.Element("gsNomUsuCxa").Value)
         Assert.Equal(10D, CDec(Val(vXml.Element("gMaxDesCxa").Value)))
@@ -71,7 +65,7 @@ Public Class MenuSessionTests
     <Fact>
     Public Sub SignInWithAWrongPasswordIsRefused()
         Dim vBrowser = mSite.Master()
-        Dim vXml = Svc(vBrowser, "SEG_Login&GetUsuario=001&GetSenha=errada&Modo=0")
+        Dim vXml = vBrowser.Cmd("SEG_Login", "GetUsuario", "001", "GetSenha", "errada", "Modo", "0")
         Assert.Equal("1", vXml.Element("erro").Value)
         Assert.Equal("Senha Invalida", vXml.Element("msgerr").Value)
         Assert.Contains("<span id=""UserID"">Master</span>", vBrowser.Get("frmMenu.aspx"))
@@ -81,26 +75,26 @@ Public Class MenuSessionTests
     Public Sub DiscountNeedsASupervisorWithinHisLimitAndTheDiscountRight()
         Operador()
         Dim vBrowser = mSite.Master()
-        Dim vOper = Svc(vBrowser, "SEG_Login&GetUsuario=T5OPER&GetSenha=oper5&Modo=3&PerDesc=8").Element("gCodFunVal").Value
-        Dim vXml = Svc(vBrowser, "SEG_Login&GetUsuario=T5OPER&GetSenha=oper5&Modo=4&PerDesc=6")
+        Dim vOper = vBrowser.Cmd("SEG_Login", "GetUsuario", "T5OPER", "GetSenha", "oper5", "Modo", "3", "PerDesc", "8").Element("gCodFunVal").Value
+        Dim vXml = vBrowser.Cmd("SEG_Login", "GetUsuario", "T5OPER", "GetSenha", "oper5", "Modo", "4", "PerDesc", "6")
         Assert.Equal("Desconto acima do permitido para este usuario [5,00%]", vXml.Element("msgerr").Value)
-        vXml = Svc(vBrowser, "SEG_PegaHabSalao&UserID=" & vOper)
+        vXml = vBrowser.Cmd("SEG_PegaHabSalao", "UserID", vOper)
         Assert.Equal("1", vXml.Element("erro").Value)
         Assert.Equal("Usuario sem permissao para dar desconto", vXml.Element("msgerr").Value)
-        Dim vMaster = Svc(vBrowser, "SEG_Login&GetUsuario=MASTER&GetSenha=master&Modo=4&PerDesc=0").Element("gCodFunVal").Value
-        Assert.Equal("0", Svc(vBrowser, "SEG_PegaHabSalao&UserID=" & vMaster).Element("erro").Value)
+        Dim vMaster = vBrowser.Cmd("SEG_Login", "GetUsuario", "MASTER", "GetSenha", "master", "Modo", "4", "PerDesc", "0").Element("gCodFunVal").Value
+        Assert.Equal("0", vBrowser.Cmd("SEG_PegaHabSalao", "UserID", vMaster).Element("erro").Value)
     End Sub
 
     <Fact>
     Public Sub KeepAliveAnswersWhileSignedIn()
-        Assert.Equal("<xmldata><erro>0</erro></xmldata>", Svc(mSite.Master(), "SESSION_OK").ToString(SaveOptions.DisableFormatting))
+        Assert.Equal("<xmldata><erro>0</erro></xmldata>", mSite.Master().Cmd("SESSION_OK").ToString(SaveOptions.DisableFormatting))
     End Sub
 
     <Fact>
     Public Sub SignOffEndsTheOperatorsSession()
         Dim vBrowser = mSite.Master()
-        Assert.Equal("0", Svc(vBrowser, "SEG_Logoff").Element("erro").Value)
-        Assert.Equal("9", Svc(vBrowser, "SESSION_OK").Element("erro").Value)
+        Assert.Equal("0", vBrowser.Cmd("SEG_Logoff").Element("erro").Value)
+        Assert.Equal("9", vBrowser.Cmd("SESSION_OK").Element("erro").Value)
         vBrowser.Get("frmMenu.aspx")
         Assert.Equal("/default.aspx", vBrowser.LastUrl.AbsolutePath)
     End Sub
@@ -108,7 +102,7 @@ Public Class MenuSessionTests
     <Fact>
     Public Sub WithoutASessionEveryTipoSendsToTheErrorPage()
         Dim vBrowser = mSite.NewBrowser()
-        Dim vXml = Svc(vBrowser, "DPI_AlteraData&Data=05/03/2024")
+        Dim vXml = vBrowser.Cmd("DPI_AlteraData", "Data", "05/03/2024")
         Assert.Equal("9", vXml.Element("erro").Value)
         Dim vHref = New Uri(vXml.Element("href").Value)
         Assert.Equal("/_erro/frmErro.aspx", vHref.AbsolutePath)
@@ -120,16 +114,16 @@ Public Class MenuSessionTests
     <Fact>
     Public Sub ChangingTheWorkingDateChangesTheComandasDate()
         Dim vBrowser = mSite.Master()
-        Assert.Equal("0", Svc(vBrowser, "DPI_AlteraData&Data=05/03/2024").Element("erro").Value)
-        Assert.Equal("05/03/2024", Svc(vBrowser, "DPI_ListaComanda&Modo=1").Element("DataAtual").Value)
+        Assert.Equal("0", vBrowser.Cmd("DPI_AlteraData", "Data", "05/03/2024").Element("erro").Value)
+        Assert.Equal("05/03/2024", vBrowser.Cmd("DPI_ListaComanda", "Modo", "1").Element("DataAtual").Value)
     End Sub
 
     <Fact>
     Public Sub ABadWorkingDateIsRefused()
         Dim vBrowser = mSite.Master()
-        Dim vXml = Svc(vBrowser, "DPI_AlteraData&Data=31/02/2024")
+        Dim vXml = vBrowser.Cmd("DPI_AlteraData", "Data", "31/02/2024")
         Assert.Equal("1", vXml.Element("erro").Value)
         Assert.Equal("Data Invalida", vXml.Element("msgerr").Value)
-        Assert.Equal(Format(Now, "dd/MM/yyyy"), Svc(vBrowser, "DPI_ListaComanda&Modo=1").Element("DataAtual").Value)
+        Assert.Equal(Format(Now, "dd/MM/yyyy"), vBrowser.Cmd("DPI_ListaComanda", "Modo", "1").Element("DataAtual").Value)
     End Sub
 End Class

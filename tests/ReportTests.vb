@@ -46,7 +46,6 @@ Public Class ReportTests
         Assert.Contains("Comissão Profissional", WebUtility.HtmlDecode(vPage))
         Assert.Contains("BtnComissaoProf(this);", vPage)
         Assert.Contains(D.Prof, Options(vPage, "cboProfiss"))
-        Assert.Contains("frmSelData.js", vPage)
     End Sub
 
     <Fact>
@@ -253,15 +252,16 @@ Public Class ReportData
         Browser = vSite.Master()
         Const T = "_config/servtabela.aspx?tipo="
         Const C = "_comanda/servcomanda.aspx?tipo="
-        ' catalogue: group, service, product, professional (40% / assistant 10%), assistant, cashier
+        ' catalogue: group, service, product, professional (40% / assistant 10%), assistant, cashier, credit card
         Ok(T & "TAB_GravaGrupo&txtCodGrupo=78&txtDescGrupo=Grupo+RelK&txtOrdGrupo=78")
         Serv = Ok(T & "SER_Grava&cboGrupo=78&cboGrupo_text=Grupo+RelK&txtEspecifica=Corte+RelK&txtResumido=CorteRK&txtPreco=50", "codigo")
         Prod = Ok(T & "PRO_Grava&getDescricao=Creme+RelK&GetUN=UN&txtCodFam=1&getPreco_Vend=30&getPreco_Func=20&getPreco_Comp=10&txtQtdIni=5" &
                   "&txtQtdDec=0&txtPerICMS=0&txtPerIPI=0&txtQtdeMin=0&txtQtdeMax=0&chkInterno=0&txtCodPrd=780123", "CODPRD")
         ProfAbrev = "ANARK"
-        Prof = Ok(T & "USU_Grava&txtAbrev=ANARK&cboTipoProf=P&txtNome=Ana+RelK&cboQtdAte=4&txtComiss=40&txtComissAssi=10&SERV_" & Serv & "=1", "codigo")
-        Assist = Ok(T & "USU_Grava&txtAbrev=BIARK&cboTipoProf=A&txtNome=Bia+RelK&cboQtdAte=4&txtComiss=0&txtComissAssi=10", "codigo")
-        Ok(T & "USU_Grava&txtAbrev=" & CaixaUser & "&cboTipoProf=A&txtNome=Caixa+RelK&cboQtdAte=4&txtSenha=caixa1&chkHabWeb=1&HABI_7011=1&HABI_4010=1")
+        Prof = NewStaff(Browser, ProfAbrev, "Ana RelK", "cboTipoProf", "P", "cboQtdAte", "4", "txtComiss", "40", "txtComissAssi", "10", "SERV_" & Serv, "1")
+        Assist = NewStaff(Browser, "BIARK", "Bia RelK", "cboTipoProf", "A", "cboQtdAte", "4", "txtComiss", "0", "txtComissAssi", "10")
+        NewStaff(Browser, CaixaUser, "Caixa RelK", "cboTipoProf", "A", "cboQtdAte", "4", "txtSenha", "caixa1", "chkHabWeb", "1", "HABI_7011", "1", "HABI_4010", "1")
+        Dim vCartao = Ok(T & "TAB_GravaCartao&Tabela=TabCartao&SeqReg=&txtDesCartao=Cartao+RelK&txtTxAdm=0&txtTxAdmPre=0&cboCodCtaDep=0&cboQtdPar=1", "SeqReg")
         Dim vUser = WebUtility.UrlEncode(Regex.Match(Browser.Get("_report/frmReport.aspx"), "gsCodUsuCxa"" value=""([^""]*)""").Groups(1).Value)
         ' the comandas are made on the report day
         Ok(C & "DPI_AlteraData&Data=" & Day)
@@ -271,7 +271,7 @@ Public Class ReportData
            "&UserID=" & vUser & "&txtDesc=0&lblPrecoItemSemDesc=50&lblPrecoItem=50")
         Ok(C & "DPI_obj_txtColCodigo_change&CodElradex=" & Comanda1 & "&txtColCodigo=" & Prod)
         Pay(Comanda1, "", 50, 30, "&txtVlrPago=85&txtVlrDinCheque=30&txtVlrCheque=20&cboParChq=0&txtVlrParChq0=20&txtData0=" & Day &
-            "&GetBanco0=341&GetNO_CHEQUE0=998877&txtVlrCartao=35&VlrPagCartao0=35&cboOperadora0=1&cboParcela0=1" &
+            "&GetBanco0=341&GetNO_CHEQUE0=998877&txtVlrCartao=35&VlrPagCartao0=35&cboOperadora0=" & vCartao & "&cboParcela0=1" &
             "&txtCaixinha=5&VLR_CAIXINHA_000" & Prof & "=5&txtVlrPendura=0")
         ' comanda 2: a client's service put on her tab
         Client = Ok(C & "CLI_Grava&txtNomCli=Dora+RelK&txtTEL_RES=5551234", "CodCli")

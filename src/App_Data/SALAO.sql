@@ -100,17 +100,6 @@ CREATE TABLE SegHabilitacao (
 )
 GO
 
-/* Registration of installations (welcome pages). */
-CREATE TABLE StCliente_SalaoCab (
-    EMail       varchar(255) NULL,
-    SerialKey   varchar(50)  NULL,
-    NomCon      varchar(100) NULL,
-    NumTel      varchar(30)  NULL,
-    DtaAdt      datetime     NULL,
-    DtaAlt      datetime     NULL
-)
-GO
-
 /* ------------------------------------------------------------------
    Salon, staff, services
    ------------------------------------------------------------------ */
@@ -1408,19 +1397,6 @@ INSERT INTO SegHabilCab (Salao, CodUsu, SeqSer) VALUES ('01', '001', 2009)
 INSERT INTO SegHabilCab (Salao, CodUsu, SeqSer) VALUES ('01', '001', 2011)
 GO
 
-/* Lookups the comanda and payment screens list: the "Normal" price class factor, one
-   credit card (mirrored into SysOpCartao by TabCartaoUpd), one debit card with its
-   operator row at CodCart + 100 (TabCartEleUpd, created later by step 100210, does that
-   for new debit cards), and one deposit account. */
+/* The "Normal" price class factor that the comanda and payment screens read. */
 INSERT INTO StPreco (SeqPre, CodPrd, CodFam, FatorMult) VALUES (0, NULL, NULL, 1)
-GO
-INSERT INTO TabCartao (CodCart, DesCart, TaxaAdm) VALUES (1, 'Cartao de Credito', 0)
-INSERT INTO TabCartEle (CodCart, DesCart, TaxaAdm) VALUES (1, 'Cartao de Debito', 0)
-GO
-SET IDENTITY_INSERT SysOpCartao ON
-INSERT INTO SysOpCartao (SeqReg, CodCart, DesCart, CodMoe, TxAdm, TxAdmPre, TipCobTx, TipPrest)
-VALUES (101, 101, 'Cartao de Debito', 'R', 0, 0, 1, 1)
-SET IDENTITY_INSERT SysOpCartao OFF
-GO
-INSERT INTO FinCtaBanco (CodBanco, CodAge, CodCta, DesCta, FlaDesativo) VALUES ('001', '0001', '00001-0', 'Conta Principal', 0)
 GO
