@@ -106,6 +106,15 @@ Public Class frm_setup
         configurationFile.AppSettings.Settings("PathFoto").Value = txtPathFoto.Text
         configurationFile.Save(ConfigurationSaveMode.Modified)
         ConfigurationManager.RefreshSection("appSettings")
+        '---- reinicia o site com os dados gravados ----------------------
+        ' Mono does not restart the site for a web.config it saved itself: restart it, as IIS
+        ' would. The answer goes out only once the host has let this application go, and the
+        ' unload waits until it has gone out, so the next request starts on the saved settings.
+        Dim vLiberado As New Threading.ManualResetEvent(False), vEnviado As New Threading.ManualResetEvent(False)
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Threading.WaitHandle.SignalAndWait(vLiberado, vEnviado, 30000, False)
+        CType(CType(Context, IServiceProvider).GetService(GetType(HttpWorkerRequest)), HttpWorkerRequest).SetEndOfSendNotification(Sub() vEnviado.Set(), Nothing)
+        HttpRuntime.UnloadAppDomain()
+        vLiberado.WaitOne(60000)
         Response.Redirect("../default.aspx")
     End Sub
     '--------------------------------------------------------------------------------------

@@ -40,6 +40,24 @@ Public Class SetupTests
         Assert.Contains("key=""DataBaseName_CEP"" value=""CEP""", vWritten)
         Assert.DoesNotContain("Salao2026", vWritten)
         Assert.Contains("tagPrefix=""ajaxToolkit""", vWritten)
+
+        ' The site restarts on what was saved, as IIS restarts it when web.config changes: the page
+        ' reads the new folder, and a login still works.
+        Assert.Contains("value=""" & vFolder & """ name=""txtPathFoto""", OpenSetup(New Browser(mSite.BaseUrl.Replace("127.0.0.1", "localhost"))))
+        Dim vMaster = mSite.NewBrowser()
+        vMaster.Login("MASTER", "master")
+        Assert.Equal("/frmMenu.aspx", vMaster.LastUrl.AbsolutePath)
+    End Sub
+
+    ' "Compactar" gzips the files of the installation's photo folder C:\SYDEVIK\_foto, which host/start
+    ' gives a place in the FastCGI server's working folder RUN_DIR/win.
+    <Fact>
+    Public Sub CompactarGzipsThePhotoFolder()
+        Dim vFoto = Path.Combine(mSite.Root, "run", "win", "C:", "SYDEVIK", "_foto", "001.PNG")
+        File.WriteAllText(vFoto, "foto")
+        Dim vBrowser = New Browser(mSite.BaseUrl.Replace("127.0.0.1", "localhost"))
+        Dim vAnswer = Post(vBrowser, OpenSetup(vBrowser), "cmdSair0", "Salao2026", "")
+        Assert.True(File.Exists(vFoto & ".gz"), vAnswer)
     End Sub
 
     <Fact>
