@@ -785,18 +785,7 @@ Public Class EngineSession
         Dim tn = DmlTarget(targetRef, refs, tr, al)
         Dim info = RequireTable(tn)
         Dim setCols As New List(Of String), setVals As New List(Of String)
-        Dim fromSql As String = Nothing
-        If refs IsNot Nothing Then
-            fromSql = tr.FromScope(refs)
-            If al Is Nothing Then
-                al = If(targetRef.Alias IsNot Nothing, targetRef.Alias.Value, tn.Original)
-                tr.AddScope(al, tn)
-                fromSql = tn.Sql & " AS " & Translator.Q(al) & ", " & fromSql
-            End If
-        Else
-            al = tn.Original
-            tr.AddScope(al, tn)
-        End If
+        Dim fromSql = DmlScope(targetRef, refs, tn, tr, al)
         For Each sc In spec.SetClauses
             Dim a = TryCast(sc, AssignmentSetClause)
             If a Is Nothing Then Throw New TsqlException(50000, "Unsupported SET clause")
@@ -836,6 +825,24 @@ Public Class EngineSession
         Return tr.ResolveTable(hit.SchemaObject)
     End Function
 
+    ' Puts the target of an UPDATE or DELETE in the translator's scope: under al, its alias in the
+    ' FROM clause, else under its own alias or name. Returns the FROM clause's SQL, with the target
+    ' added when the clause doesn't name it, or Nothing when there is no FROM clause.
+    Private Function DmlScope(targetRef As NamedTableReference, refs As IList(Of TableReference), tn As TableName, tr As Translator, ByRef al As String) As String
+        If refs Is Nothing Then
+            al = tn.Original
+            tr.AddScope(al, tn)
+            Return Nothing
+        End If
+        Dim fromSql = tr.FromScope(refs)
+        If al Is Nothing Then
+            al = If(targetRef.Alias IsNot Nothing, targetRef.Alias.Value, tn.Original)
+            tr.AddScope(al, tn)
+            fromSql = tn.Sql & " AS " & Translator.Q(al) & ", " & fromSql
+        End If
+        Return fromSql
+    End Function
+
     Private Sub ExecDelete(s As DeleteStatement, fr As Frame)
         Dim spec = s.DeleteSpecification
         Dim tr As New Translator(Me, fr)
@@ -844,18 +851,7 @@ Public Class EngineSession
         Dim al As String = Nothing
         Dim tn = DmlTarget(targetRef, refs, tr, al)
         Dim info = RequireTable(tn)
-        Dim fromSql As String = Nothing
-        If refs IsNot Nothing Then
-            fromSql = tr.FromScope(refs)
-            If al Is Nothing Then
-                al = tn.Original
-                tr.AddScope(al, tn)
-                fromSql = tn.Sql & " AS " & Translator.Q(al) & ", " & fromSql
-            End If
-        Else
-            al = tn.Original
-            tr.AddScope(al, tn)
-        End If
+        Dim fromSql = DmlScope(targetRef, refs, tn, tr, al)
         Dim where = If(spec.WhereClause IsNot Nothing AndAlso spec.WhereClause.SearchCondition IsNot Nothing, " WHERE " & tr.Bool(spec.WhereClause.SearchCondition), "")
         tr.EndScope()
         Dim rowidSql As String
