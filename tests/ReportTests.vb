@@ -249,56 +249,51 @@ Public Class ReportData
     Public Serv, Prod, Prof, ProfAbrev, Assist, Client, Comanda1, Comanda2 As String
 
     Public Sub New(ByVal vSite As Site)
-        Browser = vSite.Master()
-        Const T = "_config/servtabela.aspx?tipo="
-        Const C = "_comanda/servcomanda.aspx?tipo="
+        Dim vCx As New Caixa(vSite)
+        Browser = vCx.Browser
         ' catalogue: group, service, product, professional (40% / assistant 10%), assistant, cashier, credit card
-        Ok(T & "TAB_GravaGrupo&txtCodGrupo=78&txtDescGrupo=Grupo+RelK&txtOrdGrupo=78")
-        Serv = Ok(T & "SER_Grava&cboGrupo=78&cboGrupo_text=Grupo+RelK&txtEspecifica=Corte+RelK&txtResumido=CorteRK&txtPreco=50", "codigo")
-        Prod = Ok(T & "PRO_Grava&getDescricao=Creme+RelK&GetUN=UN&txtCodFam=1&getPreco_Vend=30&getPreco_Func=20&getPreco_Comp=10&txtQtdIni=5" &
-                  "&txtQtdDec=0&txtPerICMS=0&txtPerIPI=0&txtQtdeMin=0&txtQtdeMax=0&chkInterno=0&txtCodPrd=780123", "CODPRD")
+        Ok(vCx.Tab("TAB_GravaGrupo", "txtCodGrupo", "78", "txtDescGrupo", "Grupo RelK", "txtOrdGrupo", "78"))
+        Serv = Ok(vCx.Tab("SER_Grava", "cboGrupo", "78", "cboGrupo_text", "Grupo RelK", "txtEspecifica", "Corte RelK", "txtResumido", "CorteRK", "txtPreco", "50"), "codigo")
+        Prod = Ok(vCx.Tab("PRO_Grava", "getDescricao", "Creme RelK", "GetUN", "UN", "txtCodFam", "1", "getPreco_Vend", "30", "getPreco_Func", "20", "getPreco_Comp", "10", "txtQtdIni", "5",
+                          "txtQtdDec", "0", "txtPerICMS", "0", "txtPerIPI", "0", "txtQtdeMin", "0", "txtQtdeMax", "0", "chkInterno", "0", "txtCodPrd", "780123"), "CODPRD")
         ProfAbrev = "ANARK"
         Prof = NewStaff(Browser, ProfAbrev, "Ana RelK", "cboTipoProf", "P", "cboQtdAte", "4", "txtComiss", "40", "txtComissAssi", "10", "SERV_" & Serv, "1")
         Assist = NewStaff(Browser, "BIARK", "Bia RelK", "cboTipoProf", "A", "cboQtdAte", "4", "txtComiss", "0", "txtComissAssi", "10")
         NewStaff(Browser, CaixaUser, "Caixa RelK", "cboTipoProf", "A", "cboQtdAte", "4", "txtSenha", "caixa1", "chkHabWeb", "1", "HABI_7011", "1", "HABI_4010", "1")
-        Dim vCartao = Ok(T & "TAB_GravaCartao&Tabela=TabCartao&SeqReg=&txtDesCartao=Cartao+RelK&txtTxAdm=0&txtTxAdmPre=0&cboCodCtaDep=0&cboQtdPar=1", "SeqReg")
-        Dim vUser = WebUtility.UrlEncode(Regex.Match(Browser.Get("_report/frmReport.aspx"), "gsCodUsuCxa"" value=""([^""]*)""").Groups(1).Value)
+        Dim vCartao = Ok(vCx.Tab("TAB_GravaCartao", "Tabela", "TabCartao", "SeqReg", "", "txtDesCartao", "Cartao RelK", "txtTxAdm", "0", "txtTxAdmPre", "0",
+                                 "cboCodCtaDep", "0", "cboQtdPar", "1"), "SeqReg")
         ' the comandas are made on the report day
-        Ok(C & "DPI_AlteraData&Data=" & Day)
+        Ok(vCx.Cmd("DPI_AlteraData", "Data", Day))
         ' comanda 1: service with the assistant and a product; cash 30, cheque 20, card 35, tip 5
-        Comanda1 = Ok(C & "DPI_GravaElradex001&txtNomCli=Carla+RelK&cboProf=-1", "sayCodElradex")
-        Ok(C & "DPI_GravaItem&CodElradex=" & Comanda1 & "&CBoxTipo=" & Serv & "&CBoxProf=" & Prof & "&CBoxAssi=" & Assist &
-           "&UserID=" & vUser & "&txtDesc=0&lblPrecoItemSemDesc=50&lblPrecoItem=50")
-        Ok(C & "DPI_obj_txtColCodigo_change&CodElradex=" & Comanda1 & "&txtColCodigo=" & Prod)
-        Pay(Comanda1, "", 50, 30, "&txtVlrPago=85&txtVlrDinCheque=30&txtVlrCheque=20&cboParChq=0&txtVlrParChq0=20&txtData0=" & Day &
-            "&GetBanco0=341&GetNO_CHEQUE0=998877&txtVlrCartao=35&VlrPagCartao0=35&cboOperadora0=" & vCartao & "&cboParcela0=1" &
-            "&txtCaixinha=5&VLR_CAIXINHA_000" & Prof & "=5&txtVlrPendura=0")
+        Comanda1 = Ok(vCx.Cmd("DPI_GravaElradex001", "txtNomCli", "Carla RelK", "cboProf", "-1"), "sayCodElradex")
+        Ok(vCx.Cmd("DPI_GravaItem", "CodElradex", Comanda1, "CBoxTipo", Serv, "CBoxProf", Prof, "CBoxAssi", Assist,
+                   "UserID", vCx.UserID, "txtDesc", "0", "lblPrecoItemSemDesc", "50", "lblPrecoItem", "50"))
+        Ok(vCx.Cmd("DPI_obj_txtColCodigo_change", "CodElradex", Comanda1, "txtColCodigo", Prod))
+        Pay(vCx, Comanda1, "", 50, 30, "txtVlrPago", "85", "txtVlrDinCheque", "30", "txtVlrCheque", "20", "cboParChq", "0", "txtVlrParChq0", "20", "txtData0", Day,
+            "GetBanco0", "341", "GetNO_CHEQUE0", "998877", "txtVlrCartao", "35", "VlrPagCartao0", "35", "cboOperadora0", vCartao, "cboParcela0", "1",
+            "txtCaixinha", "5", "VLR_CAIXINHA_000" & Prof, "5")
         ' comanda 2: a client's service put on her tab
-        Client = Ok(C & "CLI_Grava&txtNomCli=Dora+RelK&txtTEL_RES=5551234", "CodCli")
-        Comanda2 = Ok(C & "DPI_GravaElradex001&txtNomCli=Dora+RelK&txtCod=" & Client & "&cboProf=-1", "sayCodElradex")
-        Ok(C & "DPI_GravaItem&CodElradex=" & Comanda2 & "&txtCod=" & Client & "&CBoxTipo=" & Serv & "&CBoxProf=" & Prof & "&CBoxAssi=0" &
-           "&UserID=" & vUser & "&txtDesc=0&lblPrecoItemSemDesc=50&lblPrecoItem=50")
-        Pay(Comanda2, Client, 50, 0, "&txtVlrPago=50&txtVlrPendura=50&txtVlrDinCheque=0&txtVlrCheque=0&cboParChq=0&txtVlrCartao=0&txtCaixinha=0")
+        Client = Ok(vCx.Cmd("CLI_Grava", "txtNomCli", "Dora RelK", "txtTEL_RES", "5551234"), "CodCli")
+        Comanda2 = Ok(vCx.Cmd("DPI_GravaElradex001", "txtNomCli", "Dora RelK", "txtCod", Client, "cboProf", "-1"), "sayCodElradex")
+        Ok(vCx.Cmd("DPI_GravaItem", "CodElradex", Comanda2, "txtCod", Client, "CBoxTipo", Serv, "CBoxProf", Prof, "CBoxAssi", "0",
+                   "UserID", vCx.UserID, "txtDesc", "0", "lblPrecoItemSemDesc", "50", "lblPrecoItem", "50"))
+        Pay(vCx, Comanda2, Client, 50, 0, "txtVlrPago", "50", "txtVlrPendura", "50", "cboParChq", "0")
         ' one unit of the product withdrawn by the professional
-        Dim vSolic = XElement.Parse(Browser.Get(C & "SAI_MostraTela")).Descendants("item_cboSolic").First(Function(x) x.Value = "Ana RelK")
-        Ok(C & "SAI_AdicionaItem&CodSol=" & vSolic.Attribute("id").Value & "&Codigo=" & Prod & "&TipMov=S")
+        Dim vSolic = vCx.Cmd("SAI_MostraTela").Descendants("item_cboSolic").First(Function(x) x.Value = "Ana RelK")
+        Ok(vCx.Cmd("SAI_AdicionaItem", "CodSol", vSolic.Attribute("id").Value, "Codigo", Prod, "TipMov", "S"))
     End Sub
 
     ' Closes the comanda's totals (003) and pays it (004), as the cashier screen does.
-    Private Sub Pay(ByVal vComanda As String, ByVal vClient As String, ByVal vServ As Integer, ByVal vProd As Integer, ByVal vPayment As String)
-        Const C = "_comanda/servcomanda.aspx?tipo="
+    Private Shared Sub Pay(ByVal vCx As Caixa, ByVal vComanda As String, ByVal vClient As String, ByVal vServ As Integer, ByVal vProd As Integer, ByVal ParamArray vPayment As String())
         Dim vTotal = (vServ + vProd).ToString()
-        Ok(C & "DPI_GravaElradex003&CodElradex=" & vComanda & "&txtTotalServ=" & vServ & "&txtTotalProd=" & vProd &
-           "&txtTotalEstac=0&txtTotalPend=0&txtTotalPreVda=0&TxtDescTotal=0&txtVlrPrePago=0&cboESTAC=0" & Regex.Match(vPayment, "&txtVlrPago=\d+").Value)
-        Ok(C & "DPI_GravaElradex004&CodElradex=" & vComanda & "&txtCod=" & vClient & vPayment & "&txtPrecoTotal=" & vTotal & "&txtPrecoSubTotal=" & vTotal &
-           "&txtTotalEstac=0&txtTotalPend=0&txtTotalPreVda=0&txtVlrPrePago=0&txtVlrTroco=0&txtVlrDolar=0&txtVlrDeposito=0&txtVlrCartaoDeb=0&txtCotacao=0")
+        vCx.Totais(vComanda, vServ.ToString(), vProd.ToString(), "0", "0")
+        Ok(vCx.Paga(vComanda, vClient, vPayment.Concat({"txtPrecoTotal", vTotal, "txtPrecoSubTotal", vTotal}).ToArray()))
     End Sub
 
-    ' Calls a service page; it must answer <erro>0</erro>. Returns the named element's text.
-    Private Function Ok(ByVal vUrl As String, Optional ByVal vElement As String = "") As String
-        Dim vXml = Browser.Get(vUrl)
-        Assert.True(vXml.Contains("<erro>0</erro>"), vUrl & " answered " & vXml)
+    ' A service page's answer, which must be <erro>0</erro>; returns the named element's text.
+    Private Shared Function Ok(ByVal vXml As XElement, Optional ByVal vElement As String = "") As String
+        Assert.True(vXml.Element("erro").Value = "0", vXml.ToString())
         If vElement = "" Then Return ""
-        Return Regex.Match(vXml, "<" & vElement & ">([^<]*)</" & vElement & ">").Groups(1).Value
+        Return vXml.Descendants(vElement).First().Value
     End Function
 End Class
