@@ -264,6 +264,14 @@ Partial Public Class servcomanda
 
                     Loop
                 Catch ex As SqlException
+
+                    If oRs IsNot Nothing Then
+                        oRs.Close()
+                    End If
+                    Call POST_SubMostraAlerta(gFunRetHTML(ex.Message), "")
+                    oConn.Close()
+                    Exit Sub
+
                 End Try
 
                 If oRs IsNot Nothing Then
@@ -295,6 +303,7 @@ Partial Public Class servcomanda
         If Val(gParArred) = 0.5 Then
 
             Dim vValorTxt As String
+            vValor = Math.Round(vValor, 2, MidpointRounding.AwayFromZero)
             vValorTxt = Format(vValor, "0.00")
 
             If Val(Mid(vValorTxt, Len(vValorTxt), 1)) >= 7 Then
