@@ -79,32 +79,32 @@ Namespace MagCombo20.AspNet.VB.Controls
             vScript += "'" & Crypt(_vCampoCodigo, gWordCrypt) & "', "
             vScript += "" & IIf(_vNoMatch, "true", "false") & ", "
             vScript += Trim(_vWidthCombo) & ", "
-            vScript += "'" & Trim(_vFormat) & "', "
-            vScript += "'" & Trim(_vHeader) & "', "
+            vScript += "'" & Trim(_vFormat).Replace("\", "\\").Replace("'", "\'") & "', "
+            vScript += "'" & Trim(_vHeader).Replace("\", "\\").Replace("'", "\'") & "', "
             vScript += "'" & Crypt(_vCampoTexto1, gWordCrypt) & "', "
             vScript += Trim(_vWidth1) & ", "
-            vScript += "'" & Trim(_vFormat1) & "', "
-            vScript += "'" & Trim(_vHeader1) & "', "
+            vScript += "'" & Trim(_vFormat1).Replace("\", "\\").Replace("'", "\'") & "', "
+            vScript += "'" & Trim(_vHeader1).Replace("\", "\\").Replace("'", "\'") & "', "
             vScript += "" & Trim(_vAlign1) & ", "
             vScript += "'" & Crypt(_vCampoTexto2, gWordCrypt) & "', "
             vScript += Trim(_vWidth2) & ", "
-            vScript += "'" & Trim(_vFormat2) & "', "
-            vScript += "'" & Trim(_vHeader2) & "', "
+            vScript += "'" & Trim(_vFormat2).Replace("\", "\\").Replace("'", "\'") & "', "
+            vScript += "'" & Trim(_vHeader2).Replace("\", "\\").Replace("'", "\'") & "', "
             vScript += "" & Trim(_vAlign2) & ", "
             vScript += "'" & Crypt(_vCampoTexto3, gWordCrypt) & "', "
             vScript += Trim(_vWidth3) & ", "
-            vScript += "'" & Trim(_vFormat3) & "', "
-            vScript += "'" & Trim(_vHeader3) & "', "
+            vScript += "'" & Trim(_vFormat3).Replace("\", "\\").Replace("'", "\'") & "', "
+            vScript += "'" & Trim(_vHeader3).Replace("\", "\\").Replace("'", "\'") & "', "
             vScript += "" & Trim(_vAlign3) & ", "
             vScript += "'" & Crypt(_vCampoTexto4, gWordCrypt) & "', "
             vScript += Trim(_vWidth4) & ", "
-            vScript += "'" & Trim(_vFormat4) & "', "
-            vScript += "'" & Trim(_vHeader4) & "', "
+            vScript += "'" & Trim(_vFormat4).Replace("\", "\\").Replace("'", "\'") & "', "
+            vScript += "'" & Trim(_vHeader4).Replace("\", "\\").Replace("'", "\'") & "', "
             vScript += "" & Trim(_vAlign4) & ", "
             vScript += "'" & Crypt(_vCampoTexto5, gWordCrypt) & "', "
             vScript += Trim(_vWidth5) & ", "
-            vScript += "'" & Trim(_vFormat5) & "', "
-            vScript += "'" & Trim(_vHeader5) & "', "
+            vScript += "'" & Trim(_vFormat5).Replace("\", "\\").Replace("'", "\'") & "', "
+            vScript += "'" & Trim(_vHeader5).Replace("\", "\\").Replace("'", "\'") & "', "
             vScript += "" & Trim(_vAlign5) & " "
             vScript += ");"
 
@@ -174,11 +174,13 @@ Namespace MagCombo20.AspNet.VB.Controls
                 End If
             End If
             btnlista.Alt = "Pesquisa"
+            If _vReadOnly = False Then
             btnlista.Attributes.Add("onmouseover", "this.src='../img/btn/ScrollDown_sel.png'")
             btnlista.Attributes.Add("onmouseout", "this.src='../img/btn/ScrollDown.png'")
             btnlista.Attributes.Add("onmousedown", "this.src='../img/btn/ScrollDown_click.png'")
             btnlista.Attributes.Add("onmouseup", "this.src='../img/btn/ScrollDown_sel.png'")
             btnlista.Attributes.Add("onclick", vScript & _vOnFocus & ";ShowMagCombo();")
+            End If
             btnlista.Attributes.Add("onBlur", _vOnBlur)
             divcmd.Controls.Add(btnlista)
 
@@ -735,6 +737,7 @@ Namespace MagCombo20.AspNet.VB.Controls
 
 
         Protected Overrides Sub AddAttributesToRender(ByVal writer As HtmlTextWriter)
+            MyBase.AddAttributesToRender(writer)
             MyBase.Controls.Clear()
             vRenderControl()
         End Sub
