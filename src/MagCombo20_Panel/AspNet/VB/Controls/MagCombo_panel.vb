@@ -82,10 +82,11 @@ Namespace MagCombo20_Panel.AspNet.VB.Controls
 
     ''' <summary>
     ''' The child controls are cleared and rebuilt on every render, so anything added to Controls
-    ''' elsewhere is lost. MyBase.AddAttributesToRender is not called, so the outer tag gets none of
-    ''' the WebControl's own attributes.
+    ''' elsewhere is lost. MyBase.AddAttributesToRender is called, so the outer tag keeps the
+    ''' WebControl's own attributes.
     ''' </summary>
     Protected Overrides Sub AddAttributesToRender(ByVal writer As HtmlTextWriter)
+        MyBase.AddAttributesToRender(writer)
         Me.Controls.Clear()
         vRenderControl()
 
