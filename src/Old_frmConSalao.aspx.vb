@@ -19,6 +19,12 @@ Partial Public Class Old_frmConSalao
                     Response.Redirect("/_erro/frmErro.aspx")
                     Exit Sub
                 End If
+                Nomconx.Close()
+            Else
+                Session("Message") = "Usuário sem permissão para fazer esta alteração"
+                Session("NotBack") = 1
+                Response.Redirect("/_erro/frmErro.aspx")
+                Exit Sub
             End If
         End If
         gsCodUsuCxa_tmp.Value = Session("gsUserID")
