@@ -23,6 +23,11 @@ Public Class Old_frmConUsers
                     Response.Redirect("/_erro/frmErro.aspx")
                     Exit Sub
                 End If
+            Else
+                Session("Message") = "Usuário sem permissão para fazer esta alteração"
+                Session("NotBack") = 1
+                Response.Redirect("/_erro/frmErro.aspx")
+                Exit Sub
             End If
         Else
             Session("Message") = "Usuário sem permissão para fazer esta alteração"
@@ -36,9 +41,9 @@ Public Class Old_frmConUsers
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), cnSQL) Then
             If SEG_PegaHabSalao(cnSQL, Session("gsUserID"), "TABFUNSEN") Then
             Else
-                ' Visibility hidden still renders the password panel and keeps its space on the
-                ' page; it only stops it being shown.
-                PnlSenha.Style.Add("visibility", "hidden")
+                ' Setting Visible to False keeps the password panel out of the rendered
+                ' page entirely.
+                PnlSenha.Visible = False
             End If
 
             ' The hidden field carries this permission to the browser as "1" or "0".
