@@ -106,7 +106,7 @@ Partial Public Class servtabela
 
                         ' The discount percentage is derived from the multiplier. FatorMult 0.85
                         ' gives (1 - 0.85) * 100 = 15.00.
-                        xRetorno = xRetorno & "<PercDesc>" & Format((1 - gFunMostra(rs, "FatorMult", 0)) * 100, "0.00") & "</PercDesc>"
+                        xRetorno = xRetorno & "<PercDesc>" & Format((1 - gFunMostra(rs, "FatorMult", 1)) * 100, "0.00") & "</PercDesc>"
 
                         xRetorno = xRetorno & "</item_tipocli>"
                     Loop
@@ -367,7 +367,7 @@ Partial Public Class servtabela
                     vSql = vSql & "   HICADSRV.Codigo "
                 Else
                     vSql = vSql & "ORDER BY "
-                    vSql = vSql & "   HICADSRV.ESPECIFICA "
+                    vSql = vSql & "   HICADSRV.Especifica + HICADSRV.Codigo "
                 End If
 
                 If gSubOpenDynaset(db, vSql, rs) Then
@@ -388,7 +388,7 @@ Partial Public Class servtabela
 
                             xRetorno = xRetorno & "</item_servico>"
                         Else
-                            Dim vRef As String = "MostraTela_servico('" + gFunMostra(rs, "INDICE", "") + "');"
+                            Dim vRef As String = "MostraTela_servico('" + HttpUtility.JavaScriptStringEncode(gFunMostra(rs, "INDICE", "")) + "');"
                             xRetorno = xRetorno & "<ult_item>"
                             xRetorno = xRetorno & HttpUtility.HtmlEncode(vRef)
                             xRetorno = xRetorno & "</ult_item>"
@@ -571,7 +571,7 @@ Partial Public Class servtabela
                             End If
                             xRetorno = xRetorno & "</item_produto>"
                         Else
-                            Dim vRef As String = "MostraTela_produto('" + gFunMostra(rs, "INDICE", "") + "');"
+                            Dim vRef As String = "MostraTela_produto('" + HttpUtility.JavaScriptStringEncode(gFunMostra(rs, "INDICE", "")) + "');"
                             xRetorno = xRetorno & "<ult_item>"
                             xRetorno = xRetorno & HttpUtility.HtmlEncode(vRef)
                             xRetorno = xRetorno & "</ult_item>"
