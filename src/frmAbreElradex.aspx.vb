@@ -117,7 +117,7 @@ Partial Public Class frmAbreElradex
         'FOTO
         If Request.Browser.IsMobileDevice Then
             ' On mobile devices the file input asks for the camera.
-            uploadimage.Accept = "video/*;capture=camera"
+            uploadimage.Accept = "image/*;capture=camera"
         End If
 
         ' The larger of the two limits wins. A parameter of 10 and a session value of 15 gives 15.
