@@ -4,8 +4,8 @@ Public Class frmAgenda
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Runs on every request, postbacks included, so the date field is reset to today in
-    ''' day/month/four-digit-year form each time.
+    ''' Runs on every request, postbacks included; the date field is set to today in
+    ''' day/month/four-digit-year form on the first request only.
     ''' </summary>
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim vConexao As String = ""
@@ -54,7 +54,9 @@ Public Class frmAgenda
         '----------------------------------------------------------------------------
         '--- Inicializa Controles
         '----------------------------------------------------------------------------
-        txtDtaAlt.Text = Format(Now(), "dd/MM/yyyy")
+        If Not IsPostBack Then
+            txtDtaAlt.Text = Format(Now(), "dd/MM/yyyy")
+        End If
         '
     End Sub
 
