@@ -261,7 +261,7 @@ Partial Public Class frmComProdProf_content
                     ' A net quantity of zero shows 0.00 as the unit value instead of dividing by
                     ' zero.
                     If Not vQtde = 0 Then
-                        vTCell.Text = Format(vValorLucr / -vQtde, "#,##0.00")
+                        vTCell.Text = Format(vValorLucr / vQtde, "#,##0.00")
                     Else
                         vTCell.Text = Format(0, "#,##0.00")
                     End If
@@ -269,7 +269,7 @@ Partial Public Class frmComProdProf_content
                     vTRow.Cells.Add(vTCell)
 
                     vTCell = New TableCell
-                    vTCell.Text = Format(-vQtde, "0.00")
+                    vTCell.Text = Format(vQtde, "0.00")
                     vTCell.Style.Add("text-align", "right")
                     vTRow.Cells.Add(vTCell)
 

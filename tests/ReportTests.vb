@@ -176,7 +176,7 @@ Public Class ReportTests
     Public Sub ProductsWithdrawnByProfessionals()
         ' K17: one unit at the professional's price 20
         Dim vText = Text(ReportPage("_report/frmComProdProf_content.aspx?DataDe=" & D.Day & "&DataAte=" & D.Day & "&cboProfiss=" & D.Prof))
-        Assert.Contains("Profissional : Ana RelK Creme RelK -20,00 -1,00 20,00 Total 20,00", vText)
+        Assert.Contains("Profissional : Ana RelK Creme RelK 20,00 1,00 20,00 Total 20,00", vText)
     End Sub
 
     <Fact>
