@@ -416,7 +416,7 @@ Partial Public Class frmComissaoAjud_content
                 ElseIf vModo = 2 Then
                     objCell.ColumnSpan = 7
                 ElseIf vModo = 4 Then
-                    objCell.ColumnSpan = 9
+                    objCell.ColumnSpan = 8
                 End If
                 objCell.Style.Add("text-align", "left")
                 objRow.Cells.Add(objCell)
