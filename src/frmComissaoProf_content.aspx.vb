@@ -506,7 +506,7 @@ Public Class frmComissaoProf_content
                 ElseIf vModo = 2 Then
                     lCell.ColumnSpan = 7
                 ElseIf vModo = 4 Then
-                    lCell.ColumnSpan = 9
+                    lCell.ColumnSpan = 8
                 End If
                 lCell.Style.Add("text-align", "left")
                 lRow.Cells.Add(lCell)
@@ -1014,11 +1014,12 @@ Public Class frmComissaoProf_content
         SQLTemp &= "   ##ApuraTotalServ.CodFunc, "
         SQLTemp &= "   ##ApuraTotalServ.SERV,   "
         SQLTemp &= "   HICDFUNC.NOME "
-        ' Rows are sorted by salon and then professional name, which is what the loop breaks on.
-        ' Two professionals with the same name in one salon end up in a single table.
+        ' Rows are sorted by salon, professional name and then professional code, so each
+        ' professional's rows stay together even when two share a name.
         SQLTemp &= "ORDER BY  "
         SQLTemp &= "   ##ApuraTotalServ.Salao, "
         SQLTemp &= "   HICDFUNC.NOME , "
+        SQLTemp &= "   ##ApuraTotalServ.CodFunc, "
         SQLTemp &= "   ##ApuraTotalServ.SERV "
 
         Ln = 0
@@ -1036,6 +1037,7 @@ Public Class frmComissaoProf_content
             Do Until EndOfFile
                 lSalao = gFunMostra(TblSis, "Salao", "")
                 lNome = gFunMostra(TblSis, "Nome", "")
+                lCodFunc = gFunMostra(TblSis, "CodFunc", "")
                 lDiv = New System.Web.UI.HtmlControls.HtmlGenericControl("DIV")
                 lDiv.Attributes.Add("class", "PageBreak")
 
@@ -1090,8 +1092,8 @@ Public Class frmComissaoProf_content
                 VlrTotalCom = 0
                 VlrTotal = 0
                 Do Until EndOfFile
-                    ' The break is on salon and name, not code, to match the ORDER BY.
-                    If lSalao <> gFunMostra(TblSis, "SALAO", "") Or lNome <> gFunMostra(TblSis, "Nome", "") Then
+                    ' The break is on salon, name and code, to match the ORDER BY.
+                    If lSalao <> gFunMostra(TblSis, "SALAO", "") Or lNome <> gFunMostra(TblSis, "Nome", "") Or lCodFunc <> gFunMostra(TblSis, "CodFunc", "") Then
                         Exit Do
                     End If
                     VlrTotal = VlrTotal + gFunMostra(TblSis, "ValorTotal", 0)
