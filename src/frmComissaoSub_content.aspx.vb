@@ -144,7 +144,7 @@ Partial Public Class frmComissaoSub_content
         lsltemp = lsltemp & "            END , 2 )        "
         lsltemp = lsltemp & "      ELSE 0    "
         lsltemp = lsltemp & "      END )* TabCartao.TaxaAdm / 100 "
-        lsltemp = lsltemp & "   ) AS TxaCre,   "
+        lsltemp = lsltemp & "   ) AS TxaCreBrt,   "
         lsltemp = lsltemp & "   SUM((CASE        "
         lsltemp = lsltemp & "      WHEN HIMVPAGT.TIPO = 'CCRE' THEN           "
         lsltemp = lsltemp & "         ROUND(             "
