@@ -65,6 +65,7 @@ Partial Class frmConCliente
         vSql = vSql + "   FlagProf = 'P' "
         vSql = vSql + "ORDER BY Nome "
         ' This runs on every load, so the list is cleared first to avoid duplicate items.
+        Dim xSelProf As String = Me.cboProfiss.SelectedValue
         Me.cboProfiss.Items.Clear()
 
         ' The "000" entry is added before the query, so it is always first, even with no rows.
@@ -76,6 +77,9 @@ Partial Class frmConCliente
                 End If
             End While
             DbLocal.Close()
+        End If
+        If Me.cboProfiss.Items.FindByValue(xSelProf) IsNot Nothing Then
+            Me.cboProfiss.SelectedValue = xSelProf
         End If
     End Sub
 
