@@ -21,6 +21,7 @@ Public Class frmConProduto
 
             ' Runs on every request, postbacks included; clearing first keeps restored items from
             ' doubling.
+            Dim strSel As String = cboCodFam.SelectedValue
             cboCodFam.Items.Clear()
             cboCodFam.Items.Add(New ListItem("Todos", ""))
             If gSubOpenDynaset(SqlDB, strSQL, rs) = True Then
@@ -30,7 +31,11 @@ Public Class frmConProduto
                 Loop
                 rs.Close()
             End If
+            If cboCodFam.Items.FindByValue(strSel) IsNot Nothing Then
+                cboCodFam.SelectedValue = strSel
+            End If
         End If
+        SqlDB.Close()
     End Sub
 
 End Class
