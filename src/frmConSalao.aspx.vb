@@ -14,6 +14,12 @@ Public Class frmConSalao
                     Response.Redirect("/_erro/frmErro.aspx")
                     Exit Sub
                 End If
+                Y.Close()
+            Else
+                Session("Message") = "Usuário sem permissão para fazer esta alteração"
+                Session("NotBack") = 1
+                Response.Redirect("/_erro/frmErro.aspx")
+                Exit Sub
             End If
         End If
         Master.SetSelMenu("mnuCon/mnuConSal")
