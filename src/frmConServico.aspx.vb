@@ -21,6 +21,7 @@ Public Class frmConServico
             Sql = Sql & "   TabGrpElradex "
             Sql = Sql & "ORDER BY "
             Sql = Sql & "   DesGrp "
+            Dim strSel As String = cboCodFam.SelectedValue
             cboCodFam.Items.Clear()
             cboCodFam.Items.Add(New ListItem("Todos", ""))
             If gSubOpenDynaset(Y, Sql, X) Then
@@ -29,6 +30,10 @@ Public Class frmConServico
                 End While
                 X.Close()
             End If
+            If cboCodFam.Items.FindByValue(strSel) IsNot Nothing Then
+                cboCodFam.SelectedValue = strSel
+            End If
+            Y.Close()
         End If
     End Sub
 
