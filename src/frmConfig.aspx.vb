@@ -23,6 +23,7 @@ Partial Public Class frmConfig
         cn = New SqlClient.SqlConnection()
         ' If the database cannot be opened, no menu entry gets a class or a click handler.
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), cn) Then
+          Try
             If SEG_PegaHabSalao(cn, Session("gsUserID"), "TABSAL") Then
                 mnuConSal.Attributes.Add("class", "mnuNiv1")
                 mnuConSal.Attributes.Add("onclick", "FunSelTab(this);")
@@ -61,7 +62,9 @@ Partial Public Class frmConfig
                 mnuCadCli.Attributes.Add("class", "mnuNiv1_disabled")
             End If
 
+          Finally
             cn.Close()
+          End Try
         End If
 
     End Sub
