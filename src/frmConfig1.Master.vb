@@ -21,6 +21,7 @@ Partial Public Class frmConfig1
         cn = New SqlClient.SqlConnection()
         ' If the database cannot be opened, every item keeps the Enabled state set in the markup.
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), cn) Then
+            Try
             If SEG_PegaHabSalao(cn, Session("gsUserID"), "TABSAL") Then
                 ' FindItem returns Nothing for an unknown path, so each path here must match an
                 ' item in the menu markup.
@@ -61,7 +62,9 @@ Partial Public Class frmConfig1
                 DivMenu.FindItem("mnuCad/mnuCadCli").Enabled = False
             End If
 
+            Finally
             cn.Close()
+            End Try
         End If
 
     End Sub
