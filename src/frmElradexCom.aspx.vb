@@ -73,7 +73,7 @@ Partial Class frmElradexCom
         '--------- se for mobile hab camera 
         If Request.Browser.IsMobileDevice = True Then
             ' On mobile devices this accept value asks the browser to capture from the camera.
-            uploadimage.Accept = "video/*;capture=camera"
+            uploadimage.Accept = "image/*;capture=camera"
         End If
 
         ' gMaxDesCxa: percentual máximo de desconto que o Caixa pode dar ao finalizar um Serviço nas Comandas sem senha
