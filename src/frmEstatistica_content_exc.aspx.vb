@@ -245,6 +245,7 @@ Partial Class frmEstatistica_content_exc
             cSQLMain = cSQLMain + "   DesTipo1,"
             cSQLMain = cSQLMain + "   DesTipo2,"
             cSQLMain = cSQLMain + "   DtaRef "
+            Try
 
             ' Carrega valores 
             If gSubOpenDynaset(cCN, cSQLMain, cDR) Then
@@ -414,6 +415,10 @@ Partial Class frmEstatistica_content_exc
                 Loop
                 cDR.Close()
             End If
+            Finally
+                If cDR IsNot Nothing Then cDR.Close()
+                cCN.Close()
+            End Try
         End If
 
     End Sub
@@ -597,6 +602,7 @@ Partial Class frmEstatistica_content_exc
             ' it.
             cSQLMain = cSQLMain + "   familia,"
             cSQLMain = cSQLMain + "   DtaRef "
+            Try
 
             ' Carrega valores 
             If gSubOpenDynaset(cCN, cSQLMain, cDR) Then
@@ -721,6 +727,10 @@ Partial Class frmEstatistica_content_exc
                 Loop
                 cDR.Close()
             End If
+            Finally
+                If cDR IsNot Nothing Then cDR.Close()
+                cCN.Close()
+            End Try
         End If
 
     End Sub
@@ -900,6 +910,7 @@ Partial Class frmEstatistica_content_exc
             cSQLMain = cSQLMain + "   CodProf, "
             cSQLMain = cSQLMain + "   HOR_CHEIA,"
             cSQLMain = cSQLMain + "   DtaRef "
+            Try
 
             ' Carrega valores 
             If gSubOpenDynaset(cCN, cSQLMain, cDR) Then
@@ -1027,6 +1038,10 @@ Partial Class frmEstatistica_content_exc
                 Loop
                 cDR.Close()
             End If
+            Finally
+                If cDR IsNot Nothing Then cDR.Close()
+                cCN.Close()
+            End Try
         End If
 
     End Sub
