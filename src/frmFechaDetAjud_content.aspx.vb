@@ -36,6 +36,7 @@ Partial Public Class frmFechaDetAjud_content
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), oDB) Then
             Dim lsSql As String = ""
             Dim odbcRD As SqlDataReader = Nothing
+            Try
             Dim Tabela As Table
             Dim Celula As TableCell
             Dim liSalao As String
@@ -131,11 +132,11 @@ Partial Public Class frmFechaDetAjud_content
             ' the first case and 95 in the second. The same rule is applied to the commission
             ' columns.
             If llComVista = 0 Then
-                lsSql = lsSql & "   ##ApuraTotalServAju.VlrTot -  ##ApuraTotalPrazoServAju.VlrCre -  ##ApuraTotalPrazoServAju.VlrChq - ##ApuraTotalPrazoServAju.VlrRec - ##ApuraTotalPrazoServAju.VlrPen AS VlrVista ,"
-                lsSql = lsSql & "   ##ApuraTotalServAju.VlrTotCom -  ##ApuraTotalPrazoServAju.VlrCreCom -  ##ApuraTotalPrazoServAju.VlrChqCom - ##ApuraTotalPrazoServAju.VlrRecCom - ##ApuraTotalPrazoServAju.VlrPenCom AS VlrVistaCom ,"
+                lsSql = lsSql & "   ##ApuraTotalServAju.VlrTot -  COALESCE(##ApuraTotalPrazoServAju.VlrCre,0) -  COALESCE(##ApuraTotalPrazoServAju.VlrChq,0) - COALESCE(##ApuraTotalPrazoServAju.VlrRec,0) - COALESCE(##ApuraTotalPrazoServAju.VlrPen,0) AS VlrVista ,"
+                lsSql = lsSql & "   ##ApuraTotalServAju.VlrTotCom -  COALESCE(##ApuraTotalPrazoServAju.VlrCreCom,0) -  COALESCE(##ApuraTotalPrazoServAju.VlrChqCom,0) - COALESCE(##ApuraTotalPrazoServAju.VlrRecCom,0) - COALESCE(##ApuraTotalPrazoServAju.VlrPenCom,0) AS VlrVistaCom ,"
             Else
-                lsSql = lsSql & "   ##ApuraTotalServAju.VlrTot    -  ##ApuraTotalPrazoServAju.VlrRec AS VlrVista ,"
-                lsSql = lsSql & "   ##ApuraTotalServAju.VlrTotCom -  ##ApuraTotalPrazoServAju.VlrRecCom AS VlrVistaCom ,"
+                lsSql = lsSql & "   ##ApuraTotalServAju.VlrTot    -  COALESCE(##ApuraTotalPrazoServAju.VlrRec,0) AS VlrVista ,"
+                lsSql = lsSql & "   ##ApuraTotalServAju.VlrTotCom -  COALESCE(##ApuraTotalPrazoServAju.VlrRecCom,0) AS VlrVistaCom ,"
             End If
             lsSql = lsSql & "   ##ApuraTotalPrazoServAju.VlrCre      AS VlrCartao ,"
             lsSql = lsSql & "   ##ApuraTotalPrazoServAju.VlrChq      AS VlrCheque ,  "
@@ -146,8 +147,8 @@ Partial Public Class frmFechaDetAjud_content
             lsSql = lsSql & "   ##ApuraTotalPrazoServAju.VlrChqCom   AS VlrChequeCom ,  "
             lsSql = lsSql & "   ##ApuraTotalPrazoServAju.VlrPenCom   AS VlrCaixaCom , "
             lsSql = lsSql & "   ##ApuraTotalPrazoServAju.VlrRecCom   AS VlrPendenteCom ,"
-            ' Only the fee columns are coalesced. When there is no matching deferred row, the
-            ' other deferred columns and the differences above come back as NULL.
+            ' When there is no matching deferred row, the other deferred columns come back as
+            ' NULL; the differences above and the fee columns treat them as 0.
             lsSql = lsSql & "   COALESCE(##ApuraTotalPrazoServAju.TxaCre,0) AS TxaCartao, "
             lsSql = lsSql & "   COALESCE(##ApuraTotalPrazoServAju.TxaDeb,0) AS TxaDebito "
             lsSql = lsSql & "FROM "
@@ -187,7 +188,6 @@ Partial Public Class frmFechaDetAjud_content
                 End If
                 Do Until lbEOF
                     Linha = New System.Web.UI.WebControls.TableRow
-                    llContador = llContador + 1
                     ' This is the break on salon or professional. The previous group's total row
                     ' is written only when a group already exists, and then a new table starts.
                     ' The last group has no next row, so its total is written after the loop.
@@ -436,6 +436,7 @@ Partial Public Class frmFechaDetAjud_content
                         ' order of the previous professional.
                         Comanda = ""
                     End If
+                    llContador = llContador + 1
                     ' A new order header with date, code and client name is written each time the
                     ' order code changes, and the order totals restart at zero.
                     If Comanda <> (gFunMostra(odbcRD, "Codigo", "")) Then
@@ -722,6 +723,11 @@ Partial Public Class frmFechaDetAjud_content
             Content_scroll.Controls.Add(LinhaTab)
 
             PnlContent2.Visible = True
+            Finally
+                If odbcRD IsNot Nothing Then odbcRD.Close()
+                oDB.Close()
+                oDB.Dispose()
+            End Try
         Else
             ' This runs when the database could not be opened; the report panel is left hidden and
             ' the error text is shown instead.
