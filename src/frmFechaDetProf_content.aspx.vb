@@ -35,6 +35,7 @@ Public Class frmFechaDetProf_content
     Private Sub mSubCarregaTela()
 
         Dim oConn As New System.Data.SqlClient.SqlConnection
+        Try
         If (gSubAbreDatabase(Session("UserDB"), Session("Password"), oConn)) Then
             Dim mSQL As String
             Dim oRs As SqlClient.SqlDataReader = Nothing
@@ -135,11 +136,11 @@ Public Class frmFechaDetProf_content
             ' 10, VlrRec 0 and VlrPen 20 gives VlrVista 40. Otherwise only VlrRec is subtracted,
             ' so 100 - 20 gives 80.
             If nPagComVista = 0 Then
-                mSQL = mSQL + "   ##ApuraTotalServ.VlrTot -  ##ApuraTotalPrazoServ.VlrCre -  ##ApuraTotalPrazoServ.VlrChq - ##ApuraTotalPrazoServ.VlrRec - ##ApuraTotalPrazoServ.VlrPen AS VlrVista ,"
-                mSQL = mSQL + "   ##ApuraTotalServ.VlrTotCom -  ##ApuraTotalPrazoServ.VlrCreCom -  ##ApuraTotalPrazoServ.VlrChqCom - ##ApuraTotalPrazoServ.VlrRecCom - ##ApuraTotalPrazoServ.VlrPenCom AS VlrVistaCom ,"
+                mSQL = mSQL + "   ##ApuraTotalServ.VlrTot -  COALESCE(##ApuraTotalPrazoServ.VlrCre,0) -  COALESCE(##ApuraTotalPrazoServ.VlrChq,0) - COALESCE(##ApuraTotalPrazoServ.VlrRec,0) - COALESCE(##ApuraTotalPrazoServ.VlrPen,0) AS VlrVista ,"
+                mSQL = mSQL + "   ##ApuraTotalServ.VlrTotCom -  COALESCE(##ApuraTotalPrazoServ.VlrCreCom,0) -  COALESCE(##ApuraTotalPrazoServ.VlrChqCom,0) - COALESCE(##ApuraTotalPrazoServ.VlrRecCom,0) - COALESCE(##ApuraTotalPrazoServ.VlrPenCom,0) AS VlrVistaCom ,"
             Else
-                mSQL = mSQL + "   ##ApuraTotalServ.VlrTot    -  ##ApuraTotalPrazoServ.VlrRec AS VlrVista ,"
-                mSQL = mSQL + "   ##ApuraTotalServ.VlrTotCom -  ##ApuraTotalPrazoServ.VlrRecCom AS VlrVistaCom ,"
+                mSQL = mSQL + "   ##ApuraTotalServ.VlrTot    -  COALESCE(##ApuraTotalPrazoServ.VlrRec,0) AS VlrVista ,"
+                mSQL = mSQL + "   ##ApuraTotalServ.VlrTotCom -  COALESCE(##ApuraTotalPrazoServ.VlrRecCom,0) AS VlrVistaCom ,"
             End If
             ' These aliases do not follow the source names: VlrPen becomes VlrCaixa and VlrRec
             ' becomes VlrPendente. The "Comissão Pendura" column shows VlrCaixaCom, which is
@@ -153,8 +154,8 @@ Public Class frmFechaDetProf_content
             mSQL = mSQL + "   ##ApuraTotalPrazoServ.VlrChqCom   AS VlrChequeCom ,  "
             mSQL = mSQL + "   ##ApuraTotalPrazoServ.VlrPenCom   AS VlrCaixaCom , "
             mSQL = mSQL + "   ##ApuraTotalPrazoServ.VlrRecCom   AS VlrPendenteCom ,"
-            ' A service with no matching ##ApuraTotalPrazoServ row gets NULL in every prazo column
-            ' and in the derived VlrVista columns. Only the two fee columns are coalesced to 0.
+            ' A service with no matching ##ApuraTotalPrazoServ row gets NULL in every prazo column.
+            ' The derived VlrVista columns and the two fee columns treat them as 0.
             mSQL = mSQL + "   COALESCE(##ApuraTotalPrazoServ.TxaCre,0) AS TxaCartao, "
             mSQL = mSQL + "   COALESCE(##ApuraTotalPrazoServ.TxaDeb,0) AS TxaDebito "
             mSQL = mSQL + "FROM "
@@ -674,6 +675,9 @@ Public Class frmFechaDetProf_content
             pnlErro.Visible = True
             lblErro.Text = gsErro
         End If
+        Finally
+            oConn.Dispose()
+        End Try
 
     End Sub
 
