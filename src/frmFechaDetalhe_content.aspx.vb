@@ -34,6 +34,7 @@ Public Class frmFechaDetalhe_content
     ''' </summary>
     Private Sub mSubCarregaTela()
         Dim db1 As New SqlConnection
+        Try
         '
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), db1) = True Then
 
@@ -162,9 +163,9 @@ Public Class frmFechaDetalhe_content
             ' repeated in every branch of the union and must stay in step.
             sSql = sSql & "   dateadd(d, -1, HIMVCORP.DATA) <  '" & sDataate & "' "
             sSql = sSql & ""
-            ' UNION drops rows that match in every column, so two identical service or product
-            ' lines of the same sale show as one.
-            sSql = sSql & "UNION "
+            ' UNION ALL keeps rows that match in every column, so two identical service or product
+            ' lines of the same sale both show.
+            sSql = sSql & "UNION ALL "
 
             '' Serv Prestado
             sSql = sSql & "SELECT  "
@@ -217,7 +218,7 @@ Public Class frmFechaDetalhe_content
             ' rows, rather than one empty row.
             sSql = sSql & "   HIMVITEM.SERV IS NOT NULL "
             sSql = sSql & ""
-            sSql = sSql & "UNION "
+            sSql = sSql & "UNION ALL "
             sSql = sSql & ""
             '' produto 
             sSql = sSql & "SELECT  "
@@ -258,7 +259,7 @@ Public Class frmFechaDetalhe_content
             ' A sale with no matching stock movement adds no product rows.
             sSql = sSql & "   StMovItemDpi.CODMAT IS NOT NULL "
             sSql = sSql & ""
-            sSql = sSql & "UNION "
+            sSql = sSql & "UNION ALL "
             sSql = sSql & ""
             'pagamento 
             sSql = sSql & "SELECT  "
@@ -442,6 +443,8 @@ Public Class frmFechaDetalhe_content
                         CellAux.Style.Add("text-align", "left")
                         RowAux.Cells.Add(CellAux)
                         CellAux = New System.Web.UI.WebControls.TableCell
+                        CellAux.Text = Format(gFunMostra(rs1, "Comissao", 0), "#,##0.00")
+                        CellAux.Style.Add("text-align", "right")
                         RowAux.Cells.Add(CellAux)
                         CellAux = New System.Web.UI.WebControls.TableCell
                         CellAux.Text = Format(gFunMostra(rs1, "VALORSERV", 0), "#,##0.00")
@@ -503,6 +506,9 @@ Public Class frmFechaDetalhe_content
             pnlErro.Visible = True
             lblErro.Text = gsErro
         End If
+        Finally
+            db1.Dispose()
+        End Try
 
     End Sub
 

@@ -95,8 +95,8 @@ Public Class ReportTests
     Public Sub DetailedDayOfTheSalonListsItemsAndPayments()
         ' K7
         Dim vText = Text(ReportPage("_report/frmFechaDetalhe_content.aspx?DataDe=" & D.Day & "&DataAte=" & D.Day))
-        Assert.Contains(D.Comanda1 & " Carla RelK 80,00 Corte RelK " & D.ProfAbrev & " 50,00 0,00 50,00 Creme RelK 30,00 0,00 30,00", vText)
-        Assert.Contains("Cheque 20,00 Dinheiro 30,00", vText)
+        Assert.Contains(D.Comanda1 & " Carla RelK 80,00 Corte RelK " & D.ProfAbrev & " 40,00 50,00 0,00 50,00 Creme RelK 0,00 30,00 0,00 30,00", vText)
+        Assert.Contains("Dinheiro 30,00 Cheque 20,00", vText)
         Assert.Contains(D.Comanda2 & " Dora RelK 50,00", vText)
     End Sub
 
