@@ -32,6 +32,7 @@ Public Class frmFechaMesProf_content_exc
         colTable = New TableCell
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), cmdDatabase) Then
+          Try
             Dim drAccess As SqlDataReader = Nothing
             Dim dtDataTmp As Date
 
@@ -182,6 +183,9 @@ Public Class frmFechaMesProf_content_exc
                 drAccess.Close()
             End If
 
+          Finally
+            cmdDatabase.Close()
+          End Try
         End If
 
     End Sub
