@@ -51,6 +51,7 @@ Public Class frmFechaMes_content_exc
 
             Dim wobjDynaset As SqlClient.SqlDataReader = Nothing
             Dim wdtDia As Date
+            Try
 
             wobjTableRow = New TableRow
             wobjTableRow.TableSection = TableRowSection.TableHeader
@@ -1276,6 +1277,10 @@ Public Class frmFechaMes_content_exc
                 wobjDynaset.Close()
             End If
 
+            Finally
+                If wobjDynaset IsNot Nothing Then wobjDynaset.Close()
+                wobjSQLConnec.Dispose()
+            End Try
         End If
     End Sub
 
