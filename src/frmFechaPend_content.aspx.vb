@@ -506,6 +506,8 @@ Public Class frmFechaPend_content
 
             End If
 
+            cnAux.Close()
+
             'Exibe Conteudo
             PnlContent2.Visible = True
 
