@@ -242,13 +242,13 @@ Public Class frmFechaProf_content
                 ' Detailed mode: Vista is the total less debit, credit, cheque, pendura and
                 ' VlrRec. For example, 100 total with 20 debit and 30 credit gives 50. Compact
                 ' mode subtracts only VlrRec, so the same row gives 100.
-                sSql += "   SUM(A.VlrTot    - B.VlrDeb     - B.VlrCre     - B.VlrChq    - B.VlrPen    - B.VlrRec   ) AS VlrVista , "
+                sSql += "   SUM(COALESCE(A.VlrTot ,0) - COALESCE(B.VlrDeb ,0) - COALESCE(B.VlrCre ,0) - COALESCE(B.VlrChq ,0) - COALESCE(B.VlrPen ,0) - COALESCE(B.VlrRec ,0) ) AS VlrVista , "
                 ' COALESCE turns a missing B match from the LEFT JOIN into zero deductions, so the
                 ' commission still counts.
                 sSql += "   SUM(COALESCE(A.VlrTotCom ,0) - COALESCE(B.VlrDebCom ,0) - COALESCE(B.VlrCreCom ,0) - COALESCE(B.VlrChqCom ,0) - COALESCE(B.VlrPenCom ,0) - COALESCE(B.VlrRecCom ,0) ) AS VlrVistaCom , "
 
             Else
-                sSql += "   SUM(A.VlrTot    - B.VlrRec   ) AS VlrVista , "
+                sSql += "   SUM(COALESCE(A.VlrTot ,0) - COALESCE(B.VlrRec ,0) ) AS VlrVista , "
                 sSql += "   SUM(COALESCE(A.VlrTotCom ,0) - COALESCE(B.VlrRecCom ,0) ) AS VlrVistaCom , "
             End If
             sSql += "   SUM(B.VlrDeb)      AS VlrDebito, "
@@ -517,6 +517,8 @@ Public Class frmFechaProf_content
             pnlErro.Visible = True
             lblErro.Text = gsErro
         End If
+
+        dbsSrv.Close()
 
     End Sub
 
