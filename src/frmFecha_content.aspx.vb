@@ -233,7 +233,7 @@ Partial Public Class frmFecha_content
             SayTotCartao.Text = Format(_VlrPagCartao, "#,##0.00")
             SayTotalCR.Text = Format((_VlrPagCash - _VlrTroco), "#,##0.00")
             SayTotalDolar.Text = Format(_VlrPagDolr, "#,##0.00")
-            SayTotalRecebido.Text = Format((_VlrPagCheque + _VlrPagDeposito + _VlrPagChequePre + _VlrPagChequeEle + _VlrPagCartao + (_VlrPagCash - _VlrTroco) + _VlrPagDolr), "#,##0.00")
+            SayTotalRecebido.Text = Format((_VlrPagCheque + _VlrPagDeposito + _VlrPagChequePre + _VlrPagChequeEle + _VlrPagCartao + (_VlrPagCash - _VlrTroco) + _VlrTotalDolar), "#,##0.00")
             SayTotCaixinha.Text = Format(_VlrGorjeta, "#,##0.00")
             SayTotalEstac.Text = Format(_VlrTotalCortesia, "#,##0.00")
             SayTotalPreVenda.Text = Format(_VlrTotPreVenda, "#,##0.00")
@@ -427,7 +427,7 @@ Partial Public Class frmFecha_content
 
                         _Td = New TableCell
 
-                        If gFunMostra(_Dr, "VlrPagCheq", 0) <> 0 Then
+                        If gFunMostra(_Dr, "VlrPagCheq", 0) <> 0 And gFunMostra(_Dr, "FlaChqEle", 0) = 0 Then
                             _Td.Text = Format(gFunMostra(_Dr, "VlrPagCheq", 0) - gFunMostra(_Dr, "VlrPagCheqPre", 0), "#,##0.00")
                             _Td.Style.Add("text-align", "right")
                             _VlrPagChequeTotal = _VlrPagChequeTotal + (gFunMostra(_Dr, "VlrPagCheq", 0) - gFunMostra(_Dr, "VlrPagCheqPre", 0))
@@ -447,10 +447,10 @@ Partial Public Class frmFecha_content
 
                         _Td = New TableCell
 
-                        If gFunMostra(_Dr, "VlrPagCardDeb", 0) <> 0 Then
-                            _Td.Text = Format(gFunMostra(_Dr, "VlrPagCardDeb", 0), "#,##0.00")
+                        If gFunMostra(_Dr, "VlrPagCardDeb", 0) <> 0 Or (gFunMostra(_Dr, "FlaChqEle", 0) <> 0 And gFunMostra(_Dr, "VlrPagCheq", 0) <> 0) Then
+                            _Td.Text = Format(gFunMostra(_Dr, "VlrPagCardDeb", 0) + IIf(gFunMostra(_Dr, "FlaChqEle", 0) <> 0, gFunMostra(_Dr, "VlrPagCheq", 0), 0), "#,##0.00")
                             _Td.Style.Add("text-align", "right")
-                            _VlrPagChequeEleTotal = _VlrPagChequeEleTotal + (gFunMostra(_Dr, "VlrPagCardDeb", 0))
+                            _VlrPagChequeEleTotal = _VlrPagChequeEleTotal + (gFunMostra(_Dr, "VlrPagCardDeb", 0) + IIf(gFunMostra(_Dr, "FlaChqEle", 0) <> 0, gFunMostra(_Dr, "VlrPagCheq", 0), 0))
                         End If
                         _Tr.Cells.Add(_Td)
 
@@ -986,7 +986,7 @@ Partial Public Class frmFecha_content
             _SQL = _SQL & "         TabTipo1.NomCampo = 'FlaTipo1' "
             _SQL = _SQL & "   LEFT JOIN TabExtend TabTipo2 "
             _SQL = _SQL & "      ON TabTipo2.SeqReg = StCliente.FlaTipo2 AND "
-            _SQL = _SQL & "         TabTipo2.NomCampo = 'FlaTipo1' "
+            _SQL = _SQL & "         TabTipo2.NomCampo = 'FlaTipo2' "
             _SQL = _SQL & "WHERE "
             _SQL = _SQL & "   HIMVCORP.DATA      = '" & _DataIni & "' AND "
             _SQL = _SQL & "   HIMVCORP.SALAO = '" & gSalaoCorr & "' "
