@@ -31,13 +31,16 @@ Public Class frmListaCaixinha_content
         Dim lFunReturn As Boolean
         Dim lDbSys As New SqlClient.SqlConnection()
 
-        ' Credentials come from the session. The connection is closed only on the success path.
+        ' Credentials come from the session. The connection is closed whenever it was opened.
         lFunReturn = gSubAbreDatabase(Session("UserDB"), Session("Password"), lDbSys)
 
         If lFunReturn = True Then
-            Call gSubImprimeComiss(lDbSys)
-            PnlContent2.Visible = True
-            lDbSys.Close()
+            Try
+                Call gSubImprimeComiss(lDbSys)
+                PnlContent2.Visible = True
+            Finally
+                lDbSys.Close()
+            End Try
         Else
             pnlErro.Visible = True
             lblErro.Text = gsErro
