@@ -28,10 +28,13 @@ Public Class frmListaCartao_content
         Dim dbApp As New SqlClient.SqlConnection
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), dbApp) = True Then
-            gSubImprimeComiss(dbApp)
+            Try
+                gSubImprimeComiss(dbApp)
 
-            PnlContent2.Visible = True
-            dbApp.Close()
+                PnlContent2.Visible = True
+            Finally
+                dbApp.Close()
+            End Try
         Else
             pnlErro.Visible = True
             lblErro.Text = gsErro
@@ -124,6 +127,7 @@ Public Class frmListaCartao_content
         lngLine = 0
 
         If gSubOpenDynaset(vDbSys, sCommand, dbDados) = True Then
+            Try
             Dim eof As Boolean = True
             ' This is a priming read. When it returns false, both loops are skipped.
             eof = (Not dbDados.Read())
@@ -181,7 +185,7 @@ Public Class frmListaCartao_content
                 tblRowAux.Attributes.Add("class", "tdHeadProf")
 
                 tblCellAux = New Web.UI.WebControls.TableCell
-                tblCellAux.Text = Server.HtmlEncode(gFunMostra(dbDados, "DesCart", 0) + "(" + Format(gFunMostra(dbDados, "DATA", ""), "dd/MM/yyyy") + ") Parcelas: " + Format(gFunMostra(dbDados, "QtdPrest", 0), "0") + " X")
+                tblCellAux.Text = Server.HtmlEncode(gFunMostra(dbDados, "DesCart", "") + "(" + Format(gFunMostra(dbDados, "DATA", ""), "dd/MM/yyyy") + ") Parcelas: " + Format(gFunMostra(dbDados, "QtdPrest", 0), "0") + " X")
                 tblCellAux.ColumnSpan = 4
                 tblCellAux.Style.Add("text-align", "left")
                 tblRowAux.Cells.Add(tblCellAux)
@@ -290,7 +294,9 @@ Public Class frmListaCartao_content
 
                 Content_scroll.Controls.Add(HtmlDivAux)
             End While
-            dbDados.Close()
+            Finally
+                dbDados.Close()
+            End Try
         End If
     End Sub
 
