@@ -78,9 +78,9 @@ Public Class frmListaProd_content
         Select Case vTipo
             Case 0
                 strTitTela = "Lista de Produtos (Cliente)"
-            Case 2
+            Case 1
                 strTitTela = "Lista de Produtos (Profissional)"
-            Case 3
+            Case 2, 3
                 strTitTela = "Lista de Produtos (Estoque)"
         End Select
 

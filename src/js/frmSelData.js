@@ -69,9 +69,9 @@ function BtnOcoAgenda(obj) {
     return SelData_abre('frmOcoElradex-content.aspx', p);
 }
 function BtnListaServ(obj) { return SelData_abre('frmListaServ_content.aspx', {}); }
-// frmListaProd_content: Tipo 0 = client price list, 2 = professional price list, 3 = stock.
+// frmListaProd_content: Tipo 0 = client price list, 1 = professional price list, 3 = stock.
 function BtnListaProd(obj) { return SelData_abre('frmListaProd_content.aspx', { Tipo: '0' }); }
-function BtnListaProd2(obj) { return SelData_abre('frmListaProd_content.aspx', { Tipo: '2' }); }
+function BtnListaProd2(obj) { return SelData_abre('frmListaProd_content.aspx', { Tipo: '1' }); }
 function BtnRelProEst(obj) { return SelData_abre('frmListaProd_content.aspx', { Tipo: '3' }); }
 
 // Stretches the report frame down to the bottom of the window.
