@@ -50,7 +50,7 @@ Public Class frmTermProf
 
         ' Se for dispositivo móvel, então deve abrir camera para tirar foto
         If Request.Browser.IsMobileDevice = True Then
-            uploadimage.Accept = "video/*;capture=camera"
+            uploadimage.Accept = "image/*;capture=camera"
         Else
             ' abre camera no navegador não funciona, então ocultar botão para navegadores desktop
             cmdFotoArq.Style.Add("visibility", "hidden")
