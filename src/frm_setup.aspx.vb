@@ -16,7 +16,6 @@ Public Class frm_setup
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Not IsPostBack Then
             GetUsuario.Text = ConfigurationManager.AppSettings("UserID").Trim
-            txtSenha.Attributes.Add("value", Decrypt(ConfigurationManager.AppSettings("Password").Trim, gWordCrypt))
             txtServerName.Text = ConfigurationManager.AppSettings("ServerName").Trim
             txtDataBaseName.Text = ConfigurationManager.AppSettings("DataBaseName").Trim
             txtPathFoto.Text = ConfigurationManager.AppSettings("PathFoto").Trim
@@ -36,6 +35,9 @@ Public Class frm_setup
         '-----------------------------------------------------------------
         ConnectionString = ""
         ConnectionStringCep = ""
+        If txtSenha.Text = "" Then
+            txtSenha.Text = Decrypt(ConfigurationManager.AppSettings("Password").Trim, gWordCrypt)
+        End If
         '-----------------------------------------------------------------
         '---- verifica se diretorio existe -------------------------------
         If Not Directory.Exists(txtPathFoto.Text) Then
@@ -49,8 +51,14 @@ Public Class frm_setup
         If GetUsuario.Text = "WinMode" Then
             ConnectionString = "data source=.\SQLEXPRESS;Integrated Security=SSPI;AttachDBFilename=|DataDirectory|\SalaoCabNW.mdf;User Instance=true"
         Else
-            ConnectionString = "server=" & txtServerName.Text & ";User ID=" & GetUsuario.Text & ";Password=" & txtSenha.Text & ";database=" & txtDataBaseName.Text & ""
-            ConnectionStringCep = "server=" & txtServerName.Text & ";User ID=" & GetUsuario.Text & ";Password=" & txtSenha.Text & ";database=" & "CEP"
+            Dim csb As New SqlConnectionStringBuilder()
+            csb.DataSource = txtServerName.Text
+            csb.UserID = GetUsuario.Text
+            csb.Password = txtSenha.Text
+            csb.InitialCatalog = txtDataBaseName.Text
+            ConnectionString = csb.ConnectionString
+            csb.InitialCatalog = "CEP"
+            ConnectionStringCep = csb.ConnectionString
         End If
 
         Try

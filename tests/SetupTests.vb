@@ -29,7 +29,7 @@ Public Class SetupTests
         Assert.Contains("value=""salao"" name=""GetUsuario""", vPage)
         Assert.Contains("value=""SALAO"" name=""txtDataBaseName""", vPage)
         Assert.Matches("value=""127\.0\.0\.1,\d+"" name=""txtServerName""", vPage)
-        Assert.Contains("name=""txtSenha"" id=""txtSenha"" value=""Salao2026""", vPage)
+        Assert.DoesNotContain("Salao2026", vPage)
 
         Dim vAnswer = Post(vBrowser, vPage, "cmdOK", "Salao2026", vFolder)
         Assert.True(vBrowser.LastUrl.AbsolutePath.EndsWith("/default.aspx"), vAnswer)
