@@ -225,7 +225,7 @@ Public Class MagComboService
                     ' --- Começo da Resposta
                     Dim strResp_erro As String
 
-                    strResp_erro = "<?xml version=""1.0"" ?><xmldata><erro>1</erro><msgerr>" & gFunRetHTML(gsErro) & "</msgerr></xmldata>"
+                    strResp_erro = "<?xml version=""1.0"" ?><xmldata><erro>1</erro><msgerr>" & HttpUtility.HtmlEncode(gFunRetHTML(gsErro)) & "</msgerr></xmldata>"
 
                     Response.Expires = -1
                     Response.AddHeader("Pragma", "no-cache")
@@ -254,6 +254,13 @@ Public Class MagComboService
                 Response.AddHeader("Pragma", "no-cache")
                 Response.AddHeader("cache-control", "no-store")
                 Response.Write(strOutput)
+            Else
+                Response.ContentType = "text/xml"
+                Response.ContentEncoding = System.Text.Encoding.UTF8
+                Response.Expires = -1
+                Response.AddHeader("Pragma", "no-cache")
+                Response.AddHeader("cache-control", "no-store")
+                Response.Write("<?xml version=""1.0"" ?><xmldata><erro>1</erro><msgerr>" & HttpUtility.HtmlEncode(gFunRetHTML(gsErro)) & "</msgerr></xmldata>")
             End If
             Exit Sub
 
@@ -295,6 +302,7 @@ Public Class MagComboService
 
                     If intModo = False Then
                         strSQL = "SELECT ABREV_TIPO FROM CEP..CEP_TIT WHERE NOME_TIPO = '" & gFunTrataAspa(strTemp) & "'"
+                        strAbrev = UCase(Mid(strTemp, 1, 1)) & LCase(Mid(strTemp, 2))
 
                         If gSubOpenDynaset(dbsGestor, strSQL, rsSrv) Then
                             If rsSrv.Read Then
@@ -320,6 +328,7 @@ Public Class MagComboService
 
                     strAbrevAux = strAbrevAux & " " & strAbrev
                 Loop
+                dbsGestor.Close()
 
             Else
                 strAbrevAux = strTexto
