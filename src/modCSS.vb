@@ -80,7 +80,7 @@ Module modCSS
                 vCel.Style.Add("border-right-style", "solid")
                 vCel.Style.Add("border-right-width", "1px")
                 vCel.Style.Add("border-right-color", "#BDB377")
-            ElseIf vClass1 = ".lblTotal01L" Then
+            ElseIf vClass1 = "lblTotal01L" Then
                 vCel.Style.Add("padding-right", "4px")
                 vCel.Style.Add("text-align", "left")
                 vCel.Style.Add("padding-left", "8px")
@@ -89,7 +89,7 @@ Module modCSS
             ElseIf vClass1 = "SayTotal01" Then
                 vCel.Style.Add("color", "#333333")
                 vCel.Style.Add("background-color", "#E3E3CA")
-            ElseIf vClass1 = ".SayTotal01S" Then
+            ElseIf vClass1 = "SayTotal01S" Then
                 vCel.Style.Add("color", "#333333")
                 vCel.Style.Add("background-color", "#FAFAF5")
                 vCel.Style.Add("border-left-style", "dotted")
@@ -104,7 +104,7 @@ Module modCSS
                 vCel.Style.Add("border-left-style", "solid")
                 vCel.Style.Add("border-left-width", "1px")
                 vCel.Style.Add("border-left-color", "#BDB377")
-            ElseIf vClass1 = ".SayTotalGer01S" Then
+            ElseIf vClass1 = "SayTotalGer01S" Then
                 vCel.Style.Add("color", "#333333")
                 vCel.Style.Add("background-color", "#D4D4AB")
                 vCel.Style.Add("border-left-style", "solid")
