@@ -130,6 +130,7 @@ Module modDB
         Str_SQL = Str_SQL & "  " & Str_Where & " "
         'ORDER
         Str_SQL = Str_SQL & "  " & Str_Order & " "
+        Try
         dataCmd.Connection = DbSys
         dataCmd.CommandText = Str_SQL
         dataAdapter.SelectCommand = dataCmd
@@ -144,7 +145,9 @@ Module modDB
             vGrid.DataSource = Nothing
         End If
         vGrid.DataBind()
-        DbSys.Close()
+        Finally
+            DbSys.Close()
+        End Try
 
     End Sub
 
@@ -175,6 +178,7 @@ Module modDB
         
         HttpContext.Current.Session("dataset") = dataSet
 
+        Try
         dataCmd.Connection = DbSys
         dataCmd.CommandText = vSql
         dataAdapter.SelectCommand = dataCmd
@@ -194,7 +198,9 @@ Module modDB
         Else
             NomeCombo.DataSource = Nothing
         End If
-        DbSys.Close()
+        Finally
+            DbSys.Close()
+        End Try
     End Sub
 
     Public Sub gSubBindComboCrypt(ByVal NomeCombo As Web.UI.WebControls.DropDownList, _
@@ -526,7 +532,12 @@ Module modDB
         Else
             gServerName = ConfigurationManager.AppSettings("ServerName").Trim
             gDtabaseName = ConfigurationManager.AppSettings("DataBaseName").Trim
-            ConeSys = "server=" & gServerName & ";User ID=" & vUserID & ";Password=" & vPassword & ";database=" & gDtabaseName & ""
+            Dim csb As New SqlConnectionStringBuilder()
+            csb.DataSource = gServerName
+            csb.UserID = vUserID
+            csb.Password = vPassword
+            csb.InitialCatalog = gDtabaseName
+            ConeSys = csb.ConnectionString
         End If
                      
         gSubAbreDatabase = True
@@ -803,7 +814,7 @@ Module modDB
             If Not IsNumeric(vAno) Then
                 gFunPegaData = ""
             Else
-                If Val(vAno) < 99 Then
+                If Val(vAno) <= 99 Then
                     If Val(vAno) > 60 Then
                         vAno = "19" & Format$(Val(vAno), "00")
                     Else
@@ -966,7 +977,7 @@ Module modDB
             Else
                 gFunCheckCPF = False
             End If
-            If CDbl(Mid(st_cpf, 11, 1)) = dg2 Then
+            If CDbl(Mid(st_cpf, 10, 1)) = dg1 And CDbl(Mid(st_cpf, 11, 1)) = dg2 Then
                 gFunCheckCPF = True
             Else
                 gFunCheckCPF = False
