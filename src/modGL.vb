@@ -43,7 +43,7 @@ Module modGL
         ' Loop 30 times.
         For i As Integer = 0 To 29
             ' Append random character.
-            result += chars(random.[Next](chars.Length - 1))
+            result += chars(random.[Next](chars.Length))
         Next
         ' Return string.
         Return result
@@ -185,7 +185,7 @@ Module modGL
 
             For I = 1 To Len(strInput)
 
-                If Not Mid(strInput, I, 1) Like "[0-9a-hA-H]" Then
+                If Not Mid(strInput, I, 1) Like "[0-9a-fA-F]" Then
 
                     Exit Function
 
