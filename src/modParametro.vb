@@ -122,6 +122,7 @@ Module modParametro
 	''' the cache holds nothing. It stays Nothing until either routine first runs.
 	''' </summary>
 	Public gParametro() As gStruParametro
+	Private ReadOnly gParametroLock As New Object
 	Public Const gBdgEstoque As Integer = 1
 	
 	Public Const gHisEstoqueCompra As Integer = 6
@@ -150,6 +151,7 @@ Module modParametro
         Dim wDR As SqlDataReader
         Dim wSQL As String
 
+        SyncLock gParametroLock
         wVal = vbNull
         wAchou = False
 
@@ -184,7 +186,7 @@ Module modParametro
             If gSubAbreDatabase(wBanco, wSenha, ConP) Then
                 wDR = Nothing
                 ' Doubling single quotes keeps the name inside the SQL string literal.
-                wSQL = "SELECT Valor FROM SysParametro WHERE Parametro = '" & Replace(vParametro, "'", "''") & "'"
+                wSQL = "SELECT Valor FROM SysParametro WHERE Parametro = '" & Replace(Trim(vParametro), "'", "''") & "'"
                 If gSubOpenDynaset(ConP, wSQL, wDR) Then
                     If wDR.Read Then
                         ' Grow by one and fill the old spare slot, so the last slot stays empty.
@@ -231,6 +233,7 @@ Module modParametro
             End If
         End If
 
+        End SyncLock
         gFunPegaParametro = wVal
     End Function
 	
@@ -248,6 +251,7 @@ Module modParametro
 		Dim wSenha As String
 		Dim wSQL As String
 		
+		SyncLock gParametroLock
 		wAchou = False
 		
 		If Not gParametro Is Nothing Then
@@ -288,5 +292,6 @@ Module modParametro
 				ConP.Close()
 			End If
 		End If
+		End SyncLock
 	End Sub
 End Module
