@@ -61,16 +61,18 @@ Partial Class frmComProdVend_content
 
         ' This is the only place the report is built. It runs only on postback, and the connection
         ' must already be open.
-        Call gSubImprimeSaiProd(vDbSys)
+        Try
+            Call gSubImprimeSaiProd(vDbSys)
 
-        '------------------------------------------------------------------------------------------------------------
-        '-- Exibe espaço do Informe 
-        '------------------------------------------------------------------------------------------------------------
-        PnlContent2.Visible = True
+            '------------------------------------------------------------------------------------------------------------
+            '-- Exibe espaço do Informe 
+            '------------------------------------------------------------------------------------------------------------
+            PnlContent2.Visible = True
 
-
-        vDbSys.Close()
-        vDbSys = Nothing
+        Finally
+            vDbSys.Close()
+            vDbSys = Nothing
+        End Try
 
 
     End Sub
@@ -165,7 +167,7 @@ Partial Class frmComProdVend_content
         sSql = sSql & "        StMovItemDpi.CodLoj  = 100 + CONVERT(int, HIMVCORP.SALAO)  AND  "
         sSql = sSql & "        StMovItemDpi.CodMov = CONVERT(int, HIMVCORP.CODIGO ) "
         sSql = sSql & "   LEFT JOIN HICdFunc "
-        sSql = sSql & "     ON HICdFunc.Codigo = HIMVCORP.CodFunVen  "
+        sSql = sSql & "     ON HICdFunc.Salao  = HIMVCORP.SALAO AND HICdFunc.Codigo = HIMVCORP.CodFunVen  "
         sSql = sSql & "   LEFT JOIN StCliente "
         sSql = sSql & "     ON StCliente.CodCli = HIMVCORP.COD_CLI "
         sSql = sSql & "   LEFT JOIN StCadPro "
