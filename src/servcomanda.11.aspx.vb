@@ -628,8 +628,10 @@ Partial Public Class servcomanda
             sSql = sSql & "   CODIGO    = '" & CodElradex & "' "
             sSql = sSql & " "
             sSql = sSql & "FIM: "
+            gSubExecutaSQL(bd, "BEGIN TRANSACTION")
             If gSubExecutaSQL(bd, sSql) = False Then
                 POST_SubMostraAlerta("GRAVANDO CAMPOS PAGAMENTO:" & gsErro, "")
+                gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                 bd.Close()
                 Exit Sub
             End If
@@ -669,6 +671,7 @@ Partial Public Class servcomanda
 
                 If gSubExecutaSQL(bd, sSql) = False Then
                     POST_SubMostraAlerta("GRAVANDO CARTÃO DE DÉBITO:" & gsErro, "")
+                    gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                     bd.Close()
                     Exit Sub
                 End If
@@ -711,6 +714,7 @@ Partial Public Class servcomanda
 
                 If gSubExecutaSQL(bd, sSql) = False Then
                     POST_SubMostraAlerta("GRAVANDO CARTÃO DE CRÉDITO:" & gsErro, "")
+                    gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                     bd.Close()
                     Exit Sub
                 End If
@@ -726,6 +730,7 @@ Partial Public Class servcomanda
             sSql = sSql & "   EXISTS (SELECT * FROM HIMVCORP Y WHERE Y.SALAO = HIMVPAGT.SALAO AND Y.CODIGO = HIMVPAGT.CODIGO AND Y.COD_PAG  = '" & CodElradex & "') "
             If gSubExecutaSQL(bd, sSql) = False Then
                 POST_SubMostraAlerta("EXCLUINDO REGISTRO DE PAG:" & gsErro, "")
+                gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                 bd.Close()
                 Exit Sub
             End If
@@ -773,6 +778,7 @@ Partial Public Class servcomanda
 
                 If gSubExecutaSQL(bd, sSql) = False Then
                     POST_SubMostraAlerta("PAG CASH:" & gsErro, "")
+                    gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                     bd.Close()
                     Exit Sub
                 End If
@@ -832,6 +838,7 @@ Partial Public Class servcomanda
                 If sSql <> "" Then
                     If gSubExecutaSQL(bd, sSql) = False Then
                         POST_SubMostraAlerta("PAG CHEQUE:" & gsErro, "")
+                        gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                         bd.Close()
                         Exit Sub
                     End If
@@ -882,6 +889,7 @@ Partial Public Class servcomanda
 
                 If gSubExecutaSQL(bd, sSql) = False Then
                     POST_SubMostraAlerta("PAG DEP:" & gsErro, "")
+                    gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                     bd.Close()
                     Exit Sub
                 End If
@@ -937,6 +945,7 @@ Partial Public Class servcomanda
 
                     If gSubExecutaSQL(bd, sSql) = False Then
                         POST_SubMostraAlerta("PAG CDEB:" & gsErro, "")
+                        gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                         bd.Close()
                         Exit Sub
                     End If
@@ -1013,6 +1022,7 @@ Partial Public Class servcomanda
                     If sSql <> "" Then
                         If gSubExecutaSQL(bd, sSql) = False Then
                             POST_SubMostraAlerta("PAG CCRE:" & gsErro, "")
+                            gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                             bd.Close()
                             Exit Sub
                         End If
@@ -1064,6 +1074,7 @@ Partial Public Class servcomanda
 
                 If gSubExecutaSQL(bd, sSql) = False Then
                     POST_SubMostraAlerta("PAG DOLAR:" & gsErro, "")
+                    gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                     bd.Close()
                     Exit Sub
                 End If
@@ -1127,6 +1138,7 @@ Partial Public Class servcomanda
 
                 If gSubExecutaSQL(bd, sSql) = False Then
                     POST_SubMostraAlerta("PAG C.CLIENTE:" & gsErro, "")
+                    gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                     bd.Close()
                     Exit Sub
                 End If
@@ -1182,6 +1194,7 @@ Partial Public Class servcomanda
             If sSQL_Gorjeta <> "" Then
                 If gSubExecutaSQL(bd, sSQL_Gorjeta) = False Then
                     POST_SubMostraAlerta("Gorjeta:" & gsErro, "")
+                    gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                     bd.Close()
                     Exit Sub
                 End If
@@ -1216,6 +1229,14 @@ Partial Public Class servcomanda
 
             If gSubExecutaSQL(bd, sSql) = False Then
                 POST_SubMostraAlerta("Gorjeta:" & gsErro, "")
+                gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                bd.Close()
+                Exit Sub
+            End If
+
+            If gSubExecutaSQL(bd, "COMMIT TRANSACTION") = False Then
+                POST_SubMostraAlerta("GRAVANDO CAMPOS PAGAMENTO:" & gsErro, "")
+                gSubExecutaSQL(bd, "IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
                 bd.Close()
                 Exit Sub
             End If

@@ -183,7 +183,7 @@ Friend Class Frame
     End Function
 End Class
 
-' Raised to stop the whole batch (a trigger's ROLLBACK TRANSACTION).
+' Raised to stop the whole batch (a trigger's ROLLBACK TRANSACTION, or an error under XACT_ABORT ON in a transaction).
 Friend Class BatchAbortException
     Inherits Exception
     Public Number As Integer

@@ -20,6 +20,8 @@ Public Class EngineSession
     Private ReadOnly GlobalTemps As New List(Of String)
 
     Friend LastRowCount As Long
+    Friend TranCount As Integer
+    Private XactAbort As Boolean
     Friend FetchStatus As Integer = -1
     Friend LastIdentity As Long?
     Friend RowCountLimit As Integer
@@ -101,6 +103,8 @@ Public Class EngineSession
 
     Public Sub Reset()
         SyncLock Engine.ExecLock
+            EndTransaction()
+            XactAbort = False
             Try
                 Dim temps As New List(Of String)
                 Using cmd = Cn.CreateCommand()
@@ -122,6 +126,7 @@ Public Class EngineSession
 
     Public Sub Close()
         SyncLock Engine.ExecLock
+            EndTransaction()
             For Each t In GlobalTemps
                 Try
                     Raw("DROP TABLE IF EXISTS tempdb." & Translator.Q(t))
@@ -270,6 +275,16 @@ Public Class EngineSession
         End Try
     End Function
 
+    ' A transaction still open when the connection is reset or closed, or when a trigger or
+    ' (under XACT_ABORT) an error ends it, is rolled back.
+    Private Sub EndTransaction()
+        Try
+            If TranCount > 0 Then Raw("ROLLBACK")
+        Catch
+        End Try
+        TranCount = 0
+    End Sub
+
     ' ---------- errors ----------
 
     Private Sub AddError(number As Integer, message As String, severity As Integer, fr As Frame)
@@ -369,10 +384,12 @@ Public Class EngineSession
             Throw
         Catch ex As TsqlException
             If fr.Kind = FrameKind.Func Then Throw
+            If XactAbort AndAlso TranCount > 0 Then EndTransaction() : Throw New BatchAbortException(ex.Number, ex.Message)
             AddError(ex.Number, ex.Message, ex.Severity, fr)
         Catch ex As SqliteException
             If fr.Kind = FrameKind.Func Then Throw
             Dim t = MapSqlite(ex)
+            If XactAbort AndAlso TranCount > 0 Then EndTransaction() : Throw New BatchAbortException(t.Number, t.Message)
             AddError(t.Number, t.Message, t.Severity, fr)
         Catch ex As Exception
             If fr.Kind = FrameKind.Func Then Throw
@@ -443,9 +460,24 @@ Public Class EngineSession
                 Dim t As TType
                 RowCountLimit = CInt(ToLong(Eval(DirectCast(st, SetRowCountStatement).NumberRows, fr, t)))
             Case TypeOf st Is SetOnOffStatement
-            Case TypeOf st Is RollbackTransactionStatement AndAlso TriggerStack.Count > 0
-                ' The trigger goes on to its end; then the statement is undone and the batch stops.
-                TriggerRolledBack = True
+            Case TypeOf st Is PredicateSetStatement
+                Dim s = DirectCast(st, PredicateSetStatement)
+                If (s.Options And SetOptions.XactAbort) = SetOptions.XactAbort Then XactAbort = s.IsOn
+            Case TypeOf st Is BeginTransactionStatement
+                If TranCount = 0 Then Raw("BEGIN IMMEDIATE")
+                TranCount += 1
+            Case TypeOf st Is CommitTransactionStatement
+                If TranCount = 0 Then Throw New TsqlException(3902, "The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.")
+                TranCount -= 1
+                If TranCount = 0 Then Raw("COMMIT")
+            Case TypeOf st Is RollbackTransactionStatement
+                If TriggerStack.Count > 0 Then
+                    ' The trigger goes on to its end; then the statement is undone and the batch stops.
+                    TriggerRolledBack = True
+                    Return Flow.Normal
+                End If
+                If TranCount = 0 Then Throw New TsqlException(3903, "The ROLLBACK TRANSACTION request has no corresponding BEGIN TRANSACTION.")
+                EndTransaction()
             Case TypeOf st Is ExecuteStatement : ExecExecute(DirectCast(st, ExecuteStatement), fr)
             Case TypeOf st Is DeclareCursorStatement
                 Dim s = DirectCast(st, DeclareCursorStatement)
@@ -935,6 +967,7 @@ Public Class EngineSession
             Raw("RELEASE " & sp)
             If TriggerStack.Count > 0 Then Throw
             TriggerRolledBack = False
+            EndTransaction()
             Throw New BatchAbortException(3609, "The transaction ended in the trigger. The batch has been aborted.")
         Catch ex As Exception
             Try

@@ -299,6 +299,7 @@ Friend Class Translator
             Case "@@ROWCOUNT" : Return Ses.LastRowCount.ToString()
             Case "@@SPID" : Return Ses.Spid.ToString()
             Case "@@FETCH_STATUS" : Return Ses.FetchStatus.ToString()
+            Case "@@TRANCOUNT" : Return Ses.TranCount.ToString()
             Case "@@IDENTITY"
                 t = TType.Money
                 Return If(Ses.LastIdentity.HasValue, Ses.LastIdentity.Value.ToString(), "NULL")
