@@ -252,7 +252,7 @@ Public Class ComandaTests
         Assert.Equal("0,00", V(vItem, "txtTotalServ")) ' already paid in the package
         ' her packages: the sessions left (001), and the one used with the comanda it was used on (002)
         Dim vPacotes = vCx.Cmd("CLI_ListaPacote", "txtCod", vCli).Elements("pac_cliente").ToList()
-        Assert.Equal({"001", mCat.Escova, "Pacote Escovas", "2", "75,00", ""}, {"TIPO", "SERV", "ESPECIFICA", "QTDE", "VALOR_TOT", "CODBAI"}.Select(Function(n) vPacotes(0).Element(n).Value))
+        Assert.Equal({"001", mCat.Escova, "Pacote Escovas", "2", "75,00", ""}, {"TIPO", "SERV", "NOMPAC", "QTDE", "VALOR_TOT", "CODBAI"}.Select(Function(n) vPacotes(0).Element(n).Value))
         Assert.Equal({"002", mCat.Escova, vCod2}, {"TIPO", "SERV", "CODBAI"}.Select(Function(n) vPacotes(1).Element(n).Value))
         Assert.Equal("1", V(vCx.Cmd("CLI_MostraTela", "txtCod", vCli), "FlaTemPac"))
 
