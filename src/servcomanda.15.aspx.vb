@@ -101,6 +101,11 @@ Partial Public Class servcomanda
             End If
 
             If iModo = 3 Or iModo = 4 Then
+                If gUsuarioCorr = "" Then
+                    POST_SubMostraAlerta(gFunRetHTML("Usuário não cadastrado"))
+                    cnEsp.Close()
+                    Exit Sub
+                End If
                 Session("gsUserID_AUT") = gUsuarioCorr
                 Session("gsUserName_AUT") = abrevUsuario
                 vXML = vXML & "<gCodFunVal>" & Crypt(Session("gsUserID_AUT"), gWordCrypt) & "</gCodFunVal>"
@@ -243,7 +248,7 @@ Partial Public Class servcomanda
     Function gFunRetHTML(ByVal rsTexto) As String
         Dim vTexto As String = ""
         For i As Long = 1 To Len(rsTexto)
-            If InStr("ÃÂÁÁ", Mid(rsTexto, i, 1)) > 0 Then
+            If InStr("ÃÂÁÀ", Mid(rsTexto, i, 1)) > 0 Then
                 vTexto = vTexto + "A"
             ElseIf InStr("ãáàâ", Mid(rsTexto, i, 1)) > 0 Then
                 vTexto = vTexto + "a"
@@ -314,7 +319,7 @@ Partial Public Class servcomanda
         vTextoXML = "<?xml version=""1.0"" ?>"
         vTextoXML = vTextoXML & "<xmldata>"
         vTextoXML = vTextoXML & "<erro>1</erro>"
-        vTextoXML = vTextoXML & "<msgerr>" & gFunRetHTML(vMsg) & "</msgerr>"
+        vTextoXML = vTextoXML & "<msgerr>" & HttpUtility.HtmlEncode(gFunRetHTML(vMsg)) & "</msgerr>"
 
         If vCtrlFocus <> "" Then
             vTextoXML = vTextoXML & "<objfocus>" & vCtrlFocus & "</objfocus>"
@@ -493,8 +498,8 @@ Partial Public Class servcomanda
             vComando = vComando & "   B.ABREV "
             vComando = vComando & "FROM "
             vComando = vComando & "   HICAIXINHA A "
-            vComando = vComando & "   LEFT JOIN HICDFUNC B ON B.CODIGO = A.CODFUNC "
-            vComando = vComando & "   LEFT JOIN HICDFUNC E ON E.CODIGO = B.CodEquipe "
+            vComando = vComando & "   LEFT JOIN HICDFUNC B ON B.SALAO = A.SALAO AND B.CODIGO = A.CODFUNC "
+            vComando = vComando & "   LEFT JOIN HICDFUNC E ON E.SALAO = B.SALAO AND E.CODIGO = B.CodEquipe "
             vComando = vComando & "WHERE "
             vComando = vComando & "   A.CODIGO  = '" & Replace(vCodElradex, "'", "''") & "' AND "
             vComando = vComando & "   A.SALAO   = '" & gSalaoCorr & "' AND "
