@@ -31,6 +31,7 @@ Partial Public Class servcomanda
 
             ' Recupera profissionais
             oDRComum = Nothing
+            Try
             sSql = ""
             sSql &= "SELECT "
             sSql &= "   COALESCE(A.SeqRegCar,9999) AS SeqRegCar, "
@@ -88,7 +89,7 @@ Partial Public Class servcomanda
             If gSubOpenDynaset(oCon, sSql, oDRComum) Then
                 If oDRComum.Read Then
                     If gFunMostra(oDRComum, "FlaTrab", 1) = 0 Then
-                        sErro = sErro + "<MsgExp>" + gFunMostra(oDRComum, "MOTIVO", "DIA DE FOLGA") + "</MsgExp>"
+                        sErro = sErro + "<MsgExp>" + System.Web.HttpUtility.HtmlEncode(gFunRetHTML(gFunMostra(oDRComum, "MOTIVO", "DIA DE FOLGA"))) + "</MsgExp>"
                         sErro &= "<TemExp>" & 0 & "</TemExp>"
                         sErro &= "<HorIni>" & "0000" & "</HorIni>"
                         sErro &= "<HorFim>" & "2200" & "</HorFim>"
@@ -176,7 +177,7 @@ Partial Public Class servcomanda
                     sErro &= "<AgeFolga>"
 
                     sErro = sErro + "<CodProf>" + gFunMostra(oDRComum, "CodProf", "") + "</CodProf>"
-                    sErro &= "<motivo>" & gFunRetHTML(gFunMostra(oDRComum, "motivo", "")) & "</motivo>"
+                    sErro &= "<motivo>" & System.Web.HttpUtility.HtmlEncode(gFunRetHTML(gFunMostra(oDRComum, "motivo", ""))) & "</motivo>"
 
                     sErro &= "</AgeFolga>"
                 Loop
@@ -187,6 +188,10 @@ Partial Public Class servcomanda
             POST_XML(sErro)
 
             oCon.Close()
+            Finally
+                If oDRComum IsNot Nothing AndAlso Not oDRComum.IsClosed Then oDRComum.Close()
+                oCon.Close()
+            End Try
         Else
             Session("Message") = "Erro ao abrir BD: " & gsErro
             Session("MessageAltURL") = "../default.aspx"
