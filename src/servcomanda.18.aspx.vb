@@ -86,7 +86,7 @@ Partial Public Class servcomanda
         sSQL += "   NULL AS HorFim "
         sSQL += "FROM "
         sSQL += "   AgeCliente A "
-        sSQL += "   LEFT JOIN HiCdFunc B ON B.CODIGO = A.CodProf "
+        sSQL += "   LEFT JOIN HiCdFunc B ON B.SALAO = A.SALAO AND B.CODIGO = A.CodProf "
         sSQL += "   LEFT JOIN HICDCARGO C ON C.SeqReg = B.SeqRegCar "
         sSQL += "   LEFT JOIN HIMVCORP D ON D.SALAO = A.SALAO AND D.CODIGO = A.CodElradex "
         sSQL += "WHERE "
@@ -130,7 +130,7 @@ Partial Public Class servcomanda
         sSQL += "   dbo.gFunPreencheZero(A.HorFim, 4) AS HorFim "
         sSQL += "FROM "
         sSQL += "   AgeFolga A "
-        sSQL += "   LEFT JOIN HiCdFunc B ON B.CODIGO = A.CodProf  "
+        sSQL += "   LEFT JOIN HiCdFunc B ON B.SALAO = A.SALAO AND B.CODIGO = A.CodProf  "
         sSQL += "   LEFT JOIN HICDCARGO C ON C.SeqReg = B.SeqRegCar "
         sSQL += "WHERE "
         sSQL += "   A.FlaTrab = 0 AND  "
@@ -157,7 +157,7 @@ Partial Public Class servcomanda
                 sRet += "<FlaHorTrun>" & Str(gFunMostra(rs, "FlaHorTrun", 0)) & "</FlaHorTrun>"
                 sRet += "<FlaAberto>" & Str(gFunMostra(rs, "FlaAberto", 0)) & "</FlaAberto>"
                 sRet += "<FlaPago>" & Str(gFunMostra(rs, "FlaPago", 0)) & "</FlaPago>"
-                sRet += "<Obs>" & gFunRetHTML(gFunMostra(rs, "Obs", "")) & "</Obs>"
+                sRet += "<Obs>" & System.Web.HttpUtility.HtmlEncode(gFunRetHTML(gFunMostra(rs, "Obs", ""))) & "</Obs>"
                 If gFunMostra(rs, "QtdAte", 0) = 0 Then
                     sRet += "<QtdAte>" & Str(4) & "</QtdAte>"
                 Else
@@ -307,8 +307,10 @@ Partial Public Class servcomanda
                 sRet += gFunRetHTML(gFunMostra(rs, "DesHora", ""))
                 sRet += "</item_Hora>"
             Loop
+            rs.Close()
         End If
 
+        dbLocal.Close()
         POST_XML(sRet)
     End Sub
 
