@@ -43,6 +43,7 @@ Partial Public Class servcomanda
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), vDbSys) Then
 
             Dim vDbLinha As SqlDataReader = Nothing
+            Try
             Dim vQtdeAte As Integer
             Dim vNomProf As String
             Dim vFlaEncaixe As Boolean
@@ -236,7 +237,7 @@ Partial Public Class servcomanda
             '-- Profissional das Horas mostradas
             vStr = vStr & "<Agenda_cli>"
             vStr = vStr & "<NomProf>" & gFunRetHTML(vNomProf) & "</NomProf>"
-            vStr = vStr & "<Hora>" & vHorAnt & "</Hora>"
+            vStr = vStr & "<Hora>" & HttpUtility.HtmlEncode(vHorAnt) & "</Hora>"
             vStr = vStr + "<FlaEncaixe>" + IIf(vFlaEncaixe, "1", "0") + "</FlaEncaixe>"
             vStr = vStr + "<HorPadrao>" + IIf(vFlaHorPadrao, "1", "0") + "</HorPadrao>"
             vStr = vStr & "<HorSugerida>" & vHorSugerida & "</HorSugerida>"
@@ -279,6 +280,10 @@ Partial Public Class servcomanda
             POST_XML(vStr)
 
             vDbSys.Close()
+            Finally
+                If vDbLinha IsNot Nothing Then vDbLinha.Close()
+                vDbSys.Close()
+            End Try
         Else
             Session("Message") = "Erro ao abrir BD: " & gsErro
             Session("MessageAltURL") = "../default.aspx"
@@ -320,7 +325,7 @@ Partial Public Class servcomanda
             End If
 
             '-- verifica as horas de acordo com a configuracao da empresa
-            vSql = "SELECT * FROM AgeHoras WHERE CodProf = '" & vCodProf & "' AND " & _
+            vSql = "SELECT * FROM AgeHoras WHERE Salao = '" & gSalaoCorr & "' AND CodProf = '" & vCodProf & "' AND " & _
                         "WeekDay = " & Str(Weekday(DateSerial(Mid(vData, 1, 4), Mid(vData, 5, 2), Mid(vData, 7, 2)))) & " "
 
             If gSubOpenDynaset(vDbSys, vSql, vDbLinha) Then
@@ -412,7 +417,7 @@ Partial Public Class servcomanda
                 If vDbLinha.Read Then
                     vRegFeriado = True
                     vStr = vStr & "<Tipo>S</Tipo>"
-                    vStr = vStr & "<Motivo>" & gFunRetHTML(gFunMostra(vDbLinha, "Motivo", "")) & "</Motivo>"
+                    vStr = vStr & "<Motivo>" & HttpUtility.HtmlEncode(gFunRetHTML(gFunMostra(vDbLinha, "Motivo", ""))) & "</Motivo>"
                 End If
 
                 vDbLinha.Close()
@@ -572,7 +577,7 @@ Partial Public Class servcomanda
                         vStr = vStr & "<Data>" & Format(gFunMostra(vDbLinha, "Data", ""), "yyyyMMdd") & "</Data>"
                         vStr = vStr & "<Hora>" & Format(gFunMostra(vDbLinha, "HorIni", 0), "0000") & "</Hora>"
                         vStr = vStr & "<HoraFim>" & Format(gFunMostra(vDbLinha, "HorFim", 0), "0000") & "</HoraFim>"
-                        vStr = vStr & "<Motivo>" & gFunRetHTML(gFunMostra(vDbLinha, "Motivo", "")) & "</Motivo>"
+                        vStr = vStr & "<Motivo>" & HttpUtility.HtmlEncode(gFunRetHTML(gFunMostra(vDbLinha, "Motivo", ""))) & "</Motivo>"
                     End If
                     vDbLinha.Close()
                 End If
