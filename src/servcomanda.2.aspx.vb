@@ -225,12 +225,14 @@ Partial Public Class servcomanda
                     ' When no ticket matches the salon and code, the method alerts and returns
                     ' before anything is posted.
                     mReader.Close()
+                    mDBSalao.Close()
                     POST_SubMostraAlerta("Comanda invalida", "")
                     Exit Sub
                 End If
 
                 mReader.Close()
             Else
+                mDBSalao.Close()
                 POST_SubMostraAlerta("Comanda invalida", "")
                 Exit Sub
             End If
@@ -437,8 +439,8 @@ Partial Public Class servcomanda
             mSQL &= "   A.VALOR "
             mSQL &= "FROM "
             mSQL &= "   HICAIXINHA A "
-            mSQL &= "   LEFT JOIN HICDFUNC B ON B.CODIGO = A.CODFUNC "
-            mSQL &= "   LEFT JOIN HICDFUNC E ON E.CODIGO = B.CodEquipe "
+            mSQL &= "   LEFT JOIN HICDFUNC B ON B.SALAO = A.SALAO AND B.CODIGO = A.CODFUNC "
+            mSQL &= "   LEFT JOIN HICDFUNC E ON E.SALAO = B.SALAO AND E.CODIGO = B.CodEquipe "
             mSQL &= "WHERE "
             mSQL &= "   A.CODIGO  = '" & mCodElradexSQL & "' AND "
             mSQL &= "   A.SALAO   = '" & gSalaoCorr & "' AND "
@@ -451,6 +453,7 @@ Partial Public Class servcomanda
                     myXMLString &= "<cai_VALOR>" & gFunRetHTML(Format(gFunMostra(mReader, "VALOR", 0), "0.00")) & "</cai_VALOR>"
                     myXMLString &= "</item_caixinha>"
                 Loop
+                mReader.Close()
             End If
             myXMLString &= "</Caixinha>"
             myXMLString &= "</Pagamento>"
