@@ -150,7 +150,7 @@ Partial Public Class servcomanda
                     MComando = MComando & "		      HORA = @HORA) "
                     MComando = MComando & "			BREAK "
                     MComando = MComando & "		ELSE "
-                    MComando = MComando & "		   SELECT @HORA = dbo.gFunPreencheZero(CONVERT(INT, @HORA) + 1, 4) "
+                    MComando = MComando & "		   SELECT @HORA = REPLACE(CONVERT(char(5), DATEADD(mi, 1, CONVERT(smalldatetime, SUBSTRING(@HORA,1,2) + ':' + SUBSTRING(@HORA,3,2))), 108), ':', '') "
                     MComando = MComando & "	END "
                 End If
                 MsComandoCmp = MsComandoCmp & "SALAO   = '" & gSalaoCorr & "' ;" & vbNullChar
@@ -171,6 +171,7 @@ Partial Public Class servcomanda
                 MComando = MComando & "SET "
                 MComando = MComando & "   " & gFunInsertUpdate(MsComandoCmp, 1) & " "
                 MComando = MComando & "WHERE "
+                MComando = MComando & "   SALAO    = '" & gSalaoCorr & "' AND "
                 MComando = MComando & "   SeqReg   = " & Str(vSeqReg) & " "
             End If
 
@@ -229,12 +230,16 @@ Partial Public Class servcomanda
                 MComando = MComando & "   AS Coluna "
                 MComando = MComando & "FROM "
                 MComando = MComando & "   AgeCliente A "
-                MComando = MComando & "   LEFT JOIN HiCdFunc B ON B.CODIGO = A.CodProf "
+                MComando = MComando & "   LEFT JOIN HiCdFunc B ON B.SALAO = A.SALAO AND B.CODIGO = A.CodProf "
                 MComando = MComando & "   LEFT JOIN HICDCARGO C ON C.SeqReg = B.SeqRegCar "
                 MComando = MComando & "WHERE "
                 MComando = MComando & "   A.SALAO = '" & gSalaoCorr & "' AND "
                 MComando = MComando & "   A.DATA    = '" & vData & "' AND "
-                MComando = MComando & "   A.HORA    = '" & vHora & "' AND "
+                If vHora = "XXXX" Then
+                    MComando = MComando & "   A.SeqReg  = (SELECT MAX(Z.SeqReg) FROM AgeCliente Z WHERE Z.SALAO = '" & gSalaoCorr & "' AND Z.CodProf = '" & vCodprof & "' AND Z.DATA = '" & vData & "') AND "
+                Else
+                    MComando = MComando & "   A.HORA    = '" & vHora & "' AND "
+                End If
                 MComando = MComando & "   A.CodProf = '" & vCodprof & "'  "
 
                 If gSubOpenDynaset(MCN, MComando, MDr) Then
@@ -324,6 +329,10 @@ Partial Public Class servcomanda
             MComando = MComando & "     ( "
             MComando = MComando & "        HorIni  <= '" & vHoraFimF & "' AND "
             MComando = MComando & "        HorFim  >= '" & vHoraFimF & "' "
+            MComando = MComando & "     ) OR "
+            MComando = MComando & "     ( "
+            MComando = MComando & "        HorIni  >= '" & vHoraF & "' AND "
+            MComando = MComando & "        HorFim  <= '" & vHoraFimF & "' "
             MComando = MComando & "     )"
             MComando = MComando & "   ) AND "
             MComando = MComando & "   SeqReg <> " & Str(vSeqRegF) & " "
@@ -360,6 +369,7 @@ Partial Public Class servcomanda
                 MComando = MComando & "SET "
                 MComando = MComando & "   " & gFunInsertUpdate(MsComandoCmp, 1) & " "
                 MComando = MComando & "WHERE "
+                MComando = MComando & "   SALAO    = '" & gSalaoCorr & "' AND "
                 MComando = MComando & "   SeqReg   = " & Str(vSeqRegF) & " "
             End If
 
@@ -402,7 +412,7 @@ Partial Public Class servcomanda
                 MComando = MComando & "   dbo.gFunPreencheZero(A.HorFim, 4) AS HorFim "
                 MComando = MComando & "FROM "
                 MComando = MComando & "   AgeFolga A "
-                MComando = MComando & "   LEFT JOIN HiCdFunc B ON B.CODIGO = A.CodProf  "
+                MComando = MComando & "   LEFT JOIN HiCdFunc B ON B.SALAO = A.SALAO AND B.CODIGO = A.CodProf  "
                 MComando = MComando & "   LEFT JOIN HICDCARGO C ON C.SeqReg = B.SeqRegCar "
                 MComando = MComando & "WHERE "
                 MComando = MComando & "   A.Salao   = '" & gSalaoCorr & "' AND "
@@ -432,7 +442,7 @@ Partial Public Class servcomanda
                         MContent = MContent & "<FlaHorTrun></FlaHorTrun>"
                         MContent = MContent & "<FlaAberto></FlaAberto>"
 
-                        MContent = MContent & "<Obs>" & gFunRetHTML(gFunMostra(MDr, "Obs", "")) & "</Obs>"
+                        MContent = MContent & "<Obs>" & System.Web.HttpUtility.HtmlEncode(gFunRetHTML(gFunMostra(MDr, "Obs", ""))) & "</Obs>"
 
                         If gFunMostra(MDr, "QtdAte", 0) = 0 Then
                             MContent = MContent & "<QtdAte>" & Str(4) & "</QtdAte>"
