@@ -183,11 +183,13 @@ Partial Public Class servcomanda
                     ' With no matching row, an alert is shown and the method leaves before
                     ' POST_XML, so no XML is sent.
                     rsSalao.Close()
+                    ConnSalao.Close()
                     POST_SubMostraAlerta("Comanda invalida", "")
                     Exit Sub
                 End If
                 rsSalao.Close()
             Else
+                ConnSalao.Close()
                 POST_SubMostraAlerta("Comanda invalida", "")
                 Exit Sub
             End If
@@ -251,7 +253,8 @@ Partial Public Class servcomanda
             SQL = SQL & "         HIMVITEMPRE.CODBAI = HIMVITEM.CODIGO AND            "
             SQL = SQL & "         HIMVITEMPRE.SERV   = HIMVITEM.SERV      "
             SQL = SQL & "   LEFT JOIN HICDFUNC "
-            SQL = SQL & "      ON HICDFUNC.CODIGO = HIMVITEM.CodAju "
+            SQL = SQL & "      ON HICDFUNC.CODIGO = HIMVITEM.CodAju AND "
+            SQL = SQL & "         HICDFUNC.SALAO  = HIMVITEM.SALAO "
             SQL = SQL & "WHERE "
             ' Only this professional's items pass, plus empty slots (no item, CODFUNC null) for
             ' groups linked to the professional in HIFUNSER. A group holding only other staff's
