@@ -87,6 +87,8 @@ Partial Public Class servcomanda
                 sSqlMaster = sSqlMaster & "DtaAdi         = getdate() ;" & Chr(0)
 
                 Sql = ""
+                Sql = Sql & "SET XACT_ABORT ON "
+                Sql = Sql & "BEGIN TRAN "
                 Sql = Sql & "DECLARE "
                 Sql = Sql & "   @CodMov       Integer, "
                 Sql = Sql & "   @CodDoc       char(10), "
@@ -105,7 +107,7 @@ Partial Public Class servcomanda
                 ' per store.
                 Sql = Sql & "   @CodMov = max(CodMov) "
                 Sql = Sql & "FROM "
-                Sql = Sql & "   stMovSaida "
+                Sql = Sql & "   stMovSaida WITH (UPDLOCK, HOLDLOCK) "
                 Sql = Sql & "WHERE "
                 Sql = Sql & "   SeqEmp = 1 AND "
                 Sql = Sql & "   CodLoj = " & Trim(gCtaCtbEstoque) & " "
@@ -125,12 +127,17 @@ Partial Public Class servcomanda
                 Sql = Sql & ""
                 ' The variables declared above must be set before this INSERT runs in the same
                 ' batch, because the field list refers to them.
-                Sql = Sql & "INSERT INTO stMovSaida " & gFunInsertUpdate(sSqlMaster, 0)
+                Sql = Sql & "INSERT INTO stMovSaida " & gFunInsertUpdate(sSqlMaster, 0) & " "
+                Sql = Sql & "EXEC GravaControle @Identidade = @@IDENTITY "
+                Sql = Sql & "COMMIT TRAN "
 
 
-                ' The result of this call is not checked. vDoc is taken from the read-back below,
-                ' so if nothing is found there it stays 0.
-                gSubExecutaSQL(oDb, Sql)
+                ' vDoc is taken from the read-back below, so if nothing is found there it stays 0.
+                If Not gSubExecutaSQL(oDb, Sql) Then
+                    POST_SubMostraAlerta(gFunRetHTML(gsErro), "")
+                    oDb.Close()
+                    Exit Sub
+                End If
                 Sql = ""
                 Sql = Sql & "SELECT "
                 Sql = Sql & "   SeqReg, "
