@@ -243,6 +243,7 @@ Partial Public Class servcomanda
                 Else
                     rdc.Close()
                     POST_SubMostraAlerta("Comanda invalida", "")
+                    dbc.Close()
                     Exit Sub
                 End If
 
@@ -318,6 +319,7 @@ Partial Public Class servcomanda
                 End If
             Else
                 POST_SubMostraAlerta("Comanda invalida", "")
+                dbc.Close()
                 Exit Sub
             End If
 
@@ -391,7 +393,7 @@ Partial Public Class servcomanda
 
             sXML = sXML & "</Servicos>"
 
-            If SEG_PegaHabSalao(dbc, Session("gsUserID"), "CMDREC") Then
+            If gStandAlone <> 0 AndAlso SEG_PegaHabSalao(dbc, Session("gsUserID"), "CMDREC") Then
                 sXML = sXML & "<pnlPagto_enable>1</pnlPagto_enable>"
             Else
                 sXML = sXML & "<pnlPagto_enable>0</pnlPagto_enable>"
@@ -445,11 +447,13 @@ Partial Public Class servcomanda
                 If Len(Trim(mCodCGCCpf)) <= 11 Then
                     If gFunCheckCPF(Trim(mCodCGCCpf)) = False Then
                         POST_SubMostraAlerta("CPF inválido", "")
+                        dbc.Close()
                         Exit Sub
                     End If
                 Else
                     If gFunCheckCGC(Trim(mCodCGCCpf)) = False Then
                         POST_SubMostraAlerta("CNPJ inválido", "")
+                        dbc.Close()
                         Exit Sub
                     End If
                 End If
@@ -459,6 +463,7 @@ Partial Public Class servcomanda
                 bNovoRegistro = True
                 If Trim(mNomCli) = "" Then
                     POST_SubMostraAlerta("Nome inválido", "")
+                    dbc.Close()
                     Exit Sub
                 End If
             Else
