@@ -226,8 +226,10 @@ Partial Public Class servcomanda
             sql = sql & "FROM "
             sql = sql & "   HICDFUNC "
             sql = sql & "   LEFT JOIN HICDFUNC AS HIEQUIPE "
-            sql = sql & "     ON HIEQUIPE.CODIGO = HICDFUNC.CodEquipe "
+            sql = sql & "     ON HIEQUIPE.CODIGO = HICDFUNC.CodEquipe AND "
+            sql = sql & "        HIEQUIPE.SALAO  = HICDFUNC.SALAO "
             sql = sql & "WHERE "
+            sql = sql & "   HICDFUNC.SALAO = '" & gSalaoCorr & "' AND "
             ' This filter is on the joined row, so professionals without a team are dropped
             ' despite the LEFT JOIN. The requested professional is excluded from the list.
             sql = sql & "   HIEQUIPE.CodEquipe = '" & Replace(CodProfissional, "'", "''") & "' AND "
@@ -410,7 +412,7 @@ Partial Public Class servcomanda
             PathFilePessoaComanda = ""
         End If
 
-        If Dir(PathFilePessoaComanda) <> "" Then
+        If PathFilePessoaComanda <> "" AndAlso Dir(PathFilePessoaComanda) <> "" Then
             IO.File.Delete(PathFilePessoaComanda)
         End If
 
@@ -462,7 +464,7 @@ Partial Public Class servcomanda
         End If
 
         ' Promoting requires an existing order photo. An invalid order code also stops here.
-        If Dir(PathFilePessoaComanda) = "" Then
+        If PathFilePessoaComanda = "" OrElse Dir(PathFilePessoaComanda) = "" Then
             POST_SubMostraAlerta("Não existe uma foto vinculada a esta comanda", "")
             Exit Sub
         End If
