@@ -41,7 +41,7 @@ Partial Public Class servcomanda
                 strSQL = strSQL & "FROM "
                 strSQL = strSQL & "   HIMVCORP "
                 strSQL = strSQL & "WHERE "
-                strSQL = strSQL & "   SALAO  <= '" & gSalaoCorr & "' "
+                strSQL = strSQL & "   SALAO  = '" & gSalaoCorr & "' "
 
                 If gSubOpenDynaset(db, strSQL, rs) Then
                     If rs.Read Then
@@ -53,6 +53,8 @@ Partial Public Class servcomanda
                     rs.Close()
                 Else
                     POST_SubMostraAlerta(gsErro, "")
+                    db.Close()
+                    Exit Sub
                 End If
 
 
@@ -305,7 +307,11 @@ Partial Public Class servcomanda
                             strSQL = strSQL + "                AgeCliente "
                             strSQL = strSQL + "             WHERE   "
                             strSQL = strSQL + "                AgeCliente.SeqReg = " & Str(Val(seq)) & " "
-                            gSubExecutaSQL(db, strSQL)
+                            If Not gSubExecutaSQL(db, strSQL) Then
+                                POST_SubMostraAlerta(gFunRetHTML(gsErro), "")
+                                db.Close()
+                                Exit Sub
+                            End If
                         Else
                             If Not Request.QueryString("ChkAteProf_" & i) = Request.QueryString("ChkMrkProf_" & i) Then
                                 strSQL = ""
@@ -342,7 +348,11 @@ Partial Public Class servcomanda
                                 strSQL = strSQL + "   WHERE "
                                 strSQL = strSQL + "      AgeCliente.SeqReg = " & Str(Val(seq)) & " "
                                 strSQL = strSQL + "FIM: "
-                                gSubExecutaSQL(db, strSQL)
+                                If Not gSubExecutaSQL(db, strSQL) Then
+                                    POST_SubMostraAlerta(gFunRetHTML(gsErro), "")
+                                    db.Close()
+                                    Exit Sub
+                                End If
                             End If
                         End If
                     End If
@@ -354,7 +364,7 @@ Partial Public Class servcomanda
 
 
             Xml = ""
-            Xml = Xml & "<sayCodElradex>" & loc_Elradex & "</sayCodElradex>"
+            Xml = Xml & "<sayCodElradex>" & Server.HtmlEncode(loc_Elradex) & "</sayCodElradex>"
             POST_XML(Xml)
             db.Close()
 
