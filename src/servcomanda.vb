@@ -399,6 +399,7 @@ vErro:
         lSql = lSql & "   CodElradex = null, "
         lSql = lSql & "   FlaAberto = 0 "
         lSql = lSql & "WHERE "
+        lSql = lSql & "   AgeCliente.SALAO  = '" & gSalaoCorr & "' AND "
         lSql = lSql & "   AgeCliente.SeqReg = " & Str(vSeqRegAge) & " "
         lSql = lSql & " "
         lSql = lSql & "FIM:  "
@@ -409,6 +410,7 @@ vErro:
 
             POST_XML(lXML)
         End If
+        lConn.Close()
         Exit Sub
 
 vErro:
@@ -521,6 +523,7 @@ vErro:
             lXML = DPI_MostraTelaElradex_atend(vCodElradex, vAuxAgendaCodCli, False)
             POST_XML(lXML)
         End If
+        lConn.Close()
 
         Exit Sub
 
