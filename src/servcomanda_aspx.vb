@@ -28,10 +28,12 @@ Partial Public Class servcomanda
             Dim UserName As String
             Dim strTipo As String
             Dim strProf As String
+            Dim vlPercDesc As Decimal
 
             sqlExec = ""
             updateSQL = ""
             rstAgeCliente = Nothing
+            Try
 
             lcCodElradex = gFunTrataAspa(Request.QueryString.Item("CodElradex"))
             strCliCod = gFunTrataAspa(Request.QueryString.Item("txtCod"))
@@ -225,6 +227,7 @@ Partial Public Class servcomanda
             If gnParDescValor = 0 Then
                 Dim tmpValorDesc As Decimal
                 tmpValorDesc = gFunVal(Request.QueryString.Item("txtDesc")) * gFunVal(Request.QueryString.Item("lblPrecoItemSemDesc")) / 100
+                vlPercDesc = gFunVal(Request.QueryString.Item("txtDesc"))
                 updateSQL = updateSQL & "VALOR_DESC =  " & Str(tmpValorDesc) & " ;" & Chr(0)
                 updateSQL = updateSQL & "[Desc]    =  " & Str(gFunVal(Request.QueryString.Item("txtDesc"))) & " ;" & Chr(0)
                 If gFunVal(Request.QueryString.Item("txtDesc")) <> 0 Then
@@ -232,7 +235,10 @@ Partial Public Class servcomanda
                 End If
             Else
                 Dim tmpPercDesc As Decimal
-                tmpPercDesc = gFunVal(Request.QueryString.Item("txtDesc")) / gFunVal(Request.QueryString.Item("lblPrecoItemSemDesc")) * 100
+                If gFunVal(Request.QueryString.Item("lblPrecoItemSemDesc")) <> 0 Then
+                    tmpPercDesc = gFunVal(Request.QueryString.Item("txtDesc")) / gFunVal(Request.QueryString.Item("lblPrecoItemSemDesc")) * 100
+                End If
+                vlPercDesc = tmpPercDesc
 
                 updateSQL = updateSQL & "VALOR_DESC =  " & Str(gFunVal(Request.QueryString.Item("txtDesc"))) & " ;" & Chr(0)
                 updateSQL = updateSQL & "[Desc]     =  " & Str(tmpPercDesc) & " ;" & Chr(0)
@@ -341,8 +347,8 @@ Partial Public Class servcomanda
                         updateSQL = updateSQL & "COD_CLI    = '" & Trim(strCliCod) & "' ;" & Chr(0)
 
                         updateSQL = updateSQL & "Valor      =  " & Str(gFunMostra(rstAgeCliente, "VALOR_TOT", 0)) & " ;" & Chr(0)
-                        updateSQL = updateSQL & "[DESC]     =  " & Str(gFunVal(Request.QueryString.Item("txtDesc"))) & "  ;" & Chr(0)
-                        updateSQL = updateSQL & "Valor_Tot  =  " & Str(gFunFixa((gFunMostra(rstAgeCliente, "VALOR_TOT", 0) * (100 - gFunVal(Request.QueryString.Item("txtDesc"))) / 100 * 100)) / 100) & " ;" & Chr(0)
+                        updateSQL = updateSQL & "[DESC]     =  " & Str(vlPercDesc) & "  ;" & Chr(0)
+                        updateSQL = updateSQL & "Valor_Tot  =  " & Str(gFunFixa((gFunMostra(rstAgeCliente, "VALOR_TOT", 0) * (100 - vlPercDesc) / 100 * 100)) / 100) & " ;" & Chr(0)
 
                         sqlExec = sqlExec & "IF EXISTS ( "
                         sqlExec = sqlExec & "             SELECT "
@@ -436,6 +442,10 @@ Partial Public Class servcomanda
             End If
 
             db.Close()
+            Finally
+                If rstAgeCliente IsNot Nothing AndAlso Not rstAgeCliente.IsClosed Then rstAgeCliente.Close()
+                db.Close()
+            End Try
         Else
             Session("Message") = "Erro ao abrir BD: " & gsErro
             Session("MessageAltURL") = "../default.aspx"
