@@ -113,7 +113,7 @@ Partial Public Class servtabela
                             ' Reached only on row 101. The row is not listed; its INDICE is
                             ' wrapped in a MostraTela_fornec call and sent as the next-page
                             ' marker.
-                            Dim sIndice As String = "MostraTela_fornec('" + gFunMostra(ds, "INDICE", "") + "');"
+                            Dim sIndice As String = "MostraTela_fornec('" + HttpUtility.JavaScriptStringEncode(CStr(gFunMostra(ds, "INDICE", ""))) + "');"
 
                             sHTML = sHTML & "<ult_item>"
                             sHTML = sHTML & HttpUtility.HtmlEncode(sIndice)
@@ -282,10 +282,11 @@ Partial Public Class servtabela
                     sTemp_WHERE = sTemp_WHERE & "           HIMVCORP Y "
                     sTemp_WHERE = sTemp_WHERE & "        WHERE "
                     sTemp_WHERE = sTemp_WHERE & "           Y.SALAO  = '" & gSalaoCorr & "' AND "
-                    ' With no professional and no service filter, only the client's movement with
-                    ' the highest CODIGO is tested. So the date range checks that movement, not
-                    ' any movement.
-                    sTemp_WHERE = sTemp_WHERE & "           Y.CODIGO = (SELECT MAX(Z.CODIGO) FROM HIMVCORP Z WHERE Z.COD_CLI = C.CodCli) "
+                    sTemp_WHERE = sTemp_WHERE & "           Y.COD_CLI = C.CodCli AND "
+                    ' With no professional and no service filter, only the client's movement in
+                    ' the current salon with the highest CODIGO is tested. So the date range
+                    ' checks that movement, not any movement.
+                    sTemp_WHERE = sTemp_WHERE & "           Y.CODIGO = (SELECT MAX(Z.CODIGO) FROM HIMVCORP Z WHERE Z.SALAO = Y.SALAO AND Z.COD_CLI = C.CodCli) "
 
                     If sDtaServidas_Ini <> "" Then
                         sTemp_WHERE = sTemp_WHERE & "           AND Y.DATA >= '" & Replace(sDtaServidas_Ini, "'", "''") & "' "
@@ -511,7 +512,7 @@ Partial Public Class servtabela
 
                             ' Row 101 is not listed; its INDICE becomes the marker for the next
                             ' client page.
-                            Dim sIndice As String = "MostraTela_cliente('" + gFunMostra(ds, "INDICE", "") + "');"
+                            Dim sIndice As String = "MostraTela_cliente('" + HttpUtility.JavaScriptStringEncode(CStr(gFunMostra(ds, "INDICE", ""))) + "');"
 
                             sHTML = sHTML & "<ult_item>"
                             sHTML = sHTML & HttpUtility.HtmlEncode(sIndice)
