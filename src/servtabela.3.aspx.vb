@@ -61,7 +61,7 @@ Partial Public Class servtabela
                     End If
                 End If
             ElseIf Request.QueryString("Tabela") = "HIESTAC" Then
-                If Val(sSeqReg) <> 0 Then
+                If Val(sSeqReg) <> 0 OrElse Trim(sSeqReg) = "0000" Then
                     If Request.QueryString("HORA") <> Mid(Request.QueryString("SeqReg"), 1, 2) & ":" & Mid(Request.QueryString("SeqReg"), 3, 2) Then
                         sSQL = "SELECT * FROM HIESTAC WHERE HORA = '" & gFunTrataAspa(Request.QueryString("HORA")) & "' "
                         If gSubOpenDynaset(nsdbOrcamentoCab, sSQL, rrsMST) Then
@@ -230,6 +230,10 @@ Partial Public Class servtabela
                             sCodFam = Format(1, New String("0"c, Len(gFunPegaParametro("gParCodigoFamilia", ""))))
                         End If
                         rrsMST.Close()
+                    Else
+                        POST_SubMostraAlerta("Erro:" & gsErro, "")
+                        nsdbOrcamentoCab.Close()
+                        Exit Sub
                     End If
                     sSQL = ""
                     sSQL = sSQL & "INSERT INTO StFamilia (CodFam, Descricao) "
