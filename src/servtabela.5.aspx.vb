@@ -23,6 +23,7 @@ Partial Class servtabela
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), dbCon) Then
             Dim dbSta As SqlClient.SqlDataReader = Nothing
+            Try
             Dim strSql As String
 
             ' A missing CodPrd parameter gives Nothing. VB's <> "" treats Nothing as empty, so a
@@ -273,7 +274,10 @@ Partial Class servtabela
             ' one string.
             Call POST_XML(sNoXML)
 
-            dbCon.Close()
+            Finally
+                If dbSta IsNot Nothing AndAlso Not dbSta.IsClosed Then dbSta.Close()
+                dbCon.Close()
+            End Try
         Else
             ' The message and return URL are stored in the session before the error display is
             ' called.
