@@ -299,6 +299,10 @@ Partial Public Class servtabela
                 End If
 
                 VbRs.Close()
+            Else
+                Call POST_SubMostraAlerta("Erro:" & gsErro, "")
+                VbAdodb.Close()
+                Exit Sub
             End If
 
             sCodServ = Request.QueryString("cboGrupo") & sCodServ
