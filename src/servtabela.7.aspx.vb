@@ -26,6 +26,7 @@ Partial Public Class servtabela
         'inicialização das variaveis
         sCodPrd = Request.QueryString("CodPrd")
         lFlaDirCli = False
+        Try
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), oDbConn) = False Then
             Session("Message") = "Erro ao abrir BD: " & gsErro
@@ -117,11 +118,11 @@ Partial Public Class servtabela
                 Exit Sub
             End If
 
-            'se o codigo do produto estiver vazio(novo produto)
-            'realiza a consulta para ver se já não existe
-            If sCodPrd = "" Then
+            'realiza a consulta para ver se o codigo já não existe
+            'em outro produto (novo produto ou alteração)
+            If Trim(sLaCodInt) <> "" Then
                 'Monta o SQL para pesquisar se já existe o Produto
-                SQL = "SELECT Count(*) as CodPrdmax FROM StCadPro WHERE CodInt = '" & gFunTrataAspa(Trim(sLaCodInt)) & "' OR CodPrd = '" & gFunTrataAspa(Trim(sLaCodInt)) & "' "
+                SQL = "SELECT Count(*) as CodPrdmax FROM StCadPro WHERE (CodInt = '" & gFunTrataAspa(Trim(sLaCodInt)) & "' OR CodPrd = '" & gFunTrataAspa(Trim(sLaCodInt)) & "') AND CodPrd <> '" & gFunTrataAspa(sCodPrd) & "' "
 
                 'realiza a abertura e a validação na consulta do comando SQL
                 If gSubOpenDynaset(oDbConn, SQL, oDb) = True Then
@@ -377,13 +378,13 @@ Partial Public Class servtabela
         'grava o ultimo usuario a editar
         If lFlaDirCli = True Then
             SQLAdicional = SQLAdicional & "DtaEdt         = getdate() ;" & Chr(0) & "  "
-            SQLAdicional = SQLAdicional + "UserID         = '" + Session("gsUserName") + "' ;" + Chr(0) + "  "
+            SQLAdicional = SQLAdicional + "UserID         = '" + gFunTrataAspa(Session("gsUserName")) + "' ;" + Chr(0) + "  "
         End If
 
         If sCodPrd = "" Then
             sLaCodigo = ""
             SQLAdicional = SQLAdicional & "DT_INC         = getdate() ;" & Chr(0)
-            SQLAdicional = SQLAdicional + "UserIDAdd          = '" + Session("gsUserName") + "' ;" + Chr(0) + "  "
+            SQLAdicional = SQLAdicional + "UserIDAdd          = '" + gFunTrataAspa(Session("gsUserName")) + "' ;" + Chr(0) + "  "
 
             If gParCodigoMaterialAuto Then
                 If gParCodMatCodFam Then
@@ -419,6 +420,10 @@ Partial Public Class servtabela
                         'Fecha o objeto
                         oDb.Close()
 
+                    Else
+                        POST_SubMostraAlerta("Erro:" & gsErro, "")
+                        oDbConn.Close()
+                        Exit Sub
                     End If
 
                 Else
@@ -450,6 +455,10 @@ Partial Public Class servtabela
                         'Fecha o objeto
                         oDb.Close()
 
+                    Else
+                        POST_SubMostraAlerta("Erro:" & gsErro, "")
+                        oDbConn.Close()
+                        Exit Sub
                     End If
                 End If
 
@@ -657,7 +666,7 @@ Partial Public Class servtabela
             SQL = SQL & "  @Data        = '" & Format(Now, "yyyyMMdd") & "', "
             SQL = SQL & "  @Descricao   = 'Saldo inicial', "
             SQL = SQL & "  @Qtde        = " & Str(gFunVal(sLaQtdIni) - nTipo) & " , "
-            SQL = SQL + "  @UserName    = '" + Session("gsUserName") + "' "
+            SQL = SQL + "  @UserName    = '" + gFunTrataAspa(Session("gsUserName")) + "' "
             If gSubExecutaSQL(oDbConn, SQL) = False Then
                 POST_SubMostraAlerta("Erro:" & gsErro, "")
                 oDbConn.Close()
@@ -732,6 +741,11 @@ Partial Public Class servtabela
         POST_XML(sXmlRetorno)
 
         oDbConn.Close()
+
+        Finally
+            If oDb IsNot Nothing AndAlso Not oDb.IsClosed Then oDb.Close()
+            oDbConn.Close()
+        End Try
 
     End Sub
 
