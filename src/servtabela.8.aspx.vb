@@ -373,7 +373,7 @@ Partial Public Class servtabela
 
         rsSaida = ""
         For zz = 1 To Len(rsTexto)
-            If InStr("ÃÂÁÁ", Mid(rsTexto, zz, 1)) > 0 Then
+            If InStr("ÃÂÁÀ", Mid(rsTexto, zz, 1)) > 0 Then
                 rsSaida = rsSaida & "A"
             ElseIf InStr("ãáàâ", Mid(rsTexto, zz, 1)) > 0 Then
                 rsSaida = rsSaida & "a"
@@ -438,7 +438,7 @@ Partial Public Class servtabela
         strRetorno = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " ?>"
         strRetorno = strRetorno & "<xmldata>"
         strRetorno = strRetorno & "<erro>1</erro>"
-        strRetorno = strRetorno & "<msgerr>" & gFunRetHTML(vMsg) & "</msgerr>"
+        strRetorno = strRetorno & "<msgerr>" & HttpUtility.HtmlEncode(gFunRetHTML(vMsg)) & "</msgerr>"
         If vCtrlFocus <> "" Then strRetorno = strRetorno & "<objfocus>" & vCtrlFocus & "</objfocus>"
         strRetorno = strRetorno & "</xmldata>"
 
