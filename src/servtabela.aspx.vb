@@ -224,7 +224,7 @@ Partial Public Class servtabela
             If Mid(Request.QueryString.Keys(I), 1, 9) = "txtHorIni" Then
                 varHor = Mid(Request.QueryString.Keys(I), 10)
                 If Len(Trim(varHor)) = 1 Then
-                    If Request.QueryString(Request.QueryString.Keys(I)) <> "" And Request.QueryString(Request.QueryString.Keys(I)) <> "__:__" Then
+                    If Request.QueryString(Request.QueryString.Keys(I)) <> "" And Request.QueryString(Request.QueryString.Keys(I)) <> "__:__" And Request.QueryString("txtHorFim" & varHor) <> "" And Request.QueryString("txtHorFim" & varHor) <> "__:__" Then
                         strSQL = ""
                         strSQL = strSQL & "IF EXISTS ( SELECT * FROM AgeHoras "
                         strSQL = strSQL & "   WHERE "
