@@ -68,7 +68,7 @@ Partial Public Class servtabela
                         XMLUsuarios &= "<SeqCargo>" & Trim(gFunMostra(iDBRes, "SeqCargo", 0)) & "</SeqCargo>"
                         XMLUsuarios &= "<codigo>" & HttpUtility.HtmlEncode(gFunMostra(iDBRes, "Codigo", "")) & "</codigo>"
                         If gFunMostra(iDBRes, "AbrevEqu", "") <> "" Then
-                            XMLUsuarios &= "<nome>" & HttpUtility.HtmlEncode(gFunMostra(iDBRes, "Abrev", "")) & "[" & gFunMostra(iDBRes, "AbrevEqu", "") & "]" & "</nome>"
+                            XMLUsuarios &= "<nome>" & HttpUtility.HtmlEncode(gFunMostra(iDBRes, "Abrev", "")) & "[" & HttpUtility.HtmlEncode(gFunMostra(iDBRes, "AbrevEqu", "")) & "]" & "</nome>"
                         Else
                             XMLUsuarios &= "<nome>" & HttpUtility.HtmlEncode(gFunMostra(iDBRes, "Abrev", "")) & "</nome>"
                         End If
@@ -101,6 +101,12 @@ Partial Public Class servtabela
         Dim iDBRes As SqlDataReader = Nothing
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), iSqlDBConID) = True Then
+
+            If SEG_PegaHabSalao(iSqlDBConID, Session("gsUserID"), "TABFUN") = False Then
+                POST_XML(XMLUsuarios)
+                iSqlDBConID.Close()
+                Exit Sub
+            End If
 
             Dim bInclusao As Boolean
             Dim U_Codigo As String = Replace(Request.QueryString.Item("txtCodigo"), "'", "''")
@@ -154,6 +160,10 @@ Partial Public Class servtabela
                         U_Codigo = Format(Val(gFunMostra(iDBRes, "CODIGO", "")) + 1, "000")
                     End If
                     iDBRes.Close()
+                Else
+                    POST_SubMostraAlerta("Erro:" & gsErro, "")
+                    iSqlDBConID.Close()
+                    Exit Sub
                 End If
             End If
 
@@ -232,7 +242,7 @@ Partial Public Class servtabela
 
                     _WeekDay = Trim(_Idx1)
 
-                    If Len(Trim(_WeekDay)) = 1 And Request.QueryString(_ObjName1) <> "" And Request.QueryString(_ObjName1) <> "__:__" Then
+                    If Len(Trim(_WeekDay)) = 1 And Request.QueryString(_ObjName1) <> "" And Request.QueryString(_ObjName1) <> "__:__" And Request.QueryString(_ObjName2) <> "" And Request.QueryString(_ObjName2) <> "__:__" Then
                         sSQL = ""
                         sSQL &= "   INSERT INTO AgeHoras (Salao, CodProf, WeekDay, HorIni, HorFim) "
                         sSQL &= "   VALUES ( "
@@ -355,7 +365,7 @@ Partial Public Class servtabela
                     XMLUsuarios &= "<codigo>" & HttpUtility.HtmlEncode(gFunMostra(iDBRes, "Codigo", "")) & "</codigo>"
                     XMLUsuarios &= "<CodOrdem>" & Format(gFunMostra(iDBRes, "SeqCargo", 0), "00000") & Format(Val(gFunMostra(iDBRes, "Codigo", 0)), "00000") & "</CodOrdem>"
                     If gFunMostra(iDBRes, "AbrevEqu", "") <> "" Then
-                        XMLUsuarios &= "<nome>" & HttpUtility.HtmlEncode(gFunMostra(iDBRes, "Abrev", "")) & "[" & gFunMostra(iDBRes, "AbrevEqu", "") & "]" & "</nome>"
+                        XMLUsuarios &= "<nome>" & HttpUtility.HtmlEncode(gFunMostra(iDBRes, "Abrev", "")) & "[" & HttpUtility.HtmlEncode(gFunMostra(iDBRes, "AbrevEqu", "")) & "]" & "</nome>"
                     Else
                         XMLUsuarios &= "<nome>" & HttpUtility.HtmlEncode(gFunMostra(iDBRes, "Abrev", "")) & "</nome>"
                     End If
@@ -392,6 +402,12 @@ Partial Public Class servtabela
         End If
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), iSqlDBConID) = True Then
+
+            If SEG_PegaHabSalao(iSqlDBConID, Session("gsUserID"), "TABFUN") = False Then
+                POST_XML(XMLUsuarios)
+                iSqlDBConID.Close()
+                Exit Sub
+            End If
 
             sSQL = "DELETE AgeHoras WHERE Salao = '" & gFunPegaParametroSQL(iSqlDBConID, "gSalaoCorr", "") & "' AND CodProf = '" & U_Codigo & "' "
             gSubExecutaSQL(iSqlDBConID, sSQL)
