@@ -71,6 +71,7 @@ Public Class welcome_register
 
         ' se passou no teste da conexão
         If Not semErro Then
+          Try
             ' le serial do sistema operacional
             Dim szSerial As String
             szSerial = ""
@@ -118,6 +119,9 @@ Public Class welcome_register
                 oCmd.Parameters.AddWithValue("@NumTel", Me.txtNumTel.Text)
                 oCmd.ExecuteNonQuery()
             End Using
+          Finally
+            oCon.Dispose()
+          End Try
 
         End If
 
