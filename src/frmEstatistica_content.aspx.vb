@@ -491,6 +491,8 @@ Partial Public Class frmEstatistica_content
 
             '-------------------------------------------------------------------------
 
+            lConnectA.Close()
+
             '   Visualiza Panel
             PnlContent2.Visible = True
         Else
@@ -884,6 +886,8 @@ Partial Public Class frmEstatistica_content
 
             '-------------------------------------------------------------------------
 
+            lConnectA.Close()
+
             '   Visualiza Panel
             PnlContent2.Visible = True
         Else
@@ -1272,6 +1276,8 @@ Partial Public Class frmEstatistica_content
             End If
 
             '-------------------------------------------------------------------------
+
+            lConnectA.Close()
 
             '   Visualiza Panel
             PnlContent2.Visible = True

@@ -193,6 +193,8 @@ Partial Public Class frmFechaMesProf_content
                 drAccess.Close()
             End If
 
+            cmdDatabase.Close()
+
             PnlContent2.Visible = True
         Else
             pnlErro.Visible = True
