@@ -16,6 +16,7 @@ Public Class frmReport
             Dim DbSys As New SqlConnection
 
             If gSubAbreDatabase(Me.Session("UserDB"), Me.Session("Password"), DbSys) Then
+              Try
 
                 Dim lsSQL As String = ""
                 Dim dr As SqlDataReader = Nothing
@@ -116,7 +117,9 @@ Public Class frmReport
                     DivMenu.FindItem("mnuRelac/MnuListaProd2").Enabled = False
                 End If
 
+              Finally
                 DbSys.Close()
+              End Try
 
             End If
 
