@@ -19,6 +19,11 @@ Partial Public Class frmConTabela
                     Exit Sub
                 End If
                 ConnTrans.Close()
+            Else
+                Session("Message") = "Usuário sem permissão para fazer esta alteração"
+                Session("NotBack") = 1
+                Response.Redirect("/_erro/frmErro.aspx")
+                Exit Sub
             End If
         End If
 

@@ -19,6 +19,11 @@ Partial Public Class frmConUsers
                 Else
                     oData.Close()
                 End If
+            Else
+                Session("Message") = "Usuário sem permissão para fazer esta alteração"
+                Session("NotBack") = 1
+                Response.Redirect("/_erro/frmErro.aspx")
+                Exit Sub
             End If
         Else
             Session("Message") = "Usuário sem permissão para fazer esta alteração"
