@@ -202,7 +202,7 @@ Partial Public Class servcomanda
                 While dr.Read = True
                     sXML = sXML & "<AgeFolga>"
                     sXML = sXML & "<Data>" & Format(gFunMostra(dr, "Data", ""), "yyyyMMdd") & "</Data>"
-                    sXML = sXML & "<motivo>" & gFunRetHTML(gFunMostra(dr, "motivo", "")) & "</motivo>"
+                    sXML = sXML & "<motivo>" & HttpUtility.HtmlEncode(gFunRetHTML(gFunMostra(dr, "motivo", ""))) & "</motivo>"
                     sXML = sXML & "</AgeFolga>"
                 End While
 
@@ -262,7 +262,7 @@ Partial Public Class servcomanda
             sSQL = sSQL + "   NULL AS HorFim "
             sSQL = sSQL + "FROM "
             sSQL = sSQL + "   AgeCliente A "
-            sSQL = sSQL + "   LEFT JOIN HiCdFunc B ON B.CODIGO = A.CodProf "
+            sSQL = sSQL + "   LEFT JOIN HiCdFunc B ON B.SALAO = A.SALAO AND B.CODIGO = A.CodProf "
             sSQL = sSQL + "   LEFT JOIN HICDCARGO C ON C.SeqReg = B.SeqRegCar "
             sSQL = sSQL + "WHERE "
             sSQL = sSQL + "   A.SALAO = '" & gSalaoCorr & "' AND "
@@ -299,7 +299,7 @@ Partial Public Class servcomanda
             sSQL = sSQL + "   dbo.gFunPreencheZero(A.HorFim, 4) AS HorFim "
             sSQL = sSQL + "FROM "
             sSQL = sSQL + "   AgeFolga A "
-            sSQL = sSQL + "   LEFT JOIN HiCdFunc B ON B.CODIGO = A.CodProf  "
+            sSQL = sSQL + "   LEFT JOIN HiCdFunc B ON B.SALAO = A.SALAO AND B.CODIGO = A.CodProf  "
             sSQL = sSQL + "   LEFT JOIN HICDCARGO C ON C.SeqReg = B.SeqRegCar "
             sSQL = sSQL + "WHERE "
             sSQL = sSQL + "   A.FlaTrab = 0 AND  "
@@ -340,7 +340,7 @@ Partial Public Class servcomanda
                     sXML = sXML & "<FlaEncaixe>" & Str(gFunMostra(dr, "FlaEncaixe", 0)) & "</FlaEncaixe>"
                     sXML = sXML & "<FlaHorTrun>" & Str(gFunMostra(dr, "FlaHorTrun", 0)) & "</FlaHorTrun>"
                     sXML = sXML & "<FlaAberto>" & Str(gFunMostra(dr, "FlaAberto", 0)) & "</FlaAberto>"
-                    sXML = sXML & "<Obs>" & gFunRetHTML(gFunMostra(dr, "Obs", "")) & "</Obs>"
+                    sXML = sXML & "<Obs>" & HttpUtility.HtmlEncode(gFunRetHTML(gFunMostra(dr, "Obs", ""))) & "</Obs>"
 
                     ' This repeats the SQL default of 4 so the client divides by the same slot
                     ' length the query used.

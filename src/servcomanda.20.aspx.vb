@@ -80,6 +80,7 @@ Partial Public Class servcomanda
                 sQuery += "DELETE "
                 sQuery += "   AgeCliente "
                 sQuery += "WHERE "
+                sQuery += "   SALAO  = '" & gSalaoCorr & "' AND "
                 sQuery += "   SeqReg = " & Str(iSeq) & " "
 
             Else
@@ -88,6 +89,7 @@ Partial Public Class servcomanda
                 sQuery += "DELETE "
                 sQuery += "   AgeFolga "
                 sQuery += "WHERE "
+                sQuery += "   Salao  = '" & gSalaoCorr & "' AND "
                 sQuery += "   SeqReg = " & Str(iSeq) & " "
 
             End If
