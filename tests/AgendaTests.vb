@@ -91,7 +91,7 @@ Public Class AgendaTests
         Dim vMaster = mSite.Master()
         Dim vProf = NewStaff(vMaster, "AGINICIA", "Iris Campos", SaturdayProf)
         SaveCompany(vMaster)
-        vMaster.Cmd("AGE_GravaHoraEsp", "vHorEsp_CodProf", vProf, "vHorEsp_Data", "20310104", "cbotipoHoraEsp", "S", "txtMotivoEsp", "Congresso")
+        vMaster.Cmd("AGE_GravaHoraEsp", "vHorEsp_CodProf", vProf, "vHorEsp_Data", "20310104", "cbotipoHoraEsp", "S", "txtMotivoEsp", "Congresso & Feira")
 
         Dim vDia = vMaster.Cmd("AGE_Inicia", "Data", "20310104")
         Dim vItem = vDia.Element("profissional").Elements("item_prof").Single(Function(x) x.Element("Codigo").Value = vProf)
@@ -101,7 +101,7 @@ Public Class AgendaTests
         Assert.Equal({"1", "0800", "2000"}, {vSalao.Element("TemExp").Value, vSalao.Element("HorIni").Value, vSalao.Element("HorFim").Value})
         Dim vHoras = vDia.Element("horas").Elements("AgeHora").Single(Function(x) x.Element("CodProf").Value = vProf)
         Assert.Equal({"0900", "1800"}, {vHoras.Element("HorIni").Value, vHoras.Element("HorFim").Value})
-        Assert.Equal("Congresso", vDia.Element("folgas").Elements("AgeFolga").Single(Function(x) x.Element("CodProf").Value = vProf).Element("motivo").Value)
+        Assert.Equal("Congresso & Feira", vDia.Element("folgas").Elements("AgeFolga").Single(Function(x) x.Element("CodProf").Value = vProf).Element("motivo").Value)
     End Sub
 
     <Fact>
@@ -199,6 +199,10 @@ Public Class AgendaTests
         Assert.Equal({"S", "Aviso!", "ligar"}, {"Tipo", "NomCli_comp", "Obs"}.Select(Function(n) vAviso.Element(n).Value))
         Dim vFolga = Block(vMaster, vProf, "20310215", "15:00", "16:00", "Reuniao").Element("AgeCliente")
         Assert.Equal({"F", "1500", "1600"}, {"Tipo", "Hora", "HoraFim"}.Select(Function(n) vFolga.Element(n).Value))
+        ' XXXX: the hour is chosen by the save (now's first free minute); the answer is the new booking
+        Dim vAuto = Book(vMaster, vProf, "20310215", "XXXX", "Eva Rocha").Element("AgeCliente")
+        Assert.Equal("Eva Rocha", vAuto.Element("NomCli_comp").Value)
+        Assert.True(CInt(vAuto.Element("SeqReg").Value) > CInt(vAviso.Element("SeqReg").Value))
     End Sub
 
     <Fact>
@@ -209,6 +213,8 @@ Public Class AgendaTests
         Assert.Equal("Ja tem agendamento neste horario", Msg(Book(vMaster, vProf, "20310222", "1000", "", vTipo:="S")))
         Block(vMaster, vProf, "20310222", "14:00", "15:30", "Curso")
         Assert.Equal("Horario coincide com outro agendamento", Msg(Block(vMaster, vProf, "20310222", "15:00", "16:00", "Outro")))
+        ' a block that encloses the existing one
+        Assert.Equal("Horario coincide com outro agendamento", Msg(Block(vMaster, vProf, "20310222", "13:00", "16:00", "Outro")))
     End Sub
 
     <Fact>

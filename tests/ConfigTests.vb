@@ -86,6 +86,13 @@ Public Class ConfigTests
         Assert.Equal("45,00", vBrowser.Tab("USU_MostraTela", "codigo", vCodigo).Element("user").Element("COMISSAO").Value)
         Assert.Contains(vBrowser.Tab("USU_Lista").Descendants("item_user"), Function(x) x.Element("codigo").Value = vCodigo AndAlso x.Element("nome").Value = "T9ANA")
 
+        ' a team leader whose abbreviation has "&"
+        Dim vChefe = NewStaff(vBrowser, "T9A&B", "Chefe", "cboTipoProf", "P")
+        Dim vBia = vBrowser.Tab("USU_Grava", "txtCodigo", "", "txtAbrev", "T9BIA", "txtNome", "Bia", "cboTipoProf", "A", "cboEquipe", vChefe).Element("user")
+        Assert.Equal("T9BIA[T9A&B]", vBia.Element("nome").Value)
+        Assert.Contains(vBrowser.Tab("USU_Lista").Descendants("nome"), Function(x) x.Value = "T9BIA[T9A&B]")
+        vBrowser.Tab("USU_Exclui", "txtCodigo", vBia.Element("codigo").Value, "txtAbrev", "T9BIA")
+        vBrowser.Tab("USU_Exclui", "txtCodigo", vChefe, "txtAbrev", "T9A&B")
         Assert.Equal("0", vBrowser.Tab("USU_Exclui", "txtCodigo", vCodigo, "txtAbrev", "T9ANA").Element("erro").Value)
         Assert.DoesNotContain(vBrowser.Tab("USU_Lista").Descendants("codigo"), Function(x) x.Value = vCodigo)
     End Sub
@@ -118,6 +125,11 @@ Public Class ConfigTests
             If vCaso.Item1 = "HIESTAC" Then
                 Assert.Equal("2345", vSeqReg)
                 Assert.Equal("Ja existe este horario cadastrado", vBrowser.Tab("TAB_Grava", "Tabela", "HIESTAC", "SeqReg", "", "HORA", "23:45", "VALOR", "1").Element("msgerr").Value)
+                ' the midnight rate (SeqReg 0000) is edited, not taken for a new one
+                Assert.Equal("0000", vBrowser.Tab("TAB_Grava", "Tabela", "HIESTAC", "SeqReg", "", "HORA", "00:00", "VALOR", "5").Element("SeqReg").Value)
+                Assert.Null(vBrowser.Tab("TAB_Grava", "Tabela", "HIESTAC", "SeqReg", "0000", "HORA", "00:00", "VALOR", "7").Element("msgerr"))
+                Assert.Contains("<SeqReg>0000</SeqReg><HORA>00:00</HORA><VALOR>7,00</VALOR>", Tela("HIESTAC"))
+                vBrowser.Tab("TAB_Exclui", "Tabela", "HIESTAC", "SeqReg", "0000")
             End If
             If vCaso.Item1 = "HICDCARGO" Then
                 vBrowser.Tab("TAB_Grava", "Tabela", "HICDCARGO", "SeqReg", vSeqReg, "NomCar", "T9Chefe", "CodOrd", "8")
@@ -230,6 +242,7 @@ Public Class ConfigTests
     Public Sub ClientsRefuseAnInvalidCpfAndAnEmptyName()
         Dim vBrowser = mSite.Master()
         Assert.Equal("CPF invalido", vBrowser.Tab("CLI_Grava", "SeqReg", "", "txtNomCli", "Joao", "txtCodCgcCpf", "123.456.789-00").Element("msgerr").Value)
+        Assert.Equal("CPF invalido", vBrowser.Tab("CLI_Grava", "SeqReg", "", "txtNomCli", "Joao", "txtCodCgcCpf", "529.982.247-33").Element("msgerr")?.Value)
         Assert.Equal("CNPJ invalido", vBrowser.Tab("CLI_Grava", "SeqReg", "", "txtNomCli", "Joao", "txtCodCgcCpf", "11222333000100").Element("msgerr").Value)
         Assert.Equal("Nome invalido", vBrowser.Tab("CLI_Grava", "SeqReg", "", "txtNomCli", " ").Element("msgerr").Value)
     End Sub

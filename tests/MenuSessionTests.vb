@@ -78,6 +78,8 @@ Public Class MenuSessionTests
         Dim vOper = vBrowser.Cmd("SEG_Login", "GetUsuario", "T5OPER", "GetSenha", "oper5", "Modo", "3", "PerDesc", "8").Element("gCodFunVal").Value
         Dim vXml = vBrowser.Cmd("SEG_Login", "GetUsuario", "T5OPER", "GetSenha", "oper5", "Modo", "4", "PerDesc", "6")
         Assert.Equal("Desconto acima do permitido para este usuario [5,00%]", vXml.Element("msgerr").Value)
+        vXml = vBrowser.Cmd("SEG_Login", "GetUsuario", "NINGUEM", "GetSenha", "x", "Modo", "3", "PerDesc", "1")
+        Assert.Equal("1|Usuario nao cadastrado", vXml.Element("erro").Value & "|" & vXml.Element("msgerr")?.Value)
         vXml = vBrowser.Cmd("SEG_PegaHabSalao", "UserID", vOper)
         Assert.Equal("1", vXml.Element("erro").Value)
         Assert.Equal("Usuario sem permissao para dar desconto", vXml.Element("msgerr").Value)

@@ -212,6 +212,9 @@ Public Class ReportTests
         Assert.Contains("Família : Grupo RelK " & D.Serv & " Corte RelK 50,00", Text(ReportPage("_report/frmListaServ_content.aspx")))
         Assert.Contains(D.Prod & " Creme RelK UN 30,00", Text(ReportPage("_report/frmListaProd_content.aspx?Tipo=0")))
         Assert.Contains(D.Prod & " Creme RelK 5", Text(ReportPage("_report/frmListaProd_content.aspx?Tipo=3")))
+        Dim vFunc = Text(ReportPage("_report/frmListaProd_content.aspx?Tipo=1"))
+        Assert.Contains("Lista de Produtos (Profissional)", vFunc)
+        Assert.Contains(D.Prod & " Creme RelK UN 20,00", vFunc)
     End Sub
 
     <Fact>
