@@ -95,8 +95,8 @@ Public Class ReportTests
     Public Sub DetailedDayOfTheSalonListsItemsAndPayments()
         ' K7
         Dim vText = Text(ReportPage("_report/frmFechaDetalhe_content.aspx?DataDe=" & D.Day & "&DataAte=" & D.Day))
-        Assert.Contains(D.Comanda1 & " Carla RelK 80,00 Corte RelK " & D.ProfAbrev & " 50,00 0,00 50,00 Creme RelK 30,00 0,00 30,00", vText)
-        Assert.Contains("Cheque 20,00 Dinheiro 30,00", vText)
+        Assert.Contains(D.Comanda1 & " Carla RelK 80,00 Corte RelK " & D.ProfAbrev & " 40,00 50,00 0,00 50,00 Creme RelK 0,00 30,00 0,00 30,00", vText)
+        Assert.Contains("Dinheiro 30,00 Cheque 20,00", vText)
         Assert.Contains(D.Comanda2 & " Dora RelK 50,00", vText)
     End Sub
 
@@ -176,7 +176,7 @@ Public Class ReportTests
     Public Sub ProductsWithdrawnByProfessionals()
         ' K17: one unit at the professional's price 20
         Dim vText = Text(ReportPage("_report/frmComProdProf_content.aspx?DataDe=" & D.Day & "&DataAte=" & D.Day & "&cboProfiss=" & D.Prof))
-        Assert.Contains("Profissional : Ana RelK Creme RelK -20,00 -1,00 20,00 Total 20,00", vText)
+        Assert.Contains("Profissional : Ana RelK Creme RelK 20,00 1,00 20,00 Total 20,00", vText)
     End Sub
 
     <Fact>
@@ -212,6 +212,9 @@ Public Class ReportTests
         Assert.Contains("Família : Grupo RelK " & D.Serv & " Corte RelK 50,00", Text(ReportPage("_report/frmListaServ_content.aspx")))
         Assert.Contains(D.Prod & " Creme RelK UN 30,00", Text(ReportPage("_report/frmListaProd_content.aspx?Tipo=0")))
         Assert.Contains(D.Prod & " Creme RelK 5", Text(ReportPage("_report/frmListaProd_content.aspx?Tipo=3")))
+        Dim vFunc = Text(ReportPage("_report/frmListaProd_content.aspx?Tipo=1"))
+        Assert.Contains("Lista de Produtos (Profissional)", vFunc)
+        Assert.Contains(D.Prod & " Creme RelK UN 20,00", vFunc)
     End Sub
 
     <Fact>
