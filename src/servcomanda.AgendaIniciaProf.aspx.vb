@@ -8,7 +8,7 @@ Partial Public Class servcomanda
         'Monta conteudo XML
         Dim cn As New SqlConnection
         Dim dr As SqlDataReader = Nothing
-        Dim DtFda As Date
+        Dim DtFim As Date
         Dim DtIni As Date
         Dim sSQL As String
         Dim sXML As String
@@ -37,7 +37,7 @@ Partial Public Class servcomanda
         CInt(Mid(Session("gDataSel"), 7, 2)))
 
         ' A missing or non-numeric QtdDia gives Val 0, so the range covers only DtIni.
-        DtFda = DateAdd(DateInterval.Day, iNumDias, DtIni)
+        DtFim = DateAdd(DateInterval.Day, iNumDias, DtIni)
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), cn) = True Then
             dr = Nothing
@@ -62,7 +62,7 @@ Partial Public Class servcomanda
             'Monta cabeçalho
             sXML = sXML & "<vHeadprof>"
             ' The loop is inclusive, so QtdDia 6 produces 7 header days. It matches the inclusive
-            ' DtIni..DtFda filters below.
+            ' DtIni..DtFim filters below.
             For k = 0 To iNumDias
                 sDay = DateAdd(DateInterval.Day, k, DtIni)
                 sXML = sXML & "<vHeadprof_item>"
@@ -135,7 +135,7 @@ Partial Public Class servcomanda
             sSQL = sSQL + "   AgeFolga.Salao = '" & gSalaoCorr & "' AND "
             sSQL = sSQL + "   AgeFolga.CodProf = '" & sCodProf & "' AND "
             sSQL = sSQL + "   AgeFolga.Data    >= '" & Format(DtIni, "yyyyMMdd") & "' AND "
-            sSQL = sSQL + "   AgeFolga.Data    <= '" & Format(DtFda, "yyyyMMdd") & "' AND "
+            sSQL = sSQL + "   AgeFolga.Data    <= '" & Format(DtFim, "yyyyMMdd") & "' AND "
             ' AgeFolga rows split three ways: FlaTrab 1 is extra working hours on a date, FlaTrab
             ' 0 with no HorIni is a full day off, and FlaTrab 0 with HorIni is a blocked span. A
             ' NULL FlaTrab matches only this query, through COALESCE.
@@ -195,7 +195,7 @@ Partial Public Class servcomanda
             sSQL = sSQL + "   AgeFolga.HorIni IS NULL AND "
             sSQL = sSQL + "   AgeFolga.CodProf = '" & sCodProf & "' AND "
             sSQL = sSQL + "   AgeFolga.Data    >= '" & Format(DtIni, "yyyyMMdd") & "' AND "
-            sSQL = sSQL + "   AgeFolga.Data    <= '" & Format(DtFda, "yyyyMMdd") & "' "
+            sSQL = sSQL + "   AgeFolga.Data    <= '" & Format(DtFim, "yyyyMMdd") & "' "
 
             If gSubOpenDynaset(cn, sSQL, dr) = True Then
 
@@ -268,7 +268,7 @@ Partial Public Class servcomanda
             sSQL = sSQL + "   A.SALAO = '" & gSalaoCorr & "' AND "
             sSQL = sSQL + "   A.CodProf = '" & sCodProf & "' AND "
             sSQL = sSQL + "   A.DATA  >= '" & Format(DtIni, "yyyyMMdd") & "' AND "
-            sSQL = sSQL + "   A.DATA  <= '" & Format(DtFda, "yyyyMMdd") & "'  "
+            sSQL = sSQL + "   A.DATA  <= '" & Format(DtFim, "yyyyMMdd") & "'  "
             ' Both SELECTs must keep the same column count and order, hence the NULL placeholders.
             ' UNION also drops rows that are fully identical.
             sSQL = sSQL + "UNION "
@@ -307,7 +307,7 @@ Partial Public Class servcomanda
             sSQL = sSQL + "   A.SALAO = '" & gSalaoCorr & "' AND  "
             sSQL = sSQL + "   A.CodProf = '" & sCodProf & "' AND "
             sSQL = sSQL + "   A.DATA  >= '" & Format(DtIni, "yyyyMMdd") & "' AND "
-            sSQL = sSQL + "   A.DATA  <= '" & Format(DtFda, "yyyyMMdd") & "'  "
+            sSQL = sSQL + "   A.DATA  <= '" & Format(DtFim, "yyyyMMdd") & "'  "
             ' ORDER BY applies to the whole union. Hora sorts as text, which works only while
             ' every hour is zero-padded to four digits. That is why the blocked rows pass through
             ' gFunPreencheZero.

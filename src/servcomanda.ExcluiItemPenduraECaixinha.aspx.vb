@@ -466,7 +466,7 @@ Partial Public Class servcomanda
         Dim Acumulado As Decimal
 
         Dim Vl_Ind As Decimal
-        Dim vl_caixinha_teste As Decimal
+        Dim vl_rateio As Decimal
 
         strXML = ""
 
@@ -555,21 +555,21 @@ Partial Public Class servcomanda
             vl_individual = System.Math.Round(CType(vl_caixinha / Qt_Cons, Decimal), 2)
 
             Acumulado = 0
-            vl_caixinha_teste = 0
+            vl_rateio = 0
             Ocorrencia = 1
 
 
             If gSubOpenDynaset(cnCRM, SQL, rsCRM) Then
                 While rsCRM.Read
                     If Ocorrencia = Qt_Cons Then
-                        vl_caixinha_teste = Vl_Ind - Acumulado
+                        vl_rateio = Vl_Ind - Acumulado
                     Else
-                        vl_caixinha_teste = vl_individual
-                        Acumulado += vl_caixinha_teste
+                        vl_rateio = vl_individual
+                        Acumulado += vl_rateio
                     End If
                     strXML = strXML & "<rat_caixinha>"
                     strXML = strXML + "<CODIGO>" + "VLR_CAIXINHA_" + gFunMostra(rsCRM, "COD_EQUIPE", "") + gFunMostra(rsCRM, "COD_PROF", "") + "</CODIGO>"
-                    strXML = strXML & "<VALOR>" & Format((vl_caixinha_teste), "0.00") & "</VALOR>"
+                    strXML = strXML & "<VALOR>" & Format((vl_rateio), "0.00") & "</VALOR>"
                     strXML = strXML & "</rat_caixinha>"
                     Ocorrencia += 1
 

@@ -23,7 +23,7 @@ Partial Public Class servcomanda
             Dim CodElradex As String
             Dim i As Int64, ContParc As Int64
             Dim sHistorico_Log As String, sSQLLog As String, bFlaFechado As Boolean, bFlaMulti As Boolean
-            Dim VlParc As Int64
+            Dim QtdParc As Int64
             Dim VlrRateio As Decimal, VlUltParc As Decimal, vl As Decimal
             Dim sSql As String
 
@@ -159,18 +159,18 @@ Partial Public Class servcomanda
             End If
 
             'Validando as operadoras de débito
-            Dim GetLoja As New Int64
+            Dim iCartao As New Int64
             Dim GetTotCartao As New Decimal
             GetTotCartao = 0
-            For GetLoja = 0 To 3
-                If (gFunVal(Request.QueryString("VlrPagCartaoDeb" & Trim(GetLoja))) > 0) Then
-                    If Request.QueryString("cboOperVista" & Trim(GetLoja)) = "0" Then
+            For iCartao = 0 To 3
+                If (gFunVal(Request.QueryString("VlrPagCartaoDeb" & Trim(iCartao))) > 0) Then
+                    If Request.QueryString("cboOperVista" & Trim(iCartao)) = "0" Then
                         POST_SubMostraAlerta("Falta Operadora de pagamento com cartão de débito!", "txtVlrCartaoDeb")
                         bd.Close()
                         Exit Sub
                     End If
                 End If
-                GetTotCartao += gFunVal(Request.QueryString("VlrPagCartaoDeb" & Trim(GetLoja)))
+                GetTotCartao += gFunVal(Request.QueryString("VlrPagCartaoDeb" & Trim(iCartao)))
             Next
 
             If GetTotCartao <> gFunVal(Request.QueryString("txtVlrCartaoDeb")) Then
@@ -182,15 +182,15 @@ Partial Public Class servcomanda
 
             'Validando as operadoras de crédito
             GetTotCartao = 0
-            For GetLoja = 0 To 3
-                If (gFunVal(Request.QueryString("VlrPagCartao" & Trim(GetLoja))) > 0) Then
-                    If Request.QueryString("cboOperadora" & Trim(GetLoja)) = "0" Then
+            For iCartao = 0 To 3
+                If (gFunVal(Request.QueryString("VlrPagCartao" & Trim(iCartao))) > 0) Then
+                    If Request.QueryString("cboOperadora" & Trim(iCartao)) = "0" Then
                         POST_SubMostraAlerta("Falta Operadora de pagamento com cartão de crédito!", "VlrPagCartao")
                         bd.Close()
                         Exit Sub
                     End If
                 End If
-                GetTotCartao += gFunVal(Request.QueryString("VlrPagCartao" & Trim(GetLoja)))
+                GetTotCartao += gFunVal(Request.QueryString("VlrPagCartao" & Trim(iCartao)))
             Next
 
             If GetTotCartao <> gFunVal(Request.QueryString("txtVlrCartao")) Then
@@ -678,9 +678,9 @@ Partial Public Class servcomanda
             Next
             'Cartoes de Credito
             For i = 0 To 3
-                VlParc = Val(Request.QueryString("cboParcela" & Trim(i)))
-                If VlParc = 0 Then
-                    VlParc = 1
+                QtdParc = Val(Request.QueryString("cboParcela" & Trim(i)))
+                If QtdParc = 0 Then
+                    QtdParc = 1
                 End If
 
                 sSql = ""
@@ -690,7 +690,7 @@ Partial Public Class servcomanda
                     sCampo_Alterado = ""
                     sCampo_Alterado = sCampo_Alterado + "DATA           = '" + Session("gDataSel") + "' ;" + Chr(0)
                     sCampo_Alterado = sCampo_Alterado & "CodOpeCard     = " & Str(Request.QueryString("cboOperadora" & Trim(i))) & " ;" & Chr(0)
-                    sCampo_Alterado = sCampo_Alterado & "QtdPrest       = " & Str(VlParc) & " ;" & Chr(0)
+                    sCampo_Alterado = sCampo_Alterado & "QtdPrest       = " & Str(QtdParc) & " ;" & Chr(0)
                     sCampo_Alterado = sCampo_Alterado & "VlrPagCard     = " & Str(gFunVal(Request.QueryString("VlrPagCartao" & Trim(i)))) & " ;" & Chr(0)
                     sCampo_Alterado = sCampo_Alterado & "CodUsuCxa_Alt  = '" & gFunTrataAspa(Session("gsUserID")) & "' ;" & Chr(0)
                     sCampo_Alterado = sCampo_Alterado & "NomUsuCxa_Alt  = '" & gFunTrataAspa(Session("gsUserName")) & "' ;" & Chr(0)
@@ -958,14 +958,14 @@ Partial Public Class servcomanda
             For i = 0 To 3
                 If gFunVal(Request.QueryString("VlrPagCartao" & Trim(i))) <> 0 Then
 
-                    VlParc = Val(Request.QueryString("cboParcela" & Trim(i)))
+                    QtdParc = Val(Request.QueryString("cboParcela" & Trim(i)))
                     sSql = ""
-                    If VlParc = 0 Then
-                        VlParc = 1
+                    If QtdParc = 0 Then
+                        QtdParc = 1
                     End If
-                    VlrRateio = Fix(gFunVal(Request.QueryString("VlrPagCartao" & Trim(i))) / VlParc * 100) / 100
+                    VlrRateio = Fix(gFunVal(Request.QueryString("VlrPagCartao" & Trim(i))) / QtdParc * 100) / 100
                     VlUltParc = 0
-                    For ContParc = 1 To VlParc
+                    For ContParc = 1 To QtdParc
                         sCampo_Alterado = ""
                         sCampo_Alterado = sCampo_Alterado & "SALAO = '" & gSalaoCorr & "' ;" & Chr(0)
                         sCampo_Alterado = sCampo_Alterado & "CODIGO = '" & CodElradex & "' ;" & Chr(0)
@@ -973,7 +973,7 @@ Partial Public Class servcomanda
                         sCampo_Alterado = sCampo_Alterado & "PARC = " & Str((i * 100) + ContParc) & " ;" & Chr(0)
                         sCampo_Alterado = sCampo_Alterado + "DATA = '" + Session("gDataSel") + "' ;" + Chr(0)
                         sCampo_Alterado = sCampo_Alterado + "DATAREC = dateadd(day, " + Str(30 * ContParc) + " , '" + Session("gDataSel") + "') ;" + Chr(0)
-                        If ContParc = VlParc Then
+                        If ContParc = QtdParc Then
                             vl = gFunVal(Request.QueryString("VlrPagCartao" & Trim(i))) - VlUltParc
                             sCampo_Alterado = sCampo_Alterado + "   " + IIf(bFlaMulti = True, "ValorMult", "VALOR") + " = " + Str(vl) + " ;" + Chr(0)
                         Else
@@ -1011,7 +1011,7 @@ Partial Public Class servcomanda
                         sSql = sSql & "      @CodSalOrig     = '" & gSalaoCorr & "' , "
                         sSql = sSql & "      @Tipo           = 'CCRE', "
                         sSql = sSql & "      @Parc           = " & Str(ContParc) & " ,"
-                        If ContParc = VlParc Then
+                        If ContParc = QtdParc Then
                             sSql = sSql & "  @VlrPago     = " & Str(gFunVal(Request.QueryString("VlrPagCartao" & Trim(i))) - VlUltParc) & " , "
                         Else
                             sSql = sSql & "  @VlrPago     = " & Str(VlrRateio) & " , "
@@ -1145,7 +1145,7 @@ Partial Public Class servcomanda
             End If
 
             Dim sSQL_Gorjeta As String
-            Dim GetMKTFunc As String
+            Dim sCodFunc As String
 
             sSQL_Gorjeta = ""
             'Rateando a gorjeta pelas comandas
@@ -1154,12 +1154,12 @@ Partial Public Class servcomanda
                     If Mid(.QueryString.Keys(i), 1, 13) = "VLR_CAIXINHA_" Then
                         Dim VLR_CAIXINHA As Decimal
                         VLR_CAIXINHA = gFunVal(.QueryString(.QueryString.Keys(i)))
-                        GetMKTFunc = Mid(.QueryString.Keys(i), 14)
-                        GetMKTFunc = Replace(Mid(GetMKTFunc, 4), "'", "''")
+                        sCodFunc = Mid(.QueryString.Keys(i), 14)
+                        sCodFunc = Replace(Mid(sCodFunc, 4), "'", "''")
                         sCampo_Alterado = ""
                         sCampo_Alterado = sCampo_Alterado & "CODIGO         = '" & CodElradex & "' ;" & Chr(0)
                         sCampo_Alterado = sCampo_Alterado & "SALAO          = '" & gSalaoCorr & "' ;" & Chr(0)
-                        sCampo_Alterado = sCampo_Alterado & "CODFUNC        = '" & GetMKTFunc & "' ;" & Chr(0)
+                        sCampo_Alterado = sCampo_Alterado & "CODFUNC        = '" & sCodFunc & "' ;" & Chr(0)
                         sCampo_Alterado = sCampo_Alterado & "VALOR          = " & Str(VLR_CAIXINHA) & " ;" & Chr(0)
                         sCampo_Alterado = sCampo_Alterado & "FlaImp         = '0' ;" & Chr(0)
                         sCampo_Alterado = sCampo_Alterado & "CodUsuCxa_Alt  = '" & gFunTrataAspa(Session("gsUserID")) & "' ;" & Chr(0)
@@ -1167,10 +1167,10 @@ Partial Public Class servcomanda
                         sCampo_Alterado = sCampo_Alterado & "DtaAlt         = GETDATE() ;" & Chr(0)
 
                         sSQL_Gorjeta &= "IF EXISTS (SELECT * FROM HICaixinha "
-                        sSQL_Gorjeta &= "           WHERE CODIGO = '" & CodElradex & "' AND SALAO  = '" & gSalaoCorr & "' AND CODFUNC = '" & GetMKTFunc & "' ) "
+                        sSQL_Gorjeta &= "           WHERE CODIGO = '" & CodElradex & "' AND SALAO  = '" & gSalaoCorr & "' AND CODFUNC = '" & sCodFunc & "' ) "
                         sSQL_Gorjeta &= "    UPDATE HICaixinha "
                         sSQL_Gorjeta &= "    SET " & gFunInsertUpdate(sCampo_Alterado, 1) & " "
-                        sSQL_Gorjeta &= "    WHERE CODIGO = '" & CodElradex & "' AND SALAO  = '" & gSalaoCorr & "' AND CODFUNC = '" & GetMKTFunc & "' "
+                        sSQL_Gorjeta &= "    WHERE CODIGO = '" & CodElradex & "' AND SALAO  = '" & gSalaoCorr & "' AND CODFUNC = '" & sCodFunc & "' "
 
                         If VLR_CAIXINHA = 0 Then
                             Continue For
@@ -1184,7 +1184,7 @@ Partial Public Class servcomanda
                         sSQL_Gorjeta &= "               WHERE "
                         sSQL_Gorjeta &= "                  CODIGO = '" & CodElradex & "' AND "
                         sSQL_Gorjeta &= "                  SALAO  = '" & gSalaoCorr & "' AND "
-                        sSQL_Gorjeta &= "                  CODFUNC = '" & GetMKTFunc & "' ) "
+                        sSQL_Gorjeta &= "                  CODFUNC = '" & sCodFunc & "' ) "
                         sSQL_Gorjeta &= "   INSERT INTO HICaixinha "
                         sSQL_Gorjeta &= "      " & gFunInsertUpdate(sCampo_Alterado, 0) & " "
 

@@ -387,7 +387,7 @@ Partial Public Class servcomanda
         vTextoXML = vTextoXML & vTexto
         vTextoXML = vTextoXML & "</xmldata>"
 
-        Dim docZip As XDocument = XDocument.Parse(vTextoXML)
+        Dim docXML As XDocument = XDocument.Parse(vTextoXML)
 
         Response.ContentType = "text/xml"
         Response.ContentEncoding = System.Text.Encoding.UTF8

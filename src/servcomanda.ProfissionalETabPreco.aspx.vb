@@ -9,7 +9,7 @@ Partial Public Class servcomanda
     Sub DPI_MostraServProf()
         Dim CN As New SqlConnection()
 
-        Dim tsxt As String = ""
+        Dim sXML As String = ""
         Dim txtCod As String
         Dim vCodSer As String
         Dim vCodPreco As String
@@ -114,19 +114,19 @@ Partial Public Class servcomanda
             '
             ' <-- Fim:
             '
-            tsxt = tsxt & "<servicos>"
-            tsxt = tsxt & ("<item_serv id=""" & "0" & """>" & "(selecione)" & "</item_serv>")
+            sXML = sXML & "<servicos>"
+            sXML = sXML & ("<item_serv id=""" & "0" & """>" & "(selecione)" & "</item_serv>")
 
             If gSubOpenDynaset(CN, sSQL, RDP) Then
                 Do While RDP.Read
                     Dim vCodigo As String = gFunMostra(RDP, "Codigo", "")
-                    tsxt = tsxt + "<item_serv id=""" + gFunMostra(RDP, "Codigo", "") + """>"
-                    tsxt = tsxt & gFunRetHTML(gFunMostra(RDP, "Resumido", "") + IIf(gParShowValor = 1, "[" & Format(gFunMostra(RDP, "PRECO", 0), "0.00") & "]", "") + IIf(gFunMostra(RDP, "FlaPac", 0) = 1, "[PAC]", ""))
-                    tsxt = tsxt & "</item_serv>"
+                    sXML = sXML + "<item_serv id=""" + gFunMostra(RDP, "Codigo", "") + """>"
+                    sXML = sXML & gFunRetHTML(gFunMostra(RDP, "Resumido", "") + IIf(gParShowValor = 1, "[" & Format(gFunMostra(RDP, "PRECO", 0), "0.00") & "]", "") + IIf(gFunMostra(RDP, "FlaPac", 0) = 1, "[PAC]", ""))
+                    sXML = sXML & "</item_serv>"
                 Loop
                 RDP.Close()
             End If
-            tsxt = tsxt & "</servicos>"
+            sXML = sXML & "</servicos>"
             sSQL = ""
             sSQL = ""
             sSQL = sSQL & "SELECT DISTINCT "
@@ -143,19 +143,19 @@ Partial Public Class servcomanda
             sSQL = sSQL & "   RTRIM(COALESCE(HICdFunc.Abrev,'')) <> '' "
             sSQL = sSQL & "ORDER BY "
             sSQL = sSQL & "   HICdFunc.Abrev "
-            tsxt = tsxt & ("<profissional>")
-            tsxt = tsxt & ("<item_prof id=""" & "0" & """>" & "(selecione)" & "</item_prof>")
+            sXML = sXML & ("<profissional>")
+            sXML = sXML & ("<item_prof id=""" & "0" & """>" & "(selecione)" & "</item_prof>")
 
             If gSubOpenDynaset(CN, sSQL, RDP) Then
                 Do While RDP.Read
-                    tsxt = tsxt + "<item_prof id=""" + gFunMostra(RDP, "Codigo", "") + """>"
-                    tsxt = tsxt & (gFunRetHTML(gFunMostra(RDP, "Abrev", "")))
-                    tsxt = tsxt & ("</item_prof>")
+                    sXML = sXML + "<item_prof id=""" + gFunMostra(RDP, "Codigo", "") + """>"
+                    sXML = sXML & (gFunRetHTML(gFunMostra(RDP, "Abrev", "")))
+                    sXML = sXML & ("</item_prof>")
                 Loop
                 RDP.Close()
             End If
-            tsxt = tsxt & ("</profissional>")
-            POST_XML(tsxt)
+            sXML = sXML & ("</profissional>")
+            POST_XML(sXML)
             CN.Close()
         Else
             Session("Message") = "Erro ao abrir BD: " & gsErro
@@ -165,7 +165,7 @@ Partial Public Class servcomanda
     End Sub
     Sub TER_ListaAssist()
         Dim CN As New SqlConnection()
-        Dim tsxt As String = ""
+        Dim sXML As String = ""
         Dim CodEquipe As String
         Dim CodAssist As String
 
@@ -197,30 +197,30 @@ Partial Public Class servcomanda
             sSQL = sSQL & "   END, "
             sSQL = sSQL & "   HIEQUIPE.ABREV, "
             sSQL = sSQL & "   HICDFUNC.ABREV "
-            tsxt = tsxt & "<tab_assistente>"
+            sXML = sXML & "<tab_assistente>"
             If gSubOpenDynaset(CN, sSQL, RDP) Then
                 Do While RDP.Read
-                    tsxt = tsxt & "<item_assist>"
-                    tsxt = tsxt & "<Codigo>" & gFunRetHTML(gFunMostra(RDP, "Codigo", "")) & "</Codigo>"
+                    sXML = sXML & "<item_assist>"
+                    sXML = sXML & "<Codigo>" & gFunRetHTML(gFunMostra(RDP, "Codigo", "")) & "</Codigo>"
 
                     If gFunMostra(RDP, "CODIGO", "") = CodAssist Then
-                        tsxt = tsxt & "<FlaDefault>1</FlaDefault>"
+                        sXML = sXML & "<FlaDefault>1</FlaDefault>"
                     Else
-                        tsxt = tsxt & "<FlaDefault>0</FlaDefault>"
+                        sXML = sXML & "<FlaDefault>0</FlaDefault>"
                     End If
 
                     If gFunMostra(RDP, "CodEquipe", "") = CodEquipe Then
-                        tsxt = tsxt & "<abrev>" & gFunRetHTML(gFunAbrevNome(gFunMostra(RDP, "Abrev", ""))) & "</abrev>"
+                        sXML = sXML & "<abrev>" & gFunRetHTML(gFunAbrevNome(gFunMostra(RDP, "Abrev", ""))) & "</abrev>"
                     Else
-                        tsxt = tsxt & "<abrev>" & gFunRetHTML("[" & gFunAbrevNome(gFunMostra(RDP, "NomEquipe", "")) & "] " & gFunAbrevNome(gFunMostra(RDP, "Abrev", ""))) & "</abrev>"
+                        sXML = sXML & "<abrev>" & gFunRetHTML("[" & gFunAbrevNome(gFunMostra(RDP, "NomEquipe", "")) & "] " & gFunAbrevNome(gFunMostra(RDP, "Abrev", ""))) & "</abrev>"
                     End If
-                    tsxt = tsxt & "<abrev2>" & gFunRetHTML(gFunAbrevNome(gFunMostra(RDP, "Abrev", ""))) & "</abrev2>"
-                    tsxt = tsxt & "</item_assist>"
+                    sXML = sXML & "<abrev2>" & gFunRetHTML(gFunAbrevNome(gFunMostra(RDP, "Abrev", ""))) & "</abrev2>"
+                    sXML = sXML & "</item_assist>"
                 Loop
                 RDP.Close()
             End If
-            tsxt = tsxt & "</tab_assistente>"
-            POST_XML(tsxt)
+            sXML = sXML & "</tab_assistente>"
+            POST_XML(sXML)
             CN.Close()
         Else
             Session("Message") = "Erro ao abrir BD: " & gsErro
@@ -232,7 +232,7 @@ Partial Public Class servcomanda
     Sub DPI_MostraProf()
         Dim CN As New SqlConnection()
 
-        Dim tsxt As String = ""
+        Dim sXML As String = ""
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), CN) Then
             Dim RDP As SqlDataReader = Nothing
@@ -252,19 +252,19 @@ Partial Public Class servcomanda
             sSQL = sSQL & "   COALESCE(B.CodOrd, 9999),  "
             sSQL = sSQL & "   A.GRUPO,   "
             sSQL = sSQL & "   A.CODIGO  "
-            tsxt = tsxt & "<profissional>"
+            sXML = sXML & "<profissional>"
             If gSubOpenDynaset(CN, sSQL, RDP) Then
                 Do While RDP.Read
-                    tsxt = tsxt & "<item_prof>"
-                    tsxt = tsxt + "<CODIGO>" + gFunMostra(RDP, "CODIGO", "") + "</CODIGO>"
-                    tsxt = tsxt & "<NomCar>" & gFunRetHTML(gFunMostra(RDP, "NomCar", "")) & "</NomCar>"
-                    tsxt = tsxt & "<ABREV>" & gFunRetHTML(gFunMostra(RDP, "ABREV", "")) & "</ABREV>"
-                    tsxt = tsxt & "</item_prof>"
+                    sXML = sXML & "<item_prof>"
+                    sXML = sXML + "<CODIGO>" + gFunMostra(RDP, "CODIGO", "") + "</CODIGO>"
+                    sXML = sXML & "<NomCar>" & gFunRetHTML(gFunMostra(RDP, "NomCar", "")) & "</NomCar>"
+                    sXML = sXML & "<ABREV>" & gFunRetHTML(gFunMostra(RDP, "ABREV", "")) & "</ABREV>"
+                    sXML = sXML & "</item_prof>"
                 Loop
                 RDP.Close()
             End If
-            tsxt = tsxt & "</profissional>"
-            POST_XML(tsxt)
+            sXML = sXML & "</profissional>"
+            POST_XML(sXML)
             CN.Close()
         Else
             Session("Message") = "Erro ao abrir BD: " & gsErro
@@ -274,7 +274,7 @@ Partial Public Class servcomanda
     End Sub
     Sub DPI_obj_cboTabPreco_Click()
         Dim CN As New SqlConnection()
-        Dim tsxt As String = ""
+        Dim sXML As String = ""
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), CN) Then
             Dim RDP As SqlDataReader = Nothing
@@ -372,12 +372,12 @@ Partial Public Class servcomanda
             End If
 
             '
-            tsxt = ""
-            tsxt = tsxt + DPI_MostraTelaElradex_servico(vCodElradex)
-            tsxt = tsxt + gSubRecalcServ(vCodElradex)
-            tsxt = tsxt + gSubRecalcProd(vCodElradex)
+            sXML = ""
+            sXML = sXML + DPI_MostraTelaElradex_servico(vCodElradex)
+            sXML = sXML + gSubRecalcServ(vCodElradex)
+            sXML = sXML + gSubRecalcProd(vCodElradex)
             '
-            POST_XML(tsxt)
+            POST_XML(sXML)
             CN.Close()
         Else
             Session("Message") = "Erro ao abrir BD: " & gsErro
@@ -387,7 +387,7 @@ Partial Public Class servcomanda
     End Sub
     Sub DPI_obj_txtDescTotal_change()
         Dim CN As New SqlConnection()
-        Dim tsxt As String = ""
+        Dim sXML As String = ""
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), CN) Then
             Dim RDP As SqlDataReader = Nothing
@@ -491,12 +491,12 @@ Partial Public Class servcomanda
                 '
             End If
             '
-            tsxt = ""
-            tsxt = tsxt + DPI_MostraTelaElradex_servico(vCodElradex)
-            tsxt = tsxt + gSubRecalcServ(vCodElradex)
-            tsxt = tsxt + gSubRecalcProd(vCodElradex)
+            sXML = ""
+            sXML = sXML + DPI_MostraTelaElradex_servico(vCodElradex)
+            sXML = sXML + gSubRecalcServ(vCodElradex)
+            sXML = sXML + gSubRecalcProd(vCodElradex)
             '
-            POST_XML(tsxt)
+            POST_XML(sXML)
             CN.Close()
         Else
             Session("Message") = "Erro ao abrir BD: " & gsErro

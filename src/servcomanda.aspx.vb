@@ -53,27 +53,27 @@ Partial Public Class servcomanda
             If gSubOpenDynaset(conn, sSQL, objrow) Then
                 If objrow.Read Then
                     If gFunMostra(objrow, "COD_PAG", "") <> "" Then
-                        Dim sMSGFxt As String
-                        sMSGFxt = ""
-                        sMSGFxt = sMSGFxt & "Erro na rotina de gravação" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Esta comanda já foi paga pela comanda Num.:[" & gFunMostra(objrow, "COD_PAG", "") & "]" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Favor cancelar a operação para que possa atualizar as informações"
+                        Dim sMsg As String
+                        sMsg = ""
+                        sMsg = sMsg & "Erro na rotina de gravação" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Esta comanda já foi paga pela comanda Num.:[" & gFunMostra(objrow, "COD_PAG", "") & "]" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Favor cancelar a operação para que possa atualizar as informações"
 
                         objrow.Close()
-                        POST_SubMostraAlerta(sMSGFxt, "")
+                        POST_SubMostraAlerta(sMsg, "")
                         conn.Close()
                         Exit Sub
                     End If
 
                     If gFunMostra(objrow, "VLPAGO", 0) <> 0 Then
-                        Dim sMSGFxt As String
-                        sMSGFxt = ""
-                        sMSGFxt = sMSGFxt & "Erro na rotina de gravação" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Esta comanda já foi paga" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Favur cancelar a operação para que possa atualizar as informações"
+                        Dim sMsg As String
+                        sMsg = ""
+                        sMsg = sMsg & "Erro na rotina de gravação" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Esta comanda já foi paga" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Favur cancelar a operação para que possa atualizar as informações"
 
                         objrow.Close()
-                        POST_SubMostraAlerta(sMSGFxt, "")
+                        POST_SubMostraAlerta(sMsg, "")
                         conn.Close()
                         Exit Sub
                     End If
@@ -182,28 +182,28 @@ Partial Public Class servcomanda
                     End If
 
                     Dim sSubtexto As String
-                    Dim sMSGFxt As String
+                    Dim sMsg As String
 
                     sSubtexto = Mid("00000000", 1, Len(gParCodigoSubMatFormato))
 
-                    sMSGFxt = ""
-                    sMSGFxt = sMSGFxt & "TipMov        = 'VEND' ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "SeqEmp        = 1  ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "CodLoj        = " & Trim(gCtaCtbEstoque) & " ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "CodMov        = " & Str(Val(sCodElradex)) & " ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "SeqAlt        = 0  ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "CODMAT        = '" & sCodPrd & "' ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "CodVar        = '" & sSubtexto & "' ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "QTDE          = " & Str(1) & " ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "PerDesc       = " & Str(0) & " ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "VlrUnit       = " & Str(cValor) & " ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "VlrTotal      = " & Str(cValor) & " ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "VlrSemDesc    = " & Str(cValor) & " ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "CodUsuCxa_add = '" & gFunTrataAspa(Session("gsUserID")) & "' ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "NomUsuCxa_add = '" & gFunTrataAspa(Session("gsUserName")) & "' ;" & Chr(0)
-                    sMSGFxt = sMSGFxt & "DtaAdd        = GETDATE() ;" & Chr(0)
+                    sMsg = ""
+                    sMsg = sMsg & "TipMov        = 'VEND' ;" & Chr(0)
+                    sMsg = sMsg & "SeqEmp        = 1  ;" & Chr(0)
+                    sMsg = sMsg & "CodLoj        = " & Trim(gCtaCtbEstoque) & " ;" & Chr(0)
+                    sMsg = sMsg & "CodMov        = " & Str(Val(sCodElradex)) & " ;" & Chr(0)
+                    sMsg = sMsg & "SeqAlt        = 0  ;" & Chr(0)
+                    sMsg = sMsg & "CODMAT        = '" & sCodPrd & "' ;" & Chr(0)
+                    sMsg = sMsg & "CodVar        = '" & sSubtexto & "' ;" & Chr(0)
+                    sMsg = sMsg & "QTDE          = " & Str(1) & " ;" & Chr(0)
+                    sMsg = sMsg & "PerDesc       = " & Str(0) & " ;" & Chr(0)
+                    sMsg = sMsg & "VlrUnit       = " & Str(cValor) & " ;" & Chr(0)
+                    sMsg = sMsg & "VlrTotal      = " & Str(cValor) & " ;" & Chr(0)
+                    sMsg = sMsg & "VlrSemDesc    = " & Str(cValor) & " ;" & Chr(0)
+                    sMsg = sMsg & "CodUsuCxa_add = '" & gFunTrataAspa(Session("gsUserID")) & "' ;" & Chr(0)
+                    sMsg = sMsg & "NomUsuCxa_add = '" & gFunTrataAspa(Session("gsUserName")) & "' ;" & Chr(0)
+                    sMsg = sMsg & "DtaAdd        = GETDATE() ;" & Chr(0)
 
-                    sSQL = "INSERT INTO StMovItemDpi  " & gFunInsertUpdate(sMSGFxt, 0) & " "
+                    sSQL = "INSERT INTO StMovItemDpi  " & gFunInsertUpdate(sMsg, 0) & " "
                     If Not gSubExecutaSQL(conn, sSQL) Then
                         POST_SubMostraAlerta(gFunRetHTML(gsErro), "")
                         conn.Close()
@@ -310,27 +310,27 @@ Partial Public Class servcomanda
             If gSubOpenDynaset(conn, sSQL, objrow) Then
                 If objrow.Read Then
                     If gFunMostra(objrow, "COD_PAG", "") <> "" Then
-                        Dim sMSGFxt As String
-                        sMSGFxt = ""
-                        sMSGFxt = sMSGFxt & "Erro na rotina de gravação" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Esta comanda já foi paga pela comanda Num.:[" & gFunMostra(objrow, "COD_PAG", "") & "]" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Favor cancelar a operação para que possa atualizar as informações"
+                        Dim sMsg As String
+                        sMsg = ""
+                        sMsg = sMsg & "Erro na rotina de gravação" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Esta comanda já foi paga pela comanda Num.:[" & gFunMostra(objrow, "COD_PAG", "") & "]" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Favor cancelar a operação para que possa atualizar as informações"
 
                         objrow.Close()
-                        POST_SubMostraAlerta(sMSGFxt, "")
+                        POST_SubMostraAlerta(sMsg, "")
                         conn.Close()
                         Exit Sub
                     End If
 
                     If gFunMostra(objrow, "VLPAGO", 0) <> 0 Then
-                        Dim sMSGFxt As String
-                        sMSGFxt = ""
-                        sMSGFxt = sMSGFxt & "Erro na rotina de gravação" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Esta comanda já foi paga" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Favur cancelar a operação para que possa atualizar as informações"
+                        Dim sMsg As String
+                        sMsg = ""
+                        sMsg = sMsg & "Erro na rotina de gravação" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Esta comanda já foi paga" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Favur cancelar a operação para que possa atualizar as informações"
 
                         objrow.Close()
-                        POST_SubMostraAlerta(sMSGFxt, "")
+                        POST_SubMostraAlerta(sMsg, "")
                         conn.Close()
                         Exit Sub
                     End If
@@ -496,27 +496,27 @@ Partial Public Class servcomanda
             If gSubOpenDynaset(conn, sSQL, objrow) Then
                 If objrow.Read Then
                     If gFunMostra(objrow, "COD_PAG", "") <> "" Then
-                        Dim sMSGFxt As String
-                        sMSGFxt = ""
-                        sMSGFxt = sMSGFxt & "Erro na rotina de gravação" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Esta comanda já foi paga pela comanda Num.:[" & gFunMostra(objrow, "COD_PAG", "") & "]" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Favor cancelar a operação para que possa atualizar as informações"
+                        Dim sMsg As String
+                        sMsg = ""
+                        sMsg = sMsg & "Erro na rotina de gravação" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Esta comanda já foi paga pela comanda Num.:[" & gFunMostra(objrow, "COD_PAG", "") & "]" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Favor cancelar a operação para que possa atualizar as informações"
 
                         objrow.Close()
-                        POST_SubMostraAlerta(sMSGFxt, "")
+                        POST_SubMostraAlerta(sMsg, "")
                         conn.Close()
                         Exit Sub
                     End If
 
                     If gFunMostra(objrow, "VLPAGO", 0) <> 0 Then
-                        Dim sMSGFxt As String
-                        sMSGFxt = ""
-                        sMSGFxt = sMSGFxt & "Erro na rotina de gravação" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Esta comanda já foi paga" & Chr(13) & Chr(10)
-                        sMSGFxt = sMSGFxt & "Favur cancelar a operação para que possa atualizar as informações"
+                        Dim sMsg As String
+                        sMsg = ""
+                        sMsg = sMsg & "Erro na rotina de gravação" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Esta comanda já foi paga" & Chr(13) & Chr(10)
+                        sMsg = sMsg & "Favur cancelar a operação para que possa atualizar as informações"
 
                         objrow.Close()
-                        POST_SubMostraAlerta(sMSGFxt, "")
+                        POST_SubMostraAlerta(sMsg, "")
                         conn.Close()
                         Exit Sub
                     End If

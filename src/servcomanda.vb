@@ -10,7 +10,7 @@ Partial Public Class servcomanda
         Dim lSql As String
         Dim lXML As String
         Dim vCod As String
-        Dim vHora As String
+        Dim vCodAge As String
         Dim vCliAux As String
         Dim vAuxModo As String
         Dim vCodProf As String
@@ -252,9 +252,9 @@ Partial Public Class servcomanda
                 vCod = gFunMostra(lRst, "CODIGO", "")
 
                 vCOD_CLI = gFunMostra(lRst, "COD_CLI", "")
-                vHora = Format(gFunMostra(lRst, "COD_AGE", 0), "0000000")
+                vCodAge = Format(gFunMostra(lRst, "COD_AGE", 0), "0000000")
                 If vCod = "" Then
-                    VID = "A" & vHora
+                    VID = "A" & vCodAge
                 Else
                     VID = "B" & vCod
                 End If

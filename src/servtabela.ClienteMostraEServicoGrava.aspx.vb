@@ -8,12 +8,12 @@ Partial Public Class servtabela
 
     Public Sub CLI_MostraTela()
 
-        Dim VbAdodb As New SqlConnection
+        Dim cn As New SqlConnection
         Dim sResultXML As String = ""
         Dim VbSql As String
         Dim VbRs As SqlDataReader = Nothing
 
-        If Not gSubAbreDatabase(Session("UserDB"), Session("Password"), VbAdodb) Then
+        If Not gSubAbreDatabase(Session("UserDB"), Session("Password"), cn) Then
             Session("Message") = "Erro ao abrir BD: " & gsErro
             Session("MessageAltURL") = "../default.aspx"
             Call POST_SubMostraErro()
@@ -31,7 +31,7 @@ Partial Public Class servtabela
         sResultXML = sResultXML & System.Web.HttpUtility.HtmlEncode("NORMAL")
         sResultXML = sResultXML & "</item_cboTabPreco>"
 
-        If gSubOpenDynaset(VbAdodb, VbSql, VbRs) Then
+        If gSubOpenDynaset(cn, VbSql, VbRs) Then
 
             While VbRs.Read
 
@@ -59,7 +59,7 @@ Partial Public Class servtabela
         sResultXML = sResultXML & System.Web.HttpUtility.HtmlEncode("NORMAL")
         sResultXML = sResultXML & "</item_cboTipo1>"
 
-        If gSubOpenDynaset(VbAdodb, VbSql, VbRs) Then
+        If gSubOpenDynaset(cn, VbSql, VbRs) Then
 
             While VbRs.Read
 
@@ -87,7 +87,7 @@ Partial Public Class servtabela
         sResultXML = sResultXML & System.Web.HttpUtility.HtmlEncode("NORMAL")
         sResultXML = sResultXML & "</item_cboTipo2>"
 
-        If gSubOpenDynaset(VbAdodb, VbSql, VbRs) Then
+        If gSubOpenDynaset(cn, VbSql, VbRs) Then
 
             While VbRs.Read
 
@@ -158,7 +158,7 @@ Partial Public Class servtabela
             VbSql = VbSql & "WHERE "
             VbSql = VbSql & "   StCliente.SeqReg = " & (Str(iSeqCli)) & " "
 
-            If gSubOpenDynaset(VbAdodb, VbSql, VbRs) Then
+            If gSubOpenDynaset(cn, VbSql, VbRs) Then
 
                 If VbRs.Read Then
 
@@ -227,7 +227,7 @@ Partial Public Class servtabela
 
             Else
                 Call POST_SubMostraAlerta(gFunRetHTML("Erro BD:" & gsErro), "")
-                VbAdodb.Close()
+                cn.Close()
                 Exit Sub
             End If
 
@@ -238,18 +238,18 @@ Partial Public Class servtabela
 
         Call POST_XML(sResultXML)
 
-        VbAdodb.Close()
+        cn.Close()
 
     End Sub
 
     Public Sub SER_Grava()
 
-        Dim VbAdodb As New SqlConnection
+        Dim cn As New SqlConnection
         Dim sResultXML As String = ""
         Dim VbSql As String
         Dim VbRs As SqlDataReader = Nothing
 
-        If Not gSubAbreDatabase(Session("UserDB"), Session("Password"), VbAdodb) Then
+        If Not gSubAbreDatabase(Session("UserDB"), Session("Password"), cn) Then
             Session("Message") = "Erro ao abrir BD: " & gsErro
             Session("MessageAltURL") = "../default.aspx"
             Call POST_SubMostraErro()
@@ -274,9 +274,9 @@ Partial Public Class servtabela
 
             VbSql = "UPDATE HICADSRV SET " & gFunInsertUpdate(sSql, 1) & " WHERE CODIGO = '" & gFunTrataAspa(sCodServ) & "' "
 
-            If Not gSubExecutaSQL(VbAdodb, VbSql) Then
+            If Not gSubExecutaSQL(cn, VbSql) Then
                 Call POST_SubMostraAlerta("Erro:" & gsErro, "")
-                VbAdodb.Close()
+                cn.Close()
                 Exit Sub
             End If
 
@@ -291,7 +291,7 @@ Partial Public Class servtabela
             VbSql = VbSql & "   CODGRP = '" & gFunTrataAspa(Request.QueryString("cboGrupo")) & "' "
 
 
-            If gSubOpenDynaset(VbAdodb, VbSql, VbRs) Then
+            If gSubOpenDynaset(cn, VbSql, VbRs) Then
                 If VbRs.Read Then
                     sCodServ = Format(Val(Mid(gFunMostra(VbRs, "CODIGO", "000000"), 3, 4)) + 1, "0000")
                 Else
@@ -301,7 +301,7 @@ Partial Public Class servtabela
                 VbRs.Close()
             Else
                 Call POST_SubMostraAlerta("Erro:" & gsErro, "")
-                VbAdodb.Close()
+                cn.Close()
                 Exit Sub
             End If
 
@@ -312,9 +312,9 @@ Partial Public Class servtabela
 
             VbSql = "INSERT INTO HICADSRV " & gFunInsertUpdate(sSql, 0)
 
-            If Not gSubExecutaSQL(VbAdodb, VbSql) Then
+            If Not gSubExecutaSQL(cn, VbSql) Then
                 Call POST_SubMostraAlerta("Erro:" & gsErro, "")
-                VbAdodb.Close()
+                cn.Close()
                 Exit Sub
             End If
 
@@ -343,7 +343,7 @@ Partial Public Class servtabela
         VbSql = VbSql & "   TabGrpElradex.DesGrp, "
         VbSql = VbSql & "   HICADSRV.ESPECIFICA "
 
-        If gSubOpenDynaset(VbAdodb, VbSql, VbRs) Then
+        If gSubOpenDynaset(cn, VbSql, VbRs) Then
             While VbRs.Read
 
                 sResultXML = sResultXML & "<item_servico>"
@@ -368,7 +368,7 @@ Partial Public Class servtabela
         Call POST_XML(sResultXML)
 
         'Aqui tenho que fecha o banco da rotina
-        VbAdodb.Close()
+        cn.Close()
 
     End Sub
 

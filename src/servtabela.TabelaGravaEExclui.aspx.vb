@@ -10,12 +10,12 @@ Partial Public Class servtabela
     Inherits System.Web.UI.Page
 
     Public Sub TAB_Grava()
-        Dim nsdbOrcamentoCab As New SqlConnection
+        Dim cn As New SqlConnection
         Dim sResult As String
 
         sResult = ""
 
-        If gSubAbreDatabase(CStr(Session("UserDB")), CStr(Session("Password")), nsdbOrcamentoCab) Then
+        If gSubAbreDatabase(CStr(Session("UserDB")), CStr(Session("Password")), cn) Then
             Dim rrsMST As SqlDataReader = Nothing
             Dim sSQL As String
             Dim sSeqReg As String
@@ -31,9 +31,9 @@ Partial Public Class servtabela
                     sSQL = sSQL & "   CodOrd = " & Str(Val(Request.QueryString("CodOrd"))) & " "
                     sSQL = sSQL & "WHERE "
                     sSQL = sSQL & "   SeqReg = " & Trim(Val(sSeqReg)) & " "
-                    If Not gSubExecutaSQL(nsdbOrcamentoCab, sSQL) Then
+                    If Not gSubExecutaSQL(cn, sSQL) Then
                         POST_SubMostraAlerta("Erro:" & gsErro, "")
-                        nsdbOrcamentoCab.Close()
+                        cn.Close()
                         Exit Sub
                     End If
                     sResult &= "<SeqReg>" & Trim(Val(sSeqReg)) & "</SeqReg>"
@@ -47,13 +47,13 @@ Partial Public Class servtabela
                     sSQL = sSQL & "   " & Str(Val(Request.QueryString("CodOrd"))) & " "
                     sSQL = sSQL & ") "
                     sSQL = sSQL & "EXEC GravaControle @Identidade = @@IDENTITY "
-                    If Not gSubExecutaSQL(nsdbOrcamentoCab, sSQL) Then
+                    If Not gSubExecutaSQL(cn, sSQL) Then
                         POST_SubMostraAlerta("Erro:" & gsErro, "")
-                        nsdbOrcamentoCab.Close()
+                        cn.Close()
                         Exit Sub
                     End If
                     sSQL = "Select Identidade from SysControle Where SPID = @@SPID "
-                    If gSubOpenDynaset(nsdbOrcamentoCab, sSQL, rrsMST) Then
+                    If gSubOpenDynaset(cn, sSQL, rrsMST) Then
                         If rrsMST.Read Then
                             sResult &= "<SeqReg>" & Trim(gFunMostra(rrsMST, "Identidade", 0)) & "</SeqReg>"
                         End If
@@ -64,11 +64,11 @@ Partial Public Class servtabela
                 If Val(sSeqReg) <> 0 OrElse Trim(sSeqReg) = "0000" Then
                     If Request.QueryString("HORA") <> Mid(Request.QueryString("SeqReg"), 1, 2) & ":" & Mid(Request.QueryString("SeqReg"), 3, 2) Then
                         sSQL = "SELECT * FROM HIESTAC WHERE HORA = '" & gFunTrataAspa(Request.QueryString("HORA")) & "' "
-                        If gSubOpenDynaset(nsdbOrcamentoCab, sSQL, rrsMST) Then
+                        If gSubOpenDynaset(cn, sSQL, rrsMST) Then
                             If rrsMST.Read Then
                                 rrsMST.Close()
                                 POST_SubMostraAlerta("Já existe este horário cadastrado", "")
-                                nsdbOrcamentoCab.Close()
+                                cn.Close()
                                 Exit Sub
                             End If
                             rrsMST.Close()
@@ -83,20 +83,20 @@ Partial Public Class servtabela
                     sSQL = sSQL & "   VALOR = " & Str(gFunVal(Request.QueryString("VALOR"))) & " "
                     sSQL = sSQL & "WHERE "
                     sSQL = sSQL & "   HORA = '" & gFunTrataAspa(Mid(Request.QueryString("SeqReg"), 1, 2)) & ":" & gFunTrataAspa(Mid(Request.QueryString("SeqReg"), 3, 2)) & "' "
-                    If Not gSubExecutaSQL(nsdbOrcamentoCab, sSQL) Then
+                    If Not gSubExecutaSQL(cn, sSQL) Then
                         POST_SubMostraAlerta("Erro:" & gsErro, "")
-                        nsdbOrcamentoCab.Close()
+                        cn.Close()
                         Exit Sub
                     End If
                     sResult &= "<SeqReg>" & Mid(Request.QueryString("HORA"), 1, 2) & Mid(Request.QueryString("HORA"), 4, 2) & "</SeqReg>"
                 Else
                     'Inserir
                     sSQL = "SELECT * FROM HIESTAC WHERE HORA = '" & gFunTrataAspa(Request.QueryString("HORA")) & "' "
-                    If gSubOpenDynaset(nsdbOrcamentoCab, sSQL, rrsMST) Then
+                    If gSubOpenDynaset(cn, sSQL, rrsMST) Then
                         If rrsMST.Read Then
                             rrsMST.Close()
                             POST_SubMostraAlerta("Já existe este horário cadastrado", "")
-                            nsdbOrcamentoCab.Close()
+                            cn.Close()
                             Exit Sub
                         End If
                         rrsMST.Close()
@@ -108,9 +108,9 @@ Partial Public Class servtabela
                     sSQL = sSQL & "  '" & gFunTrataAspa(Request.QueryString("HORA")) & "', "
                     sSQL = sSQL & "   " & Str(gFunVal(Request.QueryString("VALOR"))) & " "
                     sSQL = sSQL & ") "
-                    If Not gSubExecutaSQL(nsdbOrcamentoCab, sSQL) Then
+                    If Not gSubExecutaSQL(cn, sSQL) Then
                         POST_SubMostraAlerta("Erro:" & gsErro, "")
-                        nsdbOrcamentoCab.Close()
+                        cn.Close()
                         Exit Sub
                     End If
                     sResult &= "<SeqReg>" & Mid(Request.QueryString("HORA"), 1, 2) & Mid(Request.QueryString("HORA"), 4, 2) & "</SeqReg>"
@@ -133,9 +133,9 @@ Partial Public Class servtabela
                     sSQL = sSQL & "WHERE "
                     sSQL = sSQL & "   SeqPre = " & Trim(Val(sSeqReg)) & " "
 
-                    If Not gSubExecutaSQL(nsdbOrcamentoCab, sSQL) Then
+                    If Not gSubExecutaSQL(cn, sSQL) Then
                         POST_SubMostraAlerta("Erro:" & gsErro, "")
-                        nsdbOrcamentoCab.Close()
+                        cn.Close()
                         Exit Sub
                     End If
                     sResult &= "<SeqReg>" & Trim(Val(sSeqReg)) & "</SeqReg>"
@@ -145,13 +145,13 @@ Partial Public Class servtabela
                     sSQL = sSQL & "INSERT INTO StTipPreco (NomPre) VALUES ('" & gFunTrataAspa(Request.QueryString("NomPre")) & "') "
                     sSQL = sSQL & "EXEC GravaControle @Identidade = @@IDENTITY "
                     sSQL = sSQL & "INSERT INTO Stpreco (SeqPre, FatorMult) VALUES (@@IDENTITY, " & Str((100 - gFunVal(Request.QueryString("PercDesc"))) / 100) & ") "
-                    If Not gSubExecutaSQL(nsdbOrcamentoCab, sSQL) Then
+                    If Not gSubExecutaSQL(cn, sSQL) Then
                         POST_SubMostraAlerta("Erro:" & gsErro, "")
-                        nsdbOrcamentoCab.Close()
+                        cn.Close()
                         Exit Sub
                     End If
                     sSQL = "Select Identidade from SysControle Where SPID = @@SPID "
-                    If gSubOpenDynaset(nsdbOrcamentoCab, sSQL, rrsMST) Then
+                    If gSubOpenDynaset(cn, sSQL, rrsMST) Then
                         If rrsMST.Read Then
                             sResult &= "<SeqReg>" & Trim(gFunMostra(rrsMST, "Identidade", 0)) & "</SeqReg>"
                         End If
@@ -171,9 +171,9 @@ Partial Public Class servtabela
                     sSQL = sSQL & "   DesCta = '" & gFunTrataAspa(Request.QueryString("DesCta")) & "' "
                     sSQL = sSQL & "WHERE "
                     sSQL = sSQL & "   SeqReg = " & Trim(Val(sSeqReg)) & " "
-                    If Not gSubExecutaSQL(nsdbOrcamentoCab, sSQL) Then
+                    If Not gSubExecutaSQL(cn, sSQL) Then
                         POST_SubMostraAlerta("Erro:" & gsErro, "")
-                        nsdbOrcamentoCab.Close()
+                        cn.Close()
                         Exit Sub
                     End If
                     sResult &= "<SeqReg>" & Trim(Val(sSeqReg)) & "</SeqReg>"
@@ -189,13 +189,13 @@ Partial Public Class servtabela
                     sSQL = sSQL & "  '" & gFunTrataAspa(Request.QueryString("DesCta")) & "' "
                     sSQL = sSQL & ") "
                     sSQL = sSQL & "EXEC GravaControle @Identidade = @@IDENTITY "
-                    If Not gSubExecutaSQL(nsdbOrcamentoCab, sSQL) Then
+                    If Not gSubExecutaSQL(cn, sSQL) Then
                         POST_SubMostraAlerta("Erro:" & gsErro, "")
-                        nsdbOrcamentoCab.Close()
+                        cn.Close()
                         Exit Sub
                     End If
                     sSQL = "Select Identidade from SysControle Where SPID = @@SPID "
-                    If gSubOpenDynaset(nsdbOrcamentoCab, sSQL, rrsMST) Then
+                    If gSubOpenDynaset(cn, sSQL, rrsMST) Then
                         If rrsMST.Read Then
                             sResult &= "<SeqReg>" & Trim(gFunMostra(rrsMST, "Identidade", 0)) & "</SeqReg>"
                         End If
@@ -212,9 +212,9 @@ Partial Public Class servtabela
                     sSQL = sSQL & "   Descricao = '" & gFunTrataAspa(Request.QueryString("Descricao")) & "' "
                     sSQL = sSQL & "WHERE "
                     sSQL = sSQL & "   CodFam = '" & gFunTrataAspa(Trim(sSeqReg)) & "' "
-                    If Not gSubExecutaSQL(nsdbOrcamentoCab, sSQL) Then
+                    If Not gSubExecutaSQL(cn, sSQL) Then
                         POST_SubMostraAlerta("Erro:" & gsErro, "")
-                        nsdbOrcamentoCab.Close()
+                        cn.Close()
                         Exit Sub
                     End If
                     sResult &= "<SeqReg>" & Trim(sSeqReg) & "</SeqReg>"
@@ -223,7 +223,7 @@ Partial Public Class servtabela
                     Dim sCodFam As String
                     sCodFam = ""
                     sSQL = "SELECT MAX(Codfam) AS CodFam FROM StFamilia "
-                    If gSubOpenDynaset(nsdbOrcamentoCab, sSQL, rrsMST) Then
+                    If gSubOpenDynaset(cn, sSQL, rrsMST) Then
                         If rrsMST.Read Then
                             sCodFam = Format(Val(gFunMostra(rrsMST, "CodFam", "")) + 1, New String("0"c, Len(gFunPegaParametro("gParCodigoFamilia", ""))))
                         Else
@@ -232,7 +232,7 @@ Partial Public Class servtabela
                         rrsMST.Close()
                     Else
                         POST_SubMostraAlerta("Erro:" & gsErro, "")
-                        nsdbOrcamentoCab.Close()
+                        cn.Close()
                         Exit Sub
                     End If
                     sSQL = ""
@@ -242,16 +242,16 @@ Partial Public Class servtabela
                     sSQL = sSQL & "  '" & sCodFam & "', "
                     sSQL = sSQL & "  '" & gFunTrataAspa(Request.QueryString("Descricao")) & "' "
                     sSQL = sSQL & ") "
-                    If Not gSubExecutaSQL(nsdbOrcamentoCab, sSQL) Then
+                    If Not gSubExecutaSQL(cn, sSQL) Then
                         POST_SubMostraAlerta("Erro:" & gsErro, "")
-                        nsdbOrcamentoCab.Close()
+                        cn.Close()
                         Exit Sub
                     End If
                     sResult &= "<SeqReg>" & Trim(sCodFam) & "</SeqReg>"
                 End If
             End If
             POST_XML(sResult)
-            nsdbOrcamentoCab.Close()
+            cn.Close()
         Else
             Session("Message") = "Erro ao abrir BD: " & gsErro
             Session("MessageAltURL") = "../default.aspx"
@@ -261,7 +261,7 @@ Partial Public Class servtabela
 
     'Deletes the row of the auxiliary table (Tabela, SeqReg) that TAB_Grava, TAB_GravaCartao or TAB_GravaGrupo writes.
     Public Sub TAB_Exclui()
-        Dim nsdbOrcamentoCab As New SqlConnection
+        Dim cn As New SqlConnection
         Dim sSeqReg As String = Trim(Request.QueryString("SeqReg"))
         Dim vChave As Object = Val(sSeqReg)
         Dim sSQL As String = ""
@@ -276,20 +276,20 @@ Partial Public Class servtabela
             Case "TabGrpElradex" : sSQL = "DELETE TabGrpElradex WHERE CodGrp = @Chave " : vChave = sSeqReg
         End Select
 
-        If gSubAbreDatabase(CStr(Session("UserDB")), CStr(Session("Password")), nsdbOrcamentoCab) Then
+        If gSubAbreDatabase(CStr(Session("UserDB")), CStr(Session("Password")), cn) Then
             If sSQL <> "" Then
-                Dim vCmd As New SqlCommand(sSQL, nsdbOrcamentoCab)
+                Dim vCmd As New SqlCommand(sSQL, cn)
                 vCmd.Parameters.AddWithValue("@Chave", vChave)
                 Try
                     vCmd.ExecuteNonQuery()
                 Catch ex As SqlException
                     POST_SubMostraAlerta("Erro:" & ex.Message, "")
-                    nsdbOrcamentoCab.Close()
+                    cn.Close()
                     Exit Sub
                 End Try
             End If
             POST_XML("")
-            nsdbOrcamentoCab.Close()
+            cn.Close()
         Else
             Session("Message") = "Erro ao abrir BD: " & gsErro
             Session("MessageAltURL") = "../default.aspx"
