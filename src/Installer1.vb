@@ -56,7 +56,7 @@ Public Class Installer1
 
         Dim sc As ServiceController
         Dim ServiceName As String
-        Dim lControlname As Boolean = False
+        Dim lExisteServico As Boolean = False
 
         ServiceName = "MSSQL$SYDEVIK"
         ' The ServiceController constructor does not check that the service exists. Reading Status
@@ -64,13 +64,13 @@ Public Class Installer1
         sc = New ServiceController(ServiceName)
         Try
             Call gWebGravaLog("MSSQL$SYDEVIK: " & sc.Status.ToString())
-            lControlname = True
+            lExisteServico = True
         Catch ex As Exception
             Call gWebGravaLog("Não tem MSSQL$SYDEVIK Instalado")
-            lControlname = False
+            lExisteServico = False
         End Try
 
-        If Not lControlname Then
+        If Not lExisteServico Then
             MsgBox("Atenção, não tem o SQL Server instalado! você será direcionado a página para que faça a instalação.", vbExclamation)
             Call gWebGravaLog("Desistiu da instalação")
             NavigateWebURL("https://www.microsoft.com/pt-br/download/details.aspx?id=1695", "default")
@@ -78,7 +78,7 @@ Public Class Installer1
             Throw New System.Configuration.Install.InstallException("SQL Server não foi instalado")
         End If
 
-        If lControlname Then
+        If lExisteServico Then
 
             lExisteServer = True
 

@@ -181,14 +181,14 @@ Public Class _default
                 'FUNCO ADMINISTRATIVO
                 Session.Timeout = 180 'EXPIRAÇÃO DA SESSÃO EM 3 HORAS PARA TERMINAIS ADMINISTRATIVOS
 
-                Dim lngTimeOut As String = Request.QueryString("urldest")
-                If lngTimeOut <> "" Then
-                    If InStr(lngTimeOut, "frmTermProf.aspx") > 0 And FlaTerProf = False Then
+                Dim strUrlDest As String = Request.QueryString("urldest")
+                If strUrlDest <> "" Then
+                    If InStr(strUrlDest, "frmTermProf.aspx") > 0 And FlaTerProf = False Then
                         Response.Redirect("frmMenu.aspx")
-                    ElseIf Not UrlDestinoLocal(lngTimeOut) Then
+                    ElseIf Not UrlDestinoLocal(strUrlDest) Then
                         Response.Redirect("frmMenu.aspx")
                     Else
-                        Response.Redirect(lngTimeOut)
+                        Response.Redirect(strUrlDest)
                     End If
                 Else
                     Response.Redirect("frmMenu.aspx")

@@ -35,17 +35,17 @@ Partial Public Class frmAbreElradex
         Dim mDb As New SqlClient.SqlConnection, saiFuncao As Boolean
 
         'ABRE DATABASE
-        Dim mDBDir As String
-        mDBDir = ""
+        Dim mConexSalao As String
+        mConexSalao = ""
         ' "WinMode" attaches the local SQLEXPRESS file under the Windows identity. Any other value
         ' is used as the SQL login, together with the session password.
         If Session("UserDB") = "WinMode" Then
-            mDBDir = "data source=.\SQLEXPRESS;" & _
+            mConexSalao = "data source=.\SQLEXPRESS;" & _
                     "Integrated Security=SSPI;" & _
                     "AttachDBFilename=|DataDirectory|\SalaoCabNW.mdf;" & _
                     "User Instance=true"
         Else
-            mDBDir = "server=" & ConfigurationManager.AppSettings("ServerName").Trim() & _
+            mConexSalao = "server=" & ConfigurationManager.AppSettings("ServerName").Trim() & _
                      ";User ID=" & Session("UserDB") & _
                      ";Password=" & Session("Password") & _
                      ";database=" & ConfigurationManager.AppSettings("DataBaseName").Trim() & _
@@ -76,8 +76,8 @@ Partial Public Class frmAbreElradex
         'DATA ALTERAÇÃO
         txtDtaAlt.Text = Format(Now, "dd/MM/yyyy")
 
-        txtNome.Connection = mDBDir
-        txtNomePend.Connection = mDBDir
+        txtNome.Connection = mConexSalao
+        txtNomePend.Connection = mConexSalao
 
         'ENDERECO/BAIRRO/CIDADE
         If Not mConex = "" Then
@@ -106,13 +106,13 @@ Partial Public Class frmAbreElradex
         End If
 
         'TIPO 1 E 2
-        cboTipo1.Connection = mDBDir
-        cboTipo2.Connection = mDBDir
+        cboTipo1.Connection = mConexSalao
+        cboTipo2.Connection = mConexSalao
         txtNome.onChange = "txtNome_onchange();"
         txtNomePend.onChange = "txtNomePend_onchange();"
-        txtColDesc.Connection = mDBDir
+        txtColDesc.Connection = mConexSalao
 
-        txtColDesc_saiPro.Connection = mDBDir
+        txtColDesc_saiPro.Connection = mConexSalao
 
         'FOTO
         If Request.Browser.IsMobileDevice Then

@@ -120,18 +120,18 @@ Public Class frmComissaoProf_content
         lDataDe = Mid(lDataDe, 7, 4) & Mid(lDataDe, 4, 2) & Mid(lDataDe, 1, 2)
         lDataAte = Mid(lDataAte, 7, 4) & Mid(lDataAte, 4, 2) & Mid(lDataAte, 1, 2)
 
-        Dim SqlApuraQuarentena As String
-        SqlApuraQuarentena = ""
-        SqlApuraQuarentena &= "EXEC CriaComissao "
+        Dim SqlCriaComissao As String
+        SqlCriaComissao = ""
+        SqlCriaComissao &= "EXEC CriaComissao "
         ' Single quotes are doubled so each value stays inside its quoted literal.
-        SqlApuraQuarentena &= "   @DtaIni  = '" & Replace(lDataDe, "'", "''") & "', "
-        SqlApuraQuarentena &= "   @DtaFim  = '" & Replace(lDataAte, "'", "''") & "', "
-        SqlApuraQuarentena &= "   @Salao   = '" & gSalaoCorr & "' , "
-        SqlApuraQuarentena &= "   @CodFunc = '" & Replace(lCodFunc, "'", "''") & "' "
+        SqlCriaComissao &= "   @DtaIni  = '" & Replace(lDataDe, "'", "''") & "', "
+        SqlCriaComissao &= "   @DtaFim  = '" & Replace(lDataAte, "'", "''") & "', "
+        SqlCriaComissao &= "   @Salao   = '" & gSalaoCorr & "' , "
+        SqlCriaComissao &= "   @CodFunc = '" & Replace(lCodFunc, "'", "''") & "' "
 
         ' CriaComissao has to run before the SELECT below, on the same vDbSys, because that query
         ' reads ##ApuraTotalServ, ##ApuraTotalPrazoServ and ##ApuraTotalPrazoServAnt.
-        gSubExecutaSQL(vDbSys, SqlApuraQuarentena)
+        gSubExecutaSQL(vDbSys, SqlCriaComissao)
 
 
         Dim SQLTemp As String
@@ -967,15 +967,15 @@ Public Class frmComissaoProf_content
         lDataDe = Mid(lDataDe, 7, 4) & Mid(lDataDe, 4, 2) & Mid(lDataDe, 1, 2)
         lDataAte = Mid(lDataAte, 7, 4) & Mid(lDataAte, 4, 2) & Mid(lDataAte, 1, 2)
 
-        Dim SqlApuraQuarentena As String
-        SqlApuraQuarentena = ""
-        SqlApuraQuarentena &= "EXEC CriaComissao "
-        SqlApuraQuarentena &= "   @DtaIni  = '" & Replace(lDataDe, "'", "''") & "', "
-        SqlApuraQuarentena &= "   @DtaFim  = '" & Replace(lDataAte, "'", "''") & "', "
-        SqlApuraQuarentena &= "   @Salao   = '" & gSalaoCorr & "' , "
-        SqlApuraQuarentena &= "   @CodFunc = '" & Replace(lCodFunc, "'", "''") & "' "
+        Dim SqlCriaComissao As String
+        SqlCriaComissao = ""
+        SqlCriaComissao &= "EXEC CriaComissao "
+        SqlCriaComissao &= "   @DtaIni  = '" & Replace(lDataDe, "'", "''") & "', "
+        SqlCriaComissao &= "   @DtaFim  = '" & Replace(lDataAte, "'", "''") & "', "
+        SqlCriaComissao &= "   @Salao   = '" & gSalaoCorr & "' , "
+        SqlCriaComissao &= "   @CodFunc = '" & Replace(lCodFunc, "'", "''") & "' "
 
-        gSubExecutaSQL(vDbSys, SqlApuraQuarentena)
+        gSubExecutaSQL(vDbSys, SqlCriaComissao)
 
 
         Dim SQLTemp As String

@@ -146,7 +146,7 @@ Module modParametro
         Dim wAchou As Boolean
         Dim wVal As Object
         Dim ConP As SqlConnection
-        Dim wBanco As String
+        Dim wUserID As String
         Dim wSenha As String
         Dim wDR As SqlDataReader
         Dim wSQL As String
@@ -180,10 +180,10 @@ Module modParametro
 
             ' Credentials are reread on every cache miss, and a missing AppSettings key makes
             ' .Trim throw.
-            wBanco = System.Configuration.ConfigurationManager.AppSettings("UserID").Trim
+            wUserID = System.Configuration.ConfigurationManager.AppSettings("UserID").Trim
             wSenha = Decrypt(System.Configuration.ConfigurationManager.AppSettings("Password").Trim, gWordCrypt)
 
-            If gSubAbreDatabase(wBanco, wSenha, ConP) Then
+            If gSubAbreDatabase(wUserID, wSenha, ConP) Then
                 wDR = Nothing
                 ' Doubling single quotes keeps the name inside the SQL string literal.
                 wSQL = "SELECT Valor FROM SysParametro WHERE Parametro = '" & Replace(Trim(vParametro), "'", "''") & "'"
@@ -247,7 +247,7 @@ Module modParametro
 		Dim wAchou As Boolean
 		
 		Dim ConP As SqlConnection
-		Dim wBanco As String
+		Dim wUserID As String
 		Dim wSenha As String
 		Dim wSQL As String
 		
@@ -274,12 +274,12 @@ Module modParametro
 		If Not wAchou Then
 			ConP = New SqlConnection
 			
-            wBanco = System.Configuration.ConfigurationManager.AppSettings("UserID").Trim
+            wUserID = System.Configuration.ConfigurationManager.AppSettings("UserID").Trim
             wSenha = Decrypt(System.Configuration.ConfigurationManager.AppSettings("Password").Trim, gWordCrypt)
 			
 			' If the database cannot be opened, the cache keeps the new value while the table
 			' keeps the old one.
-			If gSubAbreDatabase(wBanco, wSenha, ConP) Then
+			If gSubAbreDatabase(wUserID, wSenha, ConP) Then
 				wSQL = ""
 				wSQL = wSQL & "IF NOT EXISTS (SELECT * FROM SysParametro WHERE Parametro = '" & Replace(Trim(vParametro), "'", "''") & "') "
 				wSQL = wSQL & "   INSERT INTO SysParametro (Parametro, Valor) VALUES ('" & Replace(Trim(vParametro), "'", "''") & "','" & Replace(Trim(vValor), "'", "''") & "')"
