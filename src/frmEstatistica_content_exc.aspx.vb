@@ -58,7 +58,7 @@ Partial Class frmEstatistica_content_exc
         ' characters 1-2 and the year in 4-7, so the month needs its leading zero. For April,
         ' cDTFim is 1 May, DateDiff gives 30 and cNumCel = 31.
         If vFlaMes Then
-            cDTIni = DateSerial(CInt(CInt(cMesAno)), 1, 1)
+            cDTIni = DateSerial(CInt(cMesAno), 1, 1)
             cDTFim = DateAdd(DateInterval.Year, 1, cDTIni)
             cNumCel = 13
         Else
@@ -446,7 +446,7 @@ Partial Class frmEstatistica_content_exc
         cHTick = New TableCell
 
         If vFlaMes Then
-            cDTIni = DateSerial(CInt(CInt(cMesAno)), 1, 1)
+            cDTIni = DateSerial(CInt(cMesAno), 1, 1)
             cDTFim = DateAdd(DateInterval.Year, 1, cDTIni)
             cNumCel = 13
         Else
@@ -758,7 +758,7 @@ Partial Class frmEstatistica_content_exc
         cHTick = New TableCell
 
         If vFlaMes Then
-            cDTIni = DateSerial(CInt(CInt(cMesAno)), 1, 1)
+            cDTIni = DateSerial(CInt(cMesAno), 1, 1)
             cDTFim = DateAdd(DateInterval.Year, 1, cDTIni)
             cNumCel = 13
         Else

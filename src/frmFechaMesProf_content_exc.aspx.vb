@@ -23,7 +23,7 @@ Public Class frmFechaMesProf_content_exc
 
         Dim MesAno As String = Request.QueryString("MesAno")
 
-        Dim dtDataIni As Date = DateSerial(CInt(CInt(Mid(MesAno, 4, 4))), CInt(CInt(Mid(MesAno, 1, 2))), 1)
+        Dim dtDataIni As Date = DateSerial(CInt(Mid(MesAno, 4, 4)), CInt(Mid(MesAno, 1, 2)), 1)
         Dim dtDataFim As Date = DateAdd(DateInterval.Month, 1, dtDataIni)
 
         Dim perMesHead01 As String = ""

@@ -465,7 +465,6 @@ Partial Public Class servcomanda
         Dim Qt_Cons As Integer
         Dim Acumulado As Decimal
 
-        Dim Vl_Ind As Decimal
         Dim vl_rateio As Decimal
 
         strXML = ""
@@ -551,8 +550,7 @@ Partial Public Class servcomanda
             End If
 
 
-            Vl_Ind = vl_caixinha
-            vl_individual = System.Math.Round(CType(vl_caixinha / Qt_Cons, Decimal), 2)
+            vl_individual = System.Math.Round(vl_caixinha / Qt_Cons, 2)
 
             Acumulado = 0
             vl_rateio = 0
@@ -562,7 +560,7 @@ Partial Public Class servcomanda
             If gSubOpenDynaset(cnCRM, SQL, rsCRM) Then
                 While rsCRM.Read
                     If Ocorrencia = Qt_Cons Then
-                        vl_rateio = Vl_Ind - Acumulado
+                        vl_rateio = vl_caixinha - Acumulado
                     Else
                         vl_rateio = vl_individual
                         Acumulado += vl_rateio
