@@ -163,6 +163,8 @@ Public Class _default
             Else
                 Session("gsFlaTerProf_OutroAcesso") = 0
             End If
+            ' Closed here: every way on from this point ends in a Response.Redirect, which ends the request.
+            ConADM.Close()
 
             'SE A LICENÇA DO SERVIDOR IMPEDE ACESSO DE TERMINAL DE PROFISSIONAL, SETA STAND ALONE
             If Not gLic_TerProf Then

@@ -76,7 +76,7 @@ Public Class MagComboService
             QtdReg = Request.QueryString("QtdReg")
             Texto = Request.QueryString("Texto")
             UltTexto = Request.QueryString("UltTexto")
-            Condicao = Request.QueryString("Condicao")
+            Condicao = Decrypt(Request.QueryString("Condicao"), gWordCrypt)
             strConnect = Decrypt(Request.QueryString("Connection"), gWordCrypt)
             SQL = Decrypt(Request.QueryString("SQL"), gWordCrypt)
             SQLAlt = Decrypt(Request.QueryString("SQLAlt"), gWordCrypt)

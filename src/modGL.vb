@@ -313,7 +313,7 @@ Module modGL
     '#########################################################################################
     'Retorno: Valor Minimo Arredondade para zerar Preco Venda                                #
     '#########################################################################################
-    Function gFunCalcValorMinimoArr(vValor As Single, vPercDesc As Single) As Single
+    Function gFunCalcValorMinimoArr(vValor As Single, ByRef vPercDesc As Single) As Single
         Dim tPercDescCalc As Single
         Dim tPercDescAnte As Single
         Dim tPercDescAtual As Single

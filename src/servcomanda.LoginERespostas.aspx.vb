@@ -61,7 +61,8 @@ Partial Public Class servcomanda
                         Exit Sub
                     End If
 
-                    vGetSenha = Request.QueryString("GetSenha")
+                    ' The password comes in the request body (POST), never in the URL, which gets logged.
+                    vGetSenha = Request.Form("GetSenha")
                     If UCase(vGetSenha) <> UCase(Decrypt(gFunMostra(rdADM_FUNCIONARIO, "SENHA_CRYPT", ""), gWordCrypt)) Then
                         POST_SubMostraAlerta(gFunRetHTML("Senha Inválida"))
                         rdADM_FUNCIONARIO.Close()
@@ -180,7 +181,8 @@ Partial Public Class servcomanda
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), cnEsp) Then
             Dim vUserID As String = Decrypt(Request.QueryString("UserID"), gWordCrypt)
 
-            If SEG_PegaHabSalao(cnEsp, vUserID, "CMDDSP") = False Then
+            ' The user named must be this session's user or the one SEG_Login last authorized in it.
+            If (vUserID <> Session("gsUserID") And vUserID <> Session("gsUserID_AUT")) OrElse SEG_PegaHabSalao(cnEsp, vUserID, "CMDDSP") = False Then
                 POST_SubMostraAlerta("Usuario sem permissão para dar desconto")
 
                 cnEsp.Close()

@@ -17,6 +17,7 @@ Partial Public Class servcomanda
         sXMLResult = ""
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), DB) Then
+          Try
 
             ' nSeqPre stays 0 if the ticket is not found. The StPreco join then looks for SeqPre
             ' 0.
@@ -44,7 +45,7 @@ Partial Public Class servcomanda
             sSQL = sSQL & "   TabGrpElradex.CodPrd, "
             sSQL = sSQL & "   TabGrpElradex.DesGrp, "
             sSQL = sSQL & "   HIMVITEM.Serv,    "
-            sSQL = sSQL & "   HIMVITEM.CODFUNC,    " 'este campo esta com problemas por possuir campos duplicados
+            sSQL = sSQL & "   HIMVITEM.CODFUNC,    "
             sSQL = sSQL & "   HIMVITEM.VALOR,    "
             sSQL = sSQL & "   HIMVITEM.[DESC],    "
             sSQL = sSQL & "   HIMVITEM.VALOR_DESC,    "
@@ -124,7 +125,7 @@ Partial Public Class servcomanda
             ' Str of a non-negative number adds a leading space, e.g. Str(3) = " 3", which SQL
             ' ignores.
             sSQL = sSQL & "         StPreco.SeqPre =  " & Str(nSeqPre) & " "
-            sSQL = sSQL & "   LEFT JOIN HICDFUNC ON HICDFUNC.CODIGO = HIMVITEM.CODFUNC "
+            sSQL = sSQL & "   LEFT JOIN HICDFUNC ON HICDFUNC.SALAO = HIMVITEM.SALAO AND HICDFUNC.CODIGO = HIMVITEM.CODFUNC "
             sSQL = sSQL & "ORDER BY "
             ' Items on the ticket come first in service-code order. Groups with no item sort after
             ' them as '999999' and are then ordered by CodSeq.
@@ -210,6 +211,9 @@ Partial Public Class servcomanda
 
             sXMLResult = sXMLResult & "</Servicos>"
 
+          Finally
+            DB.Close()
+          End Try
         End If
 
         Return sXMLResult
@@ -229,6 +233,7 @@ Partial Public Class servcomanda
         sXMLResult = ""
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), DB) Then
+          Try
 
             mdbResult = Nothing
 
@@ -296,6 +301,9 @@ Partial Public Class servcomanda
             End If
 
             sXMLResult = sXMLResult & "</Produtos>"
+          Finally
+            DB.Close()
+          End Try
         End If
 
         Return sXMLResult
@@ -321,6 +329,7 @@ Partial Public Class servcomanda
         sXMLResult = ""
 
         If gSubAbreDatabase(Session("UserDB"), Session("Password"), DB) Then
+          Try
 
             mdbResult = Nothing
 
@@ -496,6 +505,9 @@ Partial Public Class servcomanda
 
             POST_XML(sXMLResult)
 
+          Finally
+            DB.Close()
+          End Try
         Else
             Session("Message") = "Erro ao abrir BD: " & gsErro
             Session("MessageAltURL") = "../default.aspx"

@@ -146,7 +146,8 @@ Partial Public Class servcomanda
             Dim sUsuario As String = Decrypt(Request.QueryString("UserID"), gWordCrypt)
 
             '--- Verifica se você tem acesso a rotina
-            If SEG_PegaHabSalao(lDatabase, sUsuario, "CMDCAN") = False Then
+            ' The user named must be this session's user or the one SEG_Login last authorized in it.
+            If (sUsuario <> Session("gsUserID") And sUsuario <> Session("gsUserID_AUT")) OrElse SEG_PegaHabSalao(lDatabase, sUsuario, "CMDCAN") = False Then
                 Call POST_SubMostraAlerta("Você não tem autorização de fazer o cancelamento", "")
                 lDatabase.Close()
                 Exit Sub

@@ -37,7 +37,7 @@ Partial Public Class servtabela
                 sSQL &= "FROM "
                 sSQL &= "   HICDFUNC A "
                 sSQL &= "   LEFT JOIN HICDCARGO B ON B.SeqReg = A.SeqRegCar "
-                sSQL &= "   LEFT JOIN HICDFUNC C ON C.CODIGO = A.CodEquipe AND C.CODIGO <> A.CODIGO  "
+                sSQL &= "   LEFT JOIN HICDFUNC C ON C.SALAO = A.SALAO AND C.CODIGO = A.CodEquipe AND C.CODIGO <> A.CODIGO  "
                 sSQL &= "WHERE "
                 sSQL &= "   A.SALAO = '" & gFunPegaParametroSQL(iSqlDBConID, "gSalaoCorr", "") & "'  "
                 sSQL &= "ORDER BY "
@@ -174,8 +174,9 @@ Partial Public Class servtabela
                 sCampos &= "CODIGO = '" & U_Codigo & "' ;" & Chr(0)
             End If
 
-            If bHabSenha And Trim(Request.QueryString.Item("txtSenha")) <> "" Then
-                sCampos &= "SENHA_CRYPT = '" & gFunTrataAspa(Crypt(Request.QueryString.Item("txtSenha"), gWordCrypt)) & "' ;" & Chr(0)
+            ' The password comes in the request body (POST), never in the URL, which gets logged.
+            If bHabSenha And Trim(Request.Form.Item("txtSenha")) <> "" Then
+                sCampos &= "SENHA_CRYPT = '" & gFunTrataAspa(Crypt(Request.Form.Item("txtSenha"), gWordCrypt)) & "' ;" & Chr(0)
             End If
 
             sCampos &= "ABREV      = '" & gFunTrataAspa(Request.QueryString.Item("txtAbrev")) & "' ;" & Chr(0)
@@ -345,7 +346,7 @@ Partial Public Class servtabela
             sSQL &= "FROM "
             sSQL &= "   HICDFUNC A "
             sSQL &= "   LEFT JOIN HICDCARGO B ON B.SeqReg = A.SeqRegCar "
-            sSQL &= "   LEFT JOIN HICDFUNC C ON C.CODIGO = A.CodEquipe AND C.CODIGO <> A.CODIGO  "
+            sSQL &= "   LEFT JOIN HICDFUNC C ON C.SALAO = A.SALAO AND C.CODIGO = A.CodEquipe AND C.CODIGO <> A.CODIGO  "
             sSQL &= "WHERE "
             sSQL &= "   A.SALAO = '" & Salao & "' AND "
             sSQL &= "   A.CODIGO = '" & U_Codigo & "' "

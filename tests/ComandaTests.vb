@@ -260,6 +260,22 @@ Public Class ComandaTests
         Assert.Contains("Este pacote nao pode ser removido", V(vErro, "msgerr"))
         Assert.Equal("75,00", V(vCx.Cmd("DPI_ExcluiItem", "CodElradex", vCod, "CodServ", mCat.Corte), "txtTotalServ"))
 
+        ' a professional whose code another salon of the database also uses: one line, this salon's
+        ' name; her assistant is listed once among the staff
+        Dim vEva = NewStaff(vCx.Browser, "C6EVA", "C6EVA", "cboTipoProf", "P", "cboQtdAte", "4", "SERV_C7", "1")
+        Using vDb As New SqlConnection("Server=" & Regex.Match(File.ReadAllText(Path.Combine(mSite.SiteDir, "web.config")), "key=""ServerName"" value=""([^""]*)""").Groups(1).Value &
+                                       ";Database=SALAO;User ID=salao;Password=Salao2026;Encrypt=False;Pooling=False")
+            vDb.Open()
+            Dim vSql As New SqlCommand("INSERT INTO HICDFUNC (SALAO, CODIGO, NOME, ABREV, FLAGPROF) VALUES ('02', @Cod, 'Outra Casa', 'OUTRA', 'P')", vDb)
+            vSql.Parameters.AddWithValue("@Cod", vEva)
+            vSql.ExecuteNonQuery()
+        End Using
+        Dim vCod3 = vCx.NovaComanda(vCli, "Carla C6")
+        vCx.Servico(vCod3, vCli, mCat.Manicure, vEva, "20")
+        Assert.Equal({"C6EVA"}, vCx.Cmd("DPI_MostraTelaElradex", "CodElradex", vCod3).Descendants("item_serv").Where(Function(x) x.Element("Serv").Value = mCat.Manicure).Select(Function(x) x.Element("NOMPROF").Value))
+        Dim vAssist = NewStaff(vCx.Browser, "C6FAY", "C6FAY", "cboTipoProf", "A", "cboEquipe", vEva)
+        Assert.Single(vCx.Tab("USU_Lista").Descendants("item_user"), Function(x) x.Element("codigo").Value = vAssist)
+
         Dim vSemCliente = vCx.NovaComanda("", "Avulso", mCat.Prof)
         Assert.Contains("sem um cliente selecionado", V(vCx.Servico(vSemCliente, "", mCat.Pacote, mCat.Prof, "75"), "msgerr"))
     End Sub
@@ -412,6 +428,7 @@ Public Class ComandaTests
         Assert.Equal({5D, 5.01D}, vCx.Cmd("DPI_ImpCaixinha", "CodElradex", vCod).Descendants("vValor").Select(Function(x) Decimal.Parse(x.Value.Trim(), Globalization.CultureInfo.InvariantCulture)).OrderBy(Function(d) d))
 
         Assert.Contains("nao tem autorizacao de fazer o cancelamento", V(vCx.Cmd("DPI_obj_cmdCancPagto_Click", "CodElradex", vCod, "UserID", vProf.UserID), "msgerr"))
+        Assert.Contains("nao tem autorizacao de fazer o cancelamento", V(vProf.Cmd("DPI_obj_cmdCancPagto_Click", "CodElradex", vCod, "UserID", vCx.UserID), "msgerr")) ' the cashier's id, from her own session
         Assert.Equal("0", V(vCx.Cmd("DPI_obj_cmdCancPagto_Click", "CodElradex", vCod, "UserID", vCx.UserID), "erro"))
         Dim vCancelada = vCx.Cmd("DPI_MostraTelaElradex", "CodElradex", vCod)
         Assert.Equal("0", V(vCancelada, "mFlaFecha"))

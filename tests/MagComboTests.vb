@@ -1,5 +1,8 @@
+Imports System.IO
 Imports System.Net
 Imports System.Text.RegularExpressions
+#Disable Warning BC40000 ' System.Data.SqlClient: the client types are defined by the salon's DBA
+Imports System.Data.SqlClient
 Imports System.Xml.Linq
 
 ' The type-ahead combos: the settings a rendered MagCombo carries, sent back to
@@ -18,9 +21,9 @@ Public Class MagComboTests
         Return vCall.Split(","c).Select(Function(s) s.Trim().Trim("'"c)).ToArray()
     End Function
 
-    Private Shared Function Ask(ByVal vBrowser As Browser, ByVal vTipo As String, ByVal vArgs As String(), ByVal vExtra As String) As XDocument
+    Private Shared Function Ask(ByVal vBrowser As Browser, ByVal vTipo As String, ByVal vArgs As String(), ByVal vExtra As String, Optional ByVal vCondicao As String = "") As XDocument
         Dim vQuery = "tipo=" & vTipo & "&QtdReg=" & vArgs(0) & "&Connection=" & vArgs(1) & "&SQL=" & vArgs(2) &
-            "&CampoTexto=" & vArgs(3) & "&CampoCodigo=" & vArgs(4) & "&UltTexto=&Condicao=&SQLAlt=&CampoTexto1=" & vArgs(9) & vExtra
+            "&CampoTexto=" & vArgs(3) & "&CampoCodigo=" & vArgs(4) & "&UltTexto=&Condicao=" & vCondicao & "&SQLAlt=&CampoTexto1=" & vArgs(9) & vExtra
         Return XDocument.Parse(vBrowser.Get("_config/magcomboService.aspx?" & vQuery))
     End Function
 
@@ -59,6 +62,21 @@ Public Class MagComboTests
         Assert.Equal({vBia}, Itens(Ask(vBrowser, "MAGCOMBO", vArgs, "&Texto=Qzmc+Ana+Lirio&KEY=DOWN")))
         Assert.Equal({vAna}, Itens(Ask(vBrowser, "MAGCOMBO", vArgs, "&Texto=Qzmc+Bia+Rosa&KEY=UP")))
         Assert.Equal({vPaula, vAna, vCris}, Itens(Ask(vBrowser, "MAGCOMBO", vArgs, "&Texto=*lirio+qzmc&KEY=")))
+    End Sub
+
+    <Fact>
+    Public Sub ClientTypeComboListsOnlyItsTypeAndItsConditionTravelsEncrypted()
+        Using vDb As New SqlConnection("Server=" & Regex.Match(File.ReadAllText(Path.Combine(mSite.SiteDir, "web.config")), "key=""ServerName"" value=""([^""]*)""").Groups(1).Value &
+                                       ";Database=SALAO;User ID=salao;Password=Salao2026;Encrypt=False;Pooling=False")
+            vDb.Open()
+            Call New SqlCommand("INSERT INTO TabExtend (NomCampo, Descricao) VALUES ('FlaTipo1', 'Qzmt Um') INSERT INTO TabExtend (NomCampo, Descricao) VALUES ('FlaTipo2', 'Qzmt Dois')", vDb).ExecuteNonQuery()
+        End Using
+        Dim vBrowser = mSite.Master()
+        Dim vPage = vBrowser.Get("_comanda/frmAbreElradex.aspx")
+        Dim vCondicao = Regex.Match(vPage, "id=""cboTipo1_txtCondicao""[^>]*value=""([^""]*)""").Groups(1).Value
+        Assert.DoesNotContain("FlaTipo1", WebUtility.HtmlDecode(vPage))
+        Dim vXml = Ask(vBrowser, "MAGCOMBO", Settings(vPage, "cboTipo1"), "&Texto=Qzmt&KEY=", vCondicao)
+        Assert.Equal({"Qzmt Um"}, vXml.Descendants("texto").Select(Function(x) x.Value))
     End Sub
 
     <Fact>

@@ -85,6 +85,9 @@ Public Class MenuSessionTests
         Assert.Equal("Usuario sem permissao para dar desconto", vXml.Element("msgerr").Value)
         Dim vMaster = vBrowser.Cmd("SEG_Login", "GetUsuario", "MASTER", "GetSenha", "master", "Modo", "4", "PerDesc", "0").Element("gCodFunVal").Value
         Assert.Equal("0", vBrowser.Cmd("SEG_PegaHabSalao", "UserID", vMaster).Element("erro").Value)
+        Dim vOperador = mSite.NewBrowser()
+        vOperador.Login("T5OPER", "oper5")
+        Assert.Equal("1", vOperador.Cmd("SEG_PegaHabSalao", "UserID", vMaster).Element("erro").Value) ' the master's id, signed in elsewhere
     End Sub
 
     <Fact>

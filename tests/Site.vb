@@ -144,12 +144,19 @@ Public Class Browser
         Return Ask("_config/servtabela.aspx", vTipo, vArgs)
     End Function
 
+    ' Passwords (txtSenha, GetSenha) are posted in the body, as the screens send them; the rest goes in the URL.
     Private Function Ask(ByVal vPage As String, ByVal vTipo As String, ByVal vArgs As String()) As XElement
         Dim vUrl = vPage & "?tipo=" & vTipo
+        Dim vBody As New Dictionary(Of String, String)
         For i = 0 To vArgs.Length - 1 Step 2
-            vUrl &= "&" & Uri.EscapeDataString(vArgs(i)) & "=" & Uri.EscapeDataString(vArgs(i + 1))
+            If vArgs(i) = "txtSenha" OrElse vArgs(i) = "GetSenha" Then
+                vBody(vArgs(i)) = vArgs(i + 1)
+            Else
+                vUrl &= "&" & Uri.EscapeDataString(vArgs(i)) & "=" & Uri.EscapeDataString(vArgs(i + 1))
+            End If
         Next
-        Return XElement.Parse([Get](vUrl))
+        If vBody.Count = 0 Then Return XElement.Parse([Get](vUrl))
+        Return XElement.Parse(Read(mClient.PostAsync(vUrl, New FormUrlEncodedContent(vBody)).Result))
     End Function
 
     Private Function Read(ByVal vResponse As HttpResponseMessage) As String

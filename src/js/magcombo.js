@@ -8,7 +8,8 @@
 // X_SQLAlt, X_txtOnChange, X_txtFlagDisableSearch, X_ComboWidth, X_DisableCursor). Focus and the
 // list button call InitMagCombo(X, QtdReg, Connection, SQL, CampoTexto, CampoCodigo, NoMatch,
 // WidthCombo, Format, Header, then CampoTexto, Width, Format, Header, Align for columns 1..5).
-// Connection, SQL and the field names come encrypted and go back to the service as they are:
+// Connection, SQL, the condition and the field names come encrypted and go back to the service
+// as they are:
 //   ../_config/magcomboService.aspx?tipo=MAGCOMBO&QtdReg&Texto&UltTexto&Condicao&Connection&SQL&SQLAlt
 //     &CampoTexto&CampoCodigo&CampoTexto1..5&Format1..5&KEY
 // answers <xmldata><erro>0</erro><itens><item><codigo/><texto/><texto1/>..</item>..</itens></xmldata>

@@ -244,7 +244,7 @@ Namespace MagCombo20.AspNet.VB.Controls
 
             hidden = New System.Web.UI.WebControls.HiddenField
             hidden.ID = Me.ID & "_txtCondicao"
-            hidden.Value = _vCondicao
+            hidden.Value = Crypt(_vCondicao, gWordCrypt)
             Me.Controls.Add(hidden)
 
             hidden = New System.Web.UI.WebControls.HiddenField
