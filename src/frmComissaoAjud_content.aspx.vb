@@ -107,6 +107,9 @@ Partial Public Class frmComissaoAjud_content
         dbSQL = dbSQL & "   @DtaFim  = '" & Replace(dbDataAte, "'", "''") & "', "
         dbSQL = dbSQL & "   @Salao   = '" & gSalaoCorr & "' , "
         dbSQL = dbSQL & "   @CodAju  = '" & Replace(dbCodProf, "'", "''") & "' "
+        ' CriaComissaoAju fills global temporary tables, shared by every connection: it runs in
+        ' one transaction with the reading below, so another run waits until this one has read them.
+        gSubExecutaSQL(vDbSys, "BEGIN TRANSACTION")
         modDB.gSubExecutaSQL(vDbSys, dbSQL)
         '
         dbSQL = ""
@@ -801,6 +804,7 @@ Partial Public Class frmComissaoAjud_content
             dbr.Close()
             '
         End If
+        gSubExecutaSQL(vDbSys, "COMMIT TRANSACTION")
     End Sub
 
     Public Sub gSubImprimeComissVista(ByVal vDbSys As SqlConnection)
@@ -848,6 +852,9 @@ Partial Public Class frmComissaoAjud_content
         dbSQL = dbSQL & "   @DtaFim  = '" & Replace(dbDataAte, "'", "''") & "', "
         dbSQL = dbSQL & "   @Salao   = '" & gSalaoCorr & "' , "
         dbSQL = dbSQL & "   @CodAju = '" & Replace(dbCodAju, "'", "''") & "' "
+        ' CriaComissaoAju fills global temporary tables, shared by every connection: it runs in
+        ' one transaction with the reading below, so another run waits until this one has read them.
+        gSubExecutaSQL(vDbSys, "BEGIN TRANSACTION")
         modDB.gSubExecutaSQL(vDbSys, dbSQL)
         '
         dbSQL = ""
@@ -1046,6 +1053,7 @@ Partial Public Class frmComissaoAjud_content
             dbr.Close()
             '
         End If
+        gSubExecutaSQL(vDbSys, "COMMIT TRANSACTION")
     End Sub
 
 End Class

@@ -131,6 +131,9 @@ Public Class frmComissaoProf_content
 
         ' CriaComissao has to run before the SELECT below, on the same vDbSys, because that query
         ' reads ##ApuraTotalServ, ##ApuraTotalPrazoServ and ##ApuraTotalPrazoServAnt.
+        ' CriaComissao fills global temporary tables, shared by every connection: it runs in
+        ' one transaction with the reading below, so another run waits until this one has read them.
+        gSubExecutaSQL(vDbSys, "BEGIN TRANSACTION")
         gSubExecutaSQL(vDbSys, SqlCriaComissao)
 
 
@@ -931,6 +934,7 @@ Public Class frmComissaoProf_content
             Loop
             TblSis.Close()
         End If
+        gSubExecutaSQL(vDbSys, "COMMIT TRANSACTION")
     End Sub
     ''' <summary>
     ''' Shorter report with service, quantity, optional revenue and commission per professional,
@@ -975,6 +979,9 @@ Public Class frmComissaoProf_content
         SqlCriaComissao &= "   @Salao   = '" & gSalaoCorr & "' , "
         SqlCriaComissao &= "   @CodFunc = '" & Replace(lCodFunc, "'", "''") & "' "
 
+        ' CriaComissao fills global temporary tables, shared by every connection: it runs in
+        ' one transaction with the reading below, so another run waits until this one has read them.
+        gSubExecutaSQL(vDbSys, "BEGIN TRANSACTION")
         gSubExecutaSQL(vDbSys, SqlCriaComissao)
 
 
@@ -1168,5 +1175,6 @@ Public Class frmComissaoProf_content
             Loop
             TblSis.Close()
         End If
+        gSubExecutaSQL(vDbSys, "COMMIT TRANSACTION")
     End Sub
 End Class

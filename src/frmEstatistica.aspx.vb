@@ -17,27 +17,32 @@ Public Class frmEstatistica
         gsCodUsuCxa.Value = Crypt(Session.Item("gsUserID"), gWordCrypt)
         UserID.InnerHtml = Session.Item("gsUserName")
         Dim dbSys As New SqlConnection()
-        ' These defaults are written on every request, postbacks included, with day/month order in
-        ' the text.
-        DataFat.Text = Format(Now, "dd/MM/yyyy")
-        txtDataDe.Text = Format(Now, "dd/MM/yyyy")
-        txtDataAte.Text = Format(Now, "dd/MM/yyyy")
-        MesAno.Text = Format(Now, "MM/yyyy")
-        txtAno.Text = Format(Now, "yyyy")
+        ' These defaults are written on the first request only, so a postback keeps what was
+        ' typed; day/month order in the text.
+        If Not IsPostBack Then
+            DataFat.Text = Format(Now, "dd/MM/yyyy")
+            txtDataDe.Text = Format(Now, "dd/MM/yyyy")
+            txtDataAte.Text = Format(Now, "dd/MM/yyyy")
+            MesAno.Text = Format(Now, "MM/yyyy")
+            txtAno.Text = Format(Now, "yyyy")
+        End If
         If gSubAbreDatabase(Session.Item("UserDB"), Session.Item("Password"), dbSys) = True Then
             Dim Usuario As String
             Usuario = Session.Item("gsUserID")
             ' Only users granted LISESTAT get report options; for others SelListagem stays empty.
-            If SEG_PegaHabSalao(dbSys, Usuario, "LISESTAT") = True Then
-                SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Clientes", "EstCli"))
-                SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Serviços", "EstSer"))
-                SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Horário", "EstHor"))
-                SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Clientes X Mês", "EstCliMes"))
-                SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Serviços X Mês", "EstSerMes"))
-                SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Horário X Mês", "EstHorMes"))
+            ' The lists are filled on the first request; a postback gets them back from view state.
+            If Not IsPostBack Then
+                If SEG_PegaHabSalao(dbSys, Usuario, "LISESTAT") = True Then
+                    SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Clientes", "EstCli"))
+                    SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Serviços", "EstSer"))
+                    SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Horário", "EstHor"))
+                    SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Clientes X Mês", "EstCliMes"))
+                    SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Serviços X Mês", "EstSerMes"))
+                    SelListagem.Items.Add(New System.Web.UI.WebControls.ListItem("Estatística - Horário X Mês", "EstHorMes"))
+                End If
+                mSubPreencheProf(dbSys)
+                mSubPreencheCxa(dbSys)
             End If
-            mSubPreencheProf(dbSys)
-            mSubPreencheCxa(dbSys)
 
             ' Val turns a missing or non-numeric parameter into 0, matching the "0" default.
             gnParComVista.Value = Val(gFunPegaParametroSQL(dbSys, "gnParComVista", "0"))

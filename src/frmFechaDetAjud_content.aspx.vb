@@ -111,6 +111,9 @@ Partial Public Class frmFechaDetAjud_content
             lsSql = lsSql & "   @DtaFim  = '" & Replace(Data_Ate, "'", "''") & "', "
             lsSql = lsSql & "   @Salao   = '" & gSalaoCorr & "' , "
             lsSql = lsSql & "   @CodFunc = '" & Replace(cboProfiss, "'", "''") & "' "
+            ' CriaComissaoAju fills global temporary tables, shared by every connection: it runs in
+            ' one transaction with the reading below, so another run waits until this one has read them.
+            gSubExecutaSQL(oDB, "BEGIN TRANSACTION")
             gSubExecutaSQL(oDB, lsSql)
 
             lsSql = ""
@@ -654,6 +657,7 @@ Partial Public Class frmFechaDetAjud_content
                 odbcRD.Close()
 
             End If
+            gSubExecutaSQL(oDB, "COMMIT TRANSACTION")
 
             ' This closes the last group, which the loop never closes. If there are no rows, or
             ' the query could not be opened, this still adds a total row with zero amounts to the

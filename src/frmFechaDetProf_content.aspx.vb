@@ -108,6 +108,9 @@ Public Class frmFechaDetProf_content
             '------------------------------
             '-- Executa procedure comissão
             '------------------------------
+            ' CriaComissao fills global temporary tables, shared by every connection: it runs in one
+            ' transaction with the reading below, so another run waits until this one has read them.
+            gSubExecutaSQL(oConn, "BEGIN TRANSACTION")
             mSQL = ""
             ' The SELECT below reads the ##ApuraTotalServ and ##ApuraTotalPrazoServ global
             ' temporary tables. This call must therefore run first, on the same connection, for
@@ -608,6 +611,7 @@ Public Class frmFechaDetProf_content
                 oRs.Close()
 
             End If
+            gSubExecutaSQL(oConn, "COMMIT TRANSACTION")
 
             ' The loop writes a professional's total only when the next professional starts. The
             ' last professional's total is therefore written here. With no rows at all, this shows

@@ -230,6 +230,9 @@ Public Class frmFechaProf_content
                 sSql += "   @CodFunc = '000' "
             End If
 
+            ' CriaComissao fills global temporary tables, shared by every connection: it runs in
+            ' one transaction with the reading below, so another run waits until this one has read them.
+            gSubExecutaSQL(dbsSrv, "BEGIN TRANSACTION")
             gSubExecutaSQL(dbsSrv, sSql)
 
             sSql = " "
@@ -405,6 +408,7 @@ Public Class frmFechaProf_content
                 dynSrv.Close()
 
             End If
+            gSubExecutaSQL(dbsSrv, "COMMIT TRANSACTION")
 
 
             ' The product sales line appears only when no professional is selected. This filter

@@ -32,10 +32,14 @@ Partial Class frmFechamento
 
         Dim DbSys As New System.Data.SqlClient.SqlConnection
 
-        DataFat.Text = Format(Now, "dd/MM/yyyy")
-        txtDataDe.Text = Format(Now, "dd/MM/yyyy")
-        txtDataAte.Text = Format(Now, "dd/MM/yyyy")
-        MesAno.Text = Format(Now, "MM/yyyy")
+        ' The defaults and the lists are written on the first request only, so a postback keeps
+        ' what was typed and chosen (the lists come back from view state).
+        If Not IsPostBack Then
+            DataFat.Text = Format(Now, "dd/MM/yyyy")
+            txtDataDe.Text = Format(Now, "dd/MM/yyyy")
+            txtDataAte.Text = Format(Now, "dd/MM/yyyy")
+            MesAno.Text = Format(Now, "MM/yyyy")
+        End If
 
         ' The report list, combos and settings are filled only when the database opens; otherwise
         ' the page keeps just the date defaults.
@@ -43,31 +47,33 @@ Partial Class frmFechamento
             Dim vSegCab As String
             vSegCab = Session("gsUserID")
 
-            ' Each granted right adds its reports, so a user with no rights sees an empty list.
-            ' FECPRODET and FECMES each add two entries.
-            If SEG_PegaHabSalao(DbSys, vSegCab, "FECDIA") Then
-                SelListagem.Items.Add(New ListItem("Resumo do dia - Salão", "FechaDia"))
-            End If
-            If SEG_PegaHabSalao(DbSys, vSegCab, "FECPRORES") Then
-                SelListagem.Items.Add(New ListItem("Resumo do dia - Profissional", "FechaDiaProf"))
-            End If
-            If SEG_PegaHabSalao(DbSys, vSegCab, "FECDIADET") Then
-                SelListagem.Items.Add(New ListItem("Analítico - Salão", "FechaDetalhe"))
-            End If
-            If SEG_PegaHabSalao(DbSys, vSegCab, "FECPRODET") Then
-                SelListagem.Items.Add(New ListItem("Analítico - Profissional", "FechaDetalheProf"))
-                SelListagem.Items.Add(New ListItem("Analítico - Ajudante", "FechaDetalheAjud"))
-            End If
+            If Not IsPostBack Then
+                ' Each granted right adds its reports, so a user with no rights sees an empty list.
+                ' FECPRODET and FECMES each add two entries.
+                If SEG_PegaHabSalao(DbSys, vSegCab, "FECDIA") Then
+                    SelListagem.Items.Add(New ListItem("Resumo do dia - Salão", "FechaDia"))
+                End If
+                If SEG_PegaHabSalao(DbSys, vSegCab, "FECPRORES") Then
+                    SelListagem.Items.Add(New ListItem("Resumo do dia - Profissional", "FechaDiaProf"))
+                End If
+                If SEG_PegaHabSalao(DbSys, vSegCab, "FECDIADET") Then
+                    SelListagem.Items.Add(New ListItem("Analítico - Salão", "FechaDetalhe"))
+                End If
+                If SEG_PegaHabSalao(DbSys, vSegCab, "FECPRODET") Then
+                    SelListagem.Items.Add(New ListItem("Analítico - Profissional", "FechaDetalheProf"))
+                    SelListagem.Items.Add(New ListItem("Analítico - Ajudante", "FechaDetalheAjud"))
+                End If
 
-            If SEG_PegaHabSalao(DbSys, vSegCab, "FECPROPEN") Then
-                SelListagem.Items.Add(New ListItem("Relação de Pendura", "RelPendente"))
+                If SEG_PegaHabSalao(DbSys, vSegCab, "FECPROPEN") Then
+                    SelListagem.Items.Add(New ListItem("Relação de Pendura", "RelPendente"))
+                End If
+                If SEG_PegaHabSalao(DbSys, vSegCab, "FECMES") Then
+                    SelListagem.Items.Add(New ListItem("Fechamento Mês - Salão", "FechaMes"))
+                    SelListagem.Items.Add(New ListItem("Fechamento Mês - Profissional", "FechaMesProf"))
+                End If
+                mSubPreencheProf(DbSys)
+                mSubPreencheCxa(DbSys)
             End If
-            If SEG_PegaHabSalao(DbSys, vSegCab, "FECMES") Then
-                SelListagem.Items.Add(New ListItem("Fechamento Mês - Salão", "FechaMes"))
-                SelListagem.Items.Add(New ListItem("Fechamento Mês - Profissional", "FechaMesProf"))
-            End If
-            mSubPreencheProf(DbSys)
-            mSubPreencheCxa(DbSys)
 
             ' A missing setting falls back to "0", and Val turns non-numeric text into 0.
             gnParComVista.Value = Val(gFunPegaParametroSQL(DbSys, "gnParComVista", "0"))

@@ -55,6 +55,7 @@ Public Class ReportTests
         Assert.Equal({"FechaDia", "FechaDiaProf", "FechaDetalhe", "FechaDetalheProf", "FechaDetalheAjud", "RelPendente", "FechaMes", "FechaMesProf"}, Options(vPage, "SelListagem"))
         Assert.Contains(D.Prof, Options(vPage, "cboProfiss"))
         Assert.Contains("001", Options(vPage, "cboCaixa"))
+        KeepsWhatIsChosenOnAPostback("_report/frmFechamento.aspx", vPage, 8)
     End Sub
 
     <Fact>
@@ -66,6 +67,7 @@ Public Class ReportTests
         Dim vPage = D.Browser.Get("_report/frmEstatistica.aspx")
         Assert.Equal({"EstCli", "EstSer", "EstHor", "EstCliMes", "EstSerMes", "EstHorMes"}, Options(vPage, "SelListagem"))
         Assert.Contains(D.Prof, Options(vPage, "cboProfiss"))
+        KeepsWhatIsChosenOnAPostback("_report/frmEstatistica.aspx", vPage, 6)
     End Sub
 
     <Fact>
@@ -106,6 +108,7 @@ Public Class ReportTests
         Dim vText = Text(ReportPage("_report/frmFechaDetProf_content.aspx?DataDe=" & D.Day & "&DataAte=" & D.Day & "&chkFlaFatura=false&cboProfiss=" & D.Prof))
         Assert.Contains("Profissional : Ana RelK", vText)
         Assert.Contains("TOTAL PROFISSIONAL (2) 11,76 8,24 20,00", vText)
+        SameTimeAsAnEmptyDay("_report/frmFechaDetProf_content.aspx?chkFlaFatura=false&cboProfiss=" & D.Prof, "TOTAL PROFISSIONAL (2) 11,76 8,24 20,00")
     End Sub
 
     <Fact>
@@ -114,6 +117,7 @@ Public Class ReportTests
         Dim vText = Text(ReportPage("_report/frmFechaDetAjud_content.aspx?DataDe=" & D.Day & "&DataAte=" & D.Day & "&chkFlaFatura=false&cboProfiss=" & D.Assist))
         Assert.Contains("Profissional : Bia RelK", vText)
         Assert.Contains("TOTAL PROFISSIONAL (1) 2,94 2,06 0,00", vText)
+        SameTimeAsAnEmptyDay("_report/frmFechaDetAjud_content.aspx?chkFlaFatura=false&cboProfiss=" & D.Assist, "TOTAL PROFISSIONAL (1) 2,94 2,06 0,00")
     End Sub
 
     <Fact>
@@ -223,10 +227,34 @@ Public Class ReportTests
         Assert.Contains("parent.document.location.href='../_erro/frmErro.aspx'", WebUtility.HtmlDecode(vPage))
     End Sub
 
+    ' A launcher posted back (Enter in a date field) with a period and a professional chosen:
+    ' it keeps them, and lists its reports once.
+    Private Sub KeepsWhatIsChosenOnAPostback(ByVal vUrl As String, ByVal vPage As String, ByVal vReports As Integer)
+        Dim vBack = D.Browser.PostBack(vUrl, vPage, New Dictionary(Of String, String) From {{"txtDataDe", "01/03/2011"}, {"txtDataAte", D.Day}, {"cboProfiss", D.Prof}})
+        Assert.Matches("value=""01/03/2011""[^>]*id=""txtDataDe""|id=""txtDataDe""[^>]*value=""01/03/2011""", vBack)
+        Assert.Equal(vReports, Options(vBack, "SelListagem").Length)
+        Assert.Matches("<option selected=""selected"" value=""" & D.Prof & """", vBack)
+    End Sub
+
     ' A report page as its frame loads it: the first answer starts Timer1, whose tick posts back.
-    Private Function ReportPage(ByVal vUrl As String) As String
-        Return D.Browser.PostBack(vUrl, D.Browser.Get(vUrl), New Dictionary(Of String, String) From {{"__EVENTTARGET", "Timer1"}})
+    Private Function ReportPage(ByVal vUrl As String, Optional ByVal vBrowser As Browser = Nothing) As String
+        vBrowser = If(vBrowser, D.Browser)
+        Return vBrowser.PostBack(vUrl, vBrowser.Get(vUrl), New Dictionary(Of String, String) From {{"__EVENTTARGET", "Timer1"}})
     End Function
+
+    ' The report of the day run by four users while four others run it for a day without
+    ' comandas, three times each: every run shows its own day's total.
+    Private Sub SameTimeAsAnEmptyDay(ByVal vUrl As String, ByVal vTotal As String)
+        Dim vRuns = Enumerable.Range(0, 8).AsParallel().WithDegreeOfParallelism(8).SelectMany(
+            Function(i)
+                Dim vDay = If(i Mod 2 = 0, D.Day, "16/03/2011")
+                Dim vUser = mSite.Master()
+                Return Enumerable.Range(0, 3).Select(Function(k) (vDay, Text(ReportPage(vUrl & "&DataDe=" & vDay & "&DataAte=" & vDay, vUser)))).ToList()
+            End Function).ToList()
+        For Each vRun In vRuns
+            Assert.Contains(If(vRun.vDay = D.Day, vTotal, "TOTAL PROFISSIONAL (0) "), vRun.Item2)
+        Next
+    End Sub
 
     ' The page's visible text, one space between the pieces.
     Private Shared Function Text(ByVal vPage As String) As String

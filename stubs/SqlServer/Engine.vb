@@ -20,6 +20,8 @@ Public Class SqlEngine
     Friend ReadOnly DataFolder As String
     Friend ReadOnly ScriptFolder As String
     Friend ReadOnly ExecLock As New Object
+    ' The session whose transaction (BEGIN TRANSACTION) is open; other sessions' batches wait for it.
+    Friend TranOwner As EngineSession
     Private _spid As Integer = 50
     Friend SchemaVersion As Integer
     Private ReadOnly Objects As New Dictionary(Of String, Dictionary(Of String, DbObject))(StringComparer.OrdinalIgnoreCase)

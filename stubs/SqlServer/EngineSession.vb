@@ -61,6 +61,7 @@ Public Class EngineSession
 
     Public Function ExecuteBatch(sql As String) As List(Of BatchItem)
         SyncLock Engine.ExecLock
+            WaitForTransaction()
             Out = New List(Of BatchItem)
             Try
                 RunText(sql, New Frame With {.Kind = FrameKind.Batch})
@@ -75,6 +76,7 @@ Public Class EngineSession
 
     Public Function ExecuteSql(sql As String, paramDecls As String, params As List(Of RpcParameter)) As List(Of BatchItem)
         SyncLock Engine.ExecLock
+            WaitForTransaction()
             Out = New List(Of BatchItem)
             Dim fr As New Frame With {.Kind = FrameKind.Batch}
             Dim outputs As New List(Of TVar)
@@ -283,6 +285,24 @@ Public Class EngineSession
         Catch
         End Try
         TranCount = 0
+        ReleaseTransaction()
+    End Sub
+
+    Private Sub ReleaseTransaction()
+        If Engine.TranOwner Is Me Then
+            Engine.TranOwner = Nothing
+            System.Threading.Monitor.PulseAll(Engine.ExecLock)
+        End If
+    End Sub
+
+    ' Batches run one at a time. While another session holds a transaction open across batches,
+    ' this one waits for it to end, as SQL Server's locks would make it wait, for at most the
+    ' 10 seconds of the busy timeout; then it goes on.
+    Private Sub WaitForTransaction()
+        Dim vUntil = Date.UtcNow.AddSeconds(10)
+        While Engine.TranOwner IsNot Nothing AndAlso Engine.TranOwner IsNot Me AndAlso Date.UtcNow < vUntil
+            System.Threading.Monitor.Wait(Engine.ExecLock, vUntil - Date.UtcNow)
+        End While
     End Sub
 
     ' ---------- errors ----------
@@ -464,12 +484,18 @@ Public Class EngineSession
                 Dim s = DirectCast(st, PredicateSetStatement)
                 If (s.Options And SetOptions.XactAbort) = SetOptions.XactAbort Then XactAbort = s.IsOn
             Case TypeOf st Is BeginTransactionStatement
-                If TranCount = 0 Then Raw("BEGIN IMMEDIATE")
+                If TranCount = 0 Then
+                    Raw("BEGIN IMMEDIATE")
+                    Engine.TranOwner = Me
+                End If
                 TranCount += 1
             Case TypeOf st Is CommitTransactionStatement
                 If TranCount = 0 Then Throw New TsqlException(3902, "The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.")
                 TranCount -= 1
-                If TranCount = 0 Then Raw("COMMIT")
+                If TranCount = 0 Then
+                    Raw("COMMIT")
+                    ReleaseTransaction()
+                End If
             Case TypeOf st Is RollbackTransactionStatement
                 If TriggerStack.Count > 0 Then
                     ' The trigger goes on to its end; then the statement is undone and the batch stops.
