@@ -981,9 +981,11 @@ Module modAtuaDB
         End If
 
         vSQL = ""
-        vVersao = "100195"
+        ' This step sits after step 100196 and runs right after it, while the stored version is
+        ' still 100196 at most; numbered below it, it would always find the version past it.
+        vVersao = "100196"
 
-        If gFunPegaParametro("gVersaoDBSalao", "000000") < vVersao Then
+        If gFunPegaParametro("gVersaoDBSalao", "000000") <= vVersao Then
             If gSubAbreDatabase(NomeDB, Password, TmpDB) = True Then
                 vSQL = ""
                 vSQL = vSQL & "CREATE TABLE HICDCARGO ( "

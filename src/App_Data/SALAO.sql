@@ -4,10 +4,10 @@
    This is the state the upgrade steps in modAtuaDB.mSubAtualizaDBSalao expect to find
    before they run (stored version "000000"): the columns, tables, procedures, functions and
    triggers that those steps add are NOT created here; they are created by the steps at
-   application start. The only exception is the second "100195" step (HICDCARGO,
-   HICDFUNC.SeqRegCar, AgeCliente.FlaComanda, SegAtivCab 2015/2045/2095 and the column and
-   index changes that go with it): it sits after step 100196 and can never run, so its
-   end state is built here.
+   application start. The only exception is the step that runs right after step 100196
+   (HICDCARGO, HICDFUNC.SeqRegCar, AgeCliente.FlaComanda, SegAtivCab 2015/2045/2095 and the
+   column and index changes that go with it): its end state is built here, so its
+   statements find their work done.
 
    Batches are separated by lines holding only GO.
 */
@@ -123,7 +123,7 @@ GO
 
 /* Staff. SENHA_CRYPT (step 100196), SeqSubEmp (100191), PerDesPro/PerDesSer (100201) and
    HabWeb (100227) are added by the upgrade steps. SeqRegCar, ABREV char(8) NOT NULL,
-   SENHA char(8) and index NDX_ABREV are the end state of the second "100195" step. */
+   SENHA char(8) and index NDX_ABREV are the end state of the step after 100196. */
 CREATE TABLE HICDFUNC (
     SALAO       varchar(3)  NOT NULL,
     CODIGO      varchar(3)  NOT NULL,
@@ -154,8 +154,7 @@ CREATE TABLE HICDFUNC_OLD (
 )
 GO
 
-/* Job titles. Created here because the step that would create it (the second "100195")
-   never runs. */
+/* Job titles: the end state of the step after 100196 (see the top). */
 CREATE TABLE HICDCARGO (
     SeqReg      int IDENTITY(1,1) NOT NULL,
     NomCar      varchar(20) NULL,
@@ -910,7 +909,7 @@ CREATE TABLE LGMVITEM (
 )
 GO
 
-/* Appointments. FlaComanda is the end state of the second "100195" step; the audit
+/* Appointments. FlaComanda is the end state of the step after 100196; the audit
    columns (100197) and Duracao (100206) are added by the upgrade steps, and step 100205
    narrows NumTel to char(10). */
 CREATE TABLE AgeCliente (
@@ -1343,7 +1342,7 @@ GO
 /* Rights the code checks (SEG_PegaHabSalao). The SeqReg values are the ones step 100217
    places in its hierarchy. Rows that upgrade steps insert themselves (1006 CMDREC,
    1999 CONFIG, 2005 TABSAL, 2009 CAD, 2011 TABFOR) are left to those steps; 2015, 2045
-   and 2095 belong to the step that never runs and are inserted here. */
+   and 2095 belong to the step after 100196 and are inserted here (see the top). */
 INSERT INTO SegAtivCab (SeqReg, NomAtv, CodAtv) VALUES (1000, 'Comanda', 'CMD')
 INSERT INTO SegAtivCab (SeqReg, NomAtv, CodAtv) VALUES (1001, '    Cancelamento', 'CMDCAN')
 INSERT INTO SegAtivCab (SeqReg, NomAtv, CodAtv) VALUES (1002, '    Desconto', 'CMDDSP')
