@@ -1,4 +1,3 @@
-Imports System.IO
 Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
 #Disable Warning BC40000 ' System.Data.SqlClient: only the salon's DBA defining a package uses it
@@ -114,9 +113,7 @@ Public Class CatalogoComanda
         Debito = vCx.Tab("TAB_GravaCartao", "Tabela", "TabCartEle", "SeqReg", "", "txtDesCartao", "C6 Elo", "txtTxAdm", "0", "cboCodCtaDep", "0").Element("SeqReg").Value
         Conta = vCx.Tab("TAB_Grava", "Tabela", "FinCtaBanco", "SeqReg", "", "CodBanco", "341", "CodAge", "61", "CodCta", "6161", "DesCta", "C6 Conta").Element("SeqReg").Value
 
-        Dim vServer = Regex.Match(File.ReadAllText(Path.Combine(vSite.SiteDir, "web.config")), "key=""ServerName"" value=""([^""]*)""").Groups(1).Value
-        Using vDb As New SqlConnection("Server=" & vServer & ";Database=SALAO;User ID=salao;Password=Salao2026;Encrypt=False;Pooling=False")
-            vDb.Open()
+        Using vDb = vSite.OpenDatabase()
             Dim vSql As New SqlCommand("UPDATE HICADSRV SET FlaPacote = 1 WHERE CODIGO = @Pac " &
                                        "INSERT INTO HICADSRVPAC (COD_PAC, SERV, QTDE, VALOR_TOT) VALUES (@Pac, @Serv, 3, 25)", vDb)
             vSql.Parameters.AddWithValue("@Pac", Pacote)
@@ -263,9 +260,7 @@ Public Class ComandaTests
         ' a professional whose code another salon of the database also uses: one line, this salon's
         ' name; her assistant is listed once among the staff
         Dim vEva = NewStaff(vCx.Browser, "C6EVA", "C6EVA", "cboTipoProf", "P", "cboQtdAte", "4", "SERV_C7", "1")
-        Using vDb As New SqlConnection("Server=" & Regex.Match(File.ReadAllText(Path.Combine(mSite.SiteDir, "web.config")), "key=""ServerName"" value=""([^""]*)""").Groups(1).Value &
-                                       ";Database=SALAO;User ID=salao;Password=Salao2026;Encrypt=False;Pooling=False")
-            vDb.Open()
+        Using vDb = mSite.OpenDatabase()
             Dim vSql As New SqlCommand("INSERT INTO HICDFUNC (SALAO, CODIGO, NOME, ABREV, FLAGPROF) VALUES ('02', @Cod, 'Outra Casa', 'OUTRA', 'P')", vDb)
             vSql.Parameters.AddWithValue("@Cod", vEva)
             vSql.ExecuteNonQuery()

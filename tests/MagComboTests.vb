@@ -1,4 +1,3 @@
-Imports System.IO
 Imports System.Net
 Imports System.Text.RegularExpressions
 #Disable Warning BC40000 ' System.Data.SqlClient: the client types are defined by the salon's DBA
@@ -66,9 +65,7 @@ Public Class MagComboTests
 
     <Fact>
     Public Sub ClientTypeComboListsOnlyItsTypeAndItsConditionTravelsEncrypted()
-        Using vDb As New SqlConnection("Server=" & Regex.Match(File.ReadAllText(Path.Combine(mSite.SiteDir, "web.config")), "key=""ServerName"" value=""([^""]*)""").Groups(1).Value &
-                                       ";Database=SALAO;User ID=salao;Password=Salao2026;Encrypt=False;Pooling=False")
-            vDb.Open()
+        Using vDb = mSite.OpenDatabase()
             Call New SqlCommand("INSERT INTO TabExtend (NomCampo, Descricao) VALUES ('FlaTipo1', 'Qzmt Um') INSERT INTO TabExtend (NomCampo, Descricao) VALUES ('FlaTipo2', 'Qzmt Dois')", vDb).ExecuteNonQuery()
         End Using
         Dim vBrowser = mSite.Master()

@@ -5,6 +5,8 @@ Imports System.Net.Http
 Imports System.Net.Sockets
 Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
+#Disable Warning BC40000 ' System.Data.SqlClient: only the tests' own database set-up uses it
+Imports System.Data.SqlClient
 
 ' Starts the site the way the README does (host/start), on free ports, from a copy of src/
 ' whose web.config points at the SQL Server stand-in's port, with its own data folder and HOME.
@@ -16,13 +18,15 @@ Public Class Site
     Public ReadOnly HomeDir As String = Path.Combine(Root, "home")
     Public ReadOnly BaseUrl As String
     Private ReadOnly mHost As Process
+    Private ReadOnly mSqlServer As String
 
     Public Sub New()
         Dim vRepo = FindRepo()
         Dim vWebPort = FreePort(), vSqlPort = FreePort()
         CopyDir(Path.Combine(vRepo, "src"), SiteDir)
         Dim vConfig = Path.Combine(SiteDir, "web.config")
-        File.WriteAllText(vConfig, File.ReadAllText(vConfig).Replace("127.0.0.1,14330", "127.0.0.1," & vSqlPort))
+        mSqlServer = "127.0.0.1," & vSqlPort
+        File.WriteAllText(vConfig, File.ReadAllText(vConfig).Replace("127.0.0.1,14330", mSqlServer))
         Directory.CreateDirectory(HomeDir)
         Dim vInfo As New ProcessStartInfo(Path.Combine(vRepo, "host", "start")) With {
             .RedirectStandardOutput = True, .RedirectStandardError = True, .UseShellExecute = False}
@@ -47,6 +51,13 @@ Public Class Site
 
     Public Function NewBrowser() As Browser
         Return New Browser(BaseUrl)
+    End Function
+
+    ' The salon database straight through SqlClient, opened, for what the salon's DBA defines in SQL.
+    Public Function OpenDatabase() As SqlConnection
+        Dim vDb As New SqlConnection("Server=" & mSqlServer & ";Database=SALAO;User ID=salao;Password=Salao2026;Encrypt=False;Pooling=False")
+        vDb.Open()
+        Return vDb
     End Function
 
     ' A browser logged in as the master user.
